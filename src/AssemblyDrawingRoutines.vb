@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Windows.Controls.Primitives
 Imports ATVDrawUtils
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 Imports Microsoft.VisualBasic.VBMath
 Imports System.Windows
 
@@ -79,7 +79,7 @@ Module AssemblyDrawingRoutines
             ' Every layer from dxfDimensions to dxfHoldProcessDimensions is copied, so iDXFLayers
             ' must have an entry for each of those enum values.
             For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
-                .Item(Dim_Renamed) = iDXFLayers(Dim_Renamed)
+                .DXFLayer(Dim_Renamed) = iDXFLayers(Dim_Renamed)
             Next Dim_Renamed
             .xAdd = 0
             .yAdd = 0
@@ -93,12 +93,12 @@ Module AssemblyDrawingRoutines
             Next Flange
 
             If .DrawingFlags.Mechanical Then
-                Length = MechanicalGeometry.CalculateInletAssemblyLength(Exchanger:=m_DataSource.Exchanger, _
-                                                                    StationaryHeadCyl:=m_DataSource.StationaryHeadCylinder, _
-                                                                    InletDishedHead:=m_DataSource.InletChannelDishedHead, _
-                                                                    VTypeHead:=m_DataSource.VTypeInlet, _
-                                                                    colNozzles:=m_DataSource.colStatHeadNozzles, _
-                                                                    CoverPlate:=m_DataSource.InletCoverPlate, _
+                Length = MechanicalGeometry.CalculateInletAssemblyLength(Exch:=m_DataSource.Exchanger, _
+                                                                    StatHead:=m_DataSource.StationaryHeadCylinder, _
+                                                                    BTypeHead:=m_DataSource.InletChannelDishedHead, _
+                                                                    VTypeInlet:=m_DataSource.VTypeInlet, _
+                                                                    colStatHeadNozzles:=m_DataSource.colStatHeadNozzles, _
+                                                                    InletCoverPlate:=m_DataSource.InletCoverPlate, _
                                                                     colFlanges:=m_DataSource.colFlanges)
             Else
                 Length = m_DataSource.ExchDim.D4 + m_DataSource.ExchDim.D4Tube
@@ -332,12 +332,12 @@ Module AssemblyDrawingRoutines
                 Y(3) = Y(2)
                 X(4) = X(3)
                 Y(4) = Y(0)
-                .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfTitleBox)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleBox)
                 DrawPolyLine(5, X, Y)
             End If
 
-            .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfPhysicalUnit)
-            Current_DXF_text = .Item(STDrawings.eDXFLayer.dxfDimensions)
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
+            Current_DXF_text = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
 
             If .DXF = False Then
                 .Pens.BoldPen = .Drawing.PenCreate(0, 1, RGB(0, 0, 0))
@@ -485,7 +485,7 @@ Module AssemblyDrawingRoutines
             .Units = iUnits
             .DiagnosticFile = Flags.DiagnosticFile
             For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
-                .Item(Dim_Renamed) = iDXFLayers(Dim_Renamed)
+                .DXFLayer(Dim_Renamed) = iDXFLayers(Dim_Renamed)
             Next Dim_Renamed
             .xAdd = 0
             .yAdd = 0
@@ -497,12 +497,12 @@ Module AssemblyDrawingRoutines
             Next Flange
 
             If .DrawingFlags.Mechanical Then
-                Length = MechanicalGeometry.CalculateOutletAssemblyLength(Exchanger:=Exch, _
-                                                                     colNozzles:=colRearHeadNozzles, _
-                                                                     DishedHead:=MTypeHead, _
-                                                                     VHead:=VTypeOutlet, _
+                Length = MechanicalGeometry.CalculateOutletAssemblyLength(Exch:=Exch, _
+                                                                     colRearHeadNozzles:=colRearHeadNozzles, _
+                                                                     MTypeHead:=MTypeHead, _
+                                                                     VTypeOutlet:=VTypeOutlet, _
                                                                      RearHead:=RearHead, _
-                                                                     CoverPlate:=OutletCoverPlate, _
+                                                                     OutletCoverPlate:=OutletCoverPlate, _
                                                                      colFlanges:=colFlanges)
                 RearHead.CalculateLengthLater = False
             Else
@@ -688,12 +688,12 @@ Module AssemblyDrawingRoutines
                 Y(3) = Y(2)
                 X(4) = X(3)
                 Y(4) = Y(0)
-                .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfTitleBox)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleBox)
                 DrawPolyLine(5, X, Y)
             End If
 
-            .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfPhysicalUnit)
-            Current_DXF_text = .Item(STDrawings.eDXFLayer.dxfDimensions)
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
+            Current_DXF_text = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
 
             If .DXF = False Then
                 .Pens.BoldPen = .Drawing.PenCreate(0, 1, RGB(0, 0, 0))
@@ -812,7 +812,7 @@ Module AssemblyDrawingRoutines
                 PenR = .Drawing.PenCreate(3, 1, 0)
                 ANewPen = .Pens.NewPen
             Else
-                .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfDimensions)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 PenR = 3
                 ANewPen = 0
             End If
@@ -1010,7 +1010,7 @@ Module AssemblyDrawingRoutines
             .Units = iUnits
             .DiagnosticFile = Flags.DiagnosticFile
             For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
-                .Item(Dim_Renamed) = iDXFLayers(Dim_Renamed)
+                .DXFLayer(Dim_Renamed) = iDXFLayers(Dim_Renamed)
             Next Dim_Renamed
             .xAdd = 0
             .yAdd = 0
@@ -1020,16 +1020,16 @@ Module AssemblyDrawingRoutines
                 Flange.DrawFacing = True
             Next Flange
             If .DrawingFlags.Mechanical Then
-                Length = MechanicalGeometry.CalculateShellAssemblyLength(Exchanger:=Exch, _
-                                                                    ExchShell:=Shell, _
-                                                                    ShellInCyl:=ShellInletCylinder, _
-                                                                    ShellInCone:=ShellInletCone, _
-                                                                    ShellOutCyl:=ShellOutletCylinder, _
-                                                                    ShellOutCone:=ShellOutletCone, _
+                Length = MechanicalGeometry.CalculateShellAssemblyLength(Exch:=Exch, _
+                                                                    Shell:=Shell, _
+                                                                    ShellInletCylinder:=ShellInletCylinder, _
+                                                                    ShellInletCone:=ShellInletCone, _
+                                                                    ShellOutletCylinder:=ShellOutletCylinder, _
+                                                                    ShellOutletCone:=ShellOutletCone, _
                                                                     colFlanges:=colFlanges, _
-                                                                    TubeSheet1:=InletTubeSheet, _
-                                                                    TubeSheet2:=OutletTubesheet, _
-                                                                    DishedHead:=MTypeHead)
+                                                                    InletTubeSheet:=InletTubeSheet, _
+                                                                    OutletTubesheet:=OutletTubesheet, _
+                                                                    MTypeHead:=MTypeHead)
             Else
                 Length = ExchDim.D1Tube + ExchDim.D2 + ExchDim.D3Tube
             End If
@@ -1195,12 +1195,12 @@ Module AssemblyDrawingRoutines
                 Y(3) = Y(2)
                 X(4) = X(3)
                 Y(4) = Y(0)
-                .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfTitleBox)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleBox)
                 Utils.DrawPolyLine(5, X, Y)
             End If
 
-            .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfPhysicalUnit)
-            Current_DXF_text = .Item(STDrawings.eDXFLayer.dxfDimensions)
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
+            Current_DXF_text = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
 
             If .DXF = False Then
                 .Pens.BoldPen = .Drawing.PenCreate(0, 1, RGB(0, 0, 0))
@@ -1358,7 +1358,7 @@ Module AssemblyDrawingRoutines
                 PenR = .Drawing.PenCreate(3, 1, 0)
                 ANewPen = .Pens.NewPen
             Else
-                .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfDimensions)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 PenR = 3
                 ANewPen = 0
             End If
@@ -1634,7 +1634,7 @@ Module AssemblyDrawingRoutines
                 PenR = .Drawing.PenCreate(3, 1, 0)
                 ANewPen = .Pens.NewPen
             Else
-                .Drawing.DXFLayer = .Item(STDrawings.eDXFLayer.dxfDimensions)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 PenR = 3
                 ANewPen = 0
             End If

@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports System.Collections.Generic
+Imports LorreVio.STDrawings
 Imports BelneLia.EDR.Resources.LanguageHandler
 
 Imports VB = Microsoft.VisualBasic

@@ -34,7 +34,7 @@ Partial Module BLDrawRoutines
 
             If First Then
                 'side one
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfBaffle1)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
                 ' Leaves out the segment between -A and A, so the cut of side one is on the right
                 ' at x = xAdd + GapY.
                 DrawSubroutines.Details.Drawing.DrawArc(0, BaffRadius, A, 360 - A, xAdd, 0, False)
@@ -125,7 +125,7 @@ Partial Module BLDrawRoutines
                 End If
 
                 'Draw Dimensions
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfDimensions)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 If DrawSubroutines.Details.DrawingFlags.DrawDimensions Then
                     ' Dimensions the distance from the centre to the cut line, placed 1.25 *
                     ' BaffRadius above the centre.
@@ -151,7 +151,7 @@ Partial Module BLDrawRoutines
                 End If
                 'Draw the 2nd side
             Else
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfBaffle2)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle2)
                 ' Sweeps from 180 + A round through 0 to 180 - A, so the cut of side two is on the
                 ' left at x = xAdd - GapY.
                 DrawSubroutines.Details.Drawing.DrawArc(0, BaffRadius, 180 + A, 180 - A, xAdd, 0, False)
@@ -238,7 +238,7 @@ Partial Module BLDrawRoutines
                     DrawSubroutines.Details.Drawing.ObjectSelect(DrawSubroutines.Details.Pens.NewPen)
                 End If
                 'Draw Dimensions
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfDimensions)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 If DrawSubroutines.Details.DrawingFlags.DrawDimensions Then
                     ' These x positions, -1.25 and -1.3 times BaffRadius, are not offset by xAdd.
                     ' The diameter dimension therefore sits relative to the drawing origin
@@ -294,7 +294,7 @@ Partial Module BLDrawRoutines
             ' DXF layer follows BaffStart, not First, so a second face can land on the Baffle1
             ' layer.
             If BaffStart Then
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfBaffle1)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
 
                 ' Sweeps counterclockwise from 180 - A through the bottom to 360 + A. This leaves
                 ' out the top segment between A and 180 - A, which is traced next as the cut.
@@ -340,7 +340,7 @@ Partial Module BLDrawRoutines
 
 
                 DrawTubeHoles(xAdd, TubePitch, TubeLayout, TubeHoleDiameter, 0.25 * BaffRadius, -0.5 * ymid, LastSection, NumberOfTubes)
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfDimensions)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 If DrawSubroutines.Details.DrawingFlags.DrawDimensions Then
                     'Draw Dimensions
 
@@ -372,7 +372,7 @@ Partial Module BLDrawRoutines
 
 
                 'side 2 of baffle
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfBaffle2)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle2)
 
                 ' Sweeps from -A through the top to 180 + A, which leaves the cut at the bottom at
                 ' y = -ymid.
@@ -438,7 +438,7 @@ Partial Module BLDrawRoutines
 
 
                 DrawTubeHoles(xAdd, TubePitch, TubeLayout, TubeHoleDiameter, 0.25 * BaffRadius, 0.5 * ymid, LastSection, NumberOfTubes)
-                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayers(STDrawings.eDXFLayer.dxfDimensions)
+                DrawSubroutines.Details.Drawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 If DrawSubroutines.Details.DrawingFlags.DrawDimensions Then
 
 

@@ -5,7 +5,7 @@ Imports System.Math
 
 Imports ATVTubeLayoutDataEditor
 Imports AspenTech.EDR.Resources
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 
 Partial Module BLDrawRoutines
 

@@ -5,7 +5,7 @@ Imports ATVDrawUtils
 Imports ActiveDraw = ATVDrawUtils.mActiveDraw
 Imports ATVTubeLayoutDataEditor.mCommon
 Imports ATVInterfaces
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 
 Partial Module BLDrawRoutines
     ''' <summary>

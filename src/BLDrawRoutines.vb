@@ -156,7 +156,7 @@ Partial Module BLDrawRoutines
         If Details.DXF = False Then Details.Drawing.ObjectDelete(Font20) : Details.Drawing.ObjectDelete(Font100) : _
            Details.Drawing.ObjectDelete(Font150)
         Details.Drawing.WriteTextAlign(0, 8, sLeft + x + b * XSize, sBottom + x + XSize / 32, sLeft + x + b * XSize, sBottom + x + XSize / 32, " " & Exch.FrontType & Exch.ShellType & Exch.RearType)
-        If iUnits = eDWUnits.dwEnglish Then
+        If iUnits = eUnits.English Then
           ' Int truncates, and Str puts a leading space before positive numbers, so 23.75 is
           ' written as " 23".
           Details.Drawing.WriteTextAlign(0, 8, sLeft + x + b * XSize, sBottom + x, sLeft + x + b * XSize, sBottom + x, " " & Str(Int(Shell.Diameter)) & " - " & Str(Int(ExchTubes.TubeLength)))

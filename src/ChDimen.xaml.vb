@@ -186,8 +186,8 @@ Partial Public Class ChangeDimen
             End If
 
             'Get Supports
-            SuportL(1) = cSupports.Item(1).Location / 1000
-            SuportL(2) = cSupports.Item(2).Location / 1000
+            SuportL(1) = cSupports.Item(0).Location / 1000
+            SuportL(2) = cSupports.Item(1).Location / 1000
             'Get Nozzles
             Utils.GetNumberOfShellNozzles(cShellNozzles, euScnt, Scnt, Rcnt, kuScnt)
 
@@ -217,12 +217,12 @@ Partial Public Class ChangeDimen
                 ' A rear nozzle goes one shell length on. For both-ends nozzles, the first stays
                 ' at the front and later ones go to the rear. A central nozzle follows the
                 ' previous one by SAdd, and a lone central nozzle sits at mid-length.
-                If cShellNozzles.Item(n).Position = mEnums.eNozzlePosition.pShellRear Then Snl(n) = Snl(n) + ShellLength 'these are the full length nozzles on a U-tube
-                If cShellNozzles.Item(n).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then Snl(n) = Snl(n) + ShellLength
-                If cShellNozzles.Item(n).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then Snl(n) = Snl(n - 1) + SAdd
-                If cShellNozzles.Item(n).Position = mEnums.eNozzlePosition.pShellCentral And Scnt = 1 Then Snl(n) = Snl(n) + ShellLength \ 2
+                If cShellNozzles.Item(n - 1).Position = mEnums.eNozzlePosition.pShellRear Then Snl(n) = Snl(n) + ShellLength 'these are the full length nozzles on a U-tube
+                If cShellNozzles.Item(n - 1).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then Snl(n) = Snl(n) + ShellLength
+                If cShellNozzles.Item(n - 1).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then Snl(n) = Snl(n - 1) + SAdd
+                If cShellNozzles.Item(n - 1).Position = mEnums.eNozzlePosition.pShellCentral And Scnt = 1 Then Snl(n) = Snl(n) + ShellLength \ 2
 
-                cShellNozzles.Item(n).Location = Snl(n)
+                cShellNozzles.Item(n - 1).Location = Snl(n)
             Next
 
             ' Entries Scnt+1 to euScnt are spaced over dims(2). When euScnt does not exceed Scnt,
@@ -232,21 +232,21 @@ Partial Public Class ChangeDimen
                 For n = 1 To (euScnt - Scnt)
                     Snl(n + Scnt) = 1000 * .ExchangerDimensions(1) + _
                         1000 * .ExchangerDimensions(4) - NozzleStart
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellRear Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellRear Then
                         Snl(n + Scnt) = Snl(n + Scnt) + 1000 * .ExchangerDimensions(2)
                     End If
 
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then
                         Snl(n + Scnt) = Snl(n + Scnt) + 1000 * .ExchangerDimensions(2)
                     End If
 
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then
                         Snl(n + Scnt) = Snl(n + Scnt - 1) + SAdd
                     End If
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellCentral And (euScnt - Scnt) = 1 Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellCentral And (euScnt - Scnt) = 1 Then
                         Snl(n + Scnt) = Snl(n + Scnt) + 1000 * .ExchangerDimensions(2) \ 2
                     End If
-                    cShellNozzles.Item(n + Scnt).Location = Snl(n + Scnt)
+                    cShellNozzles.Item(n + Scnt - 1).Location = Snl(n + Scnt)
                 Next
             Else
                 'ShellType is Kettle with U-Tubesheets the tubesheets are not the last objects
@@ -254,21 +254,21 @@ Partial Public Class ChangeDimen
                 For n = 1 To (euScnt - Scnt)
                     Snl(n + Scnt) = 1000 * .ExchangerDimensions(1) + _
                         1000 * .ExchangerDimensions(4) - NozzleStart
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellRear Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellRear Then
                         Snl(n + Scnt) = Snl(n + Scnt) + 1000 * .ExchangerDimensions(2)
                     End If
 
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then
                         Snl(n + Scnt) = Snl(n + Scnt) + 1000 * .ExchangerDimensions(2)
                     End If
 
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then
                         Snl(n + Scnt) = Snl(n + Scnt - 1) + SAdd
                     End If
-                    If cShellNozzles.Item(n + Scnt).Position = mEnums.eNozzlePosition.pShellCentral And (euScnt - Scnt) = 1 Then
+                    If cShellNozzles.Item(n + Scnt - 1).Position = mEnums.eNozzlePosition.pShellCentral And (euScnt - Scnt) = 1 Then
                         Snl(n + Scnt) = Snl(n + Scnt) + 1000 * .ExchangerDimensions(2) \ 2
                     End If
-                    cShellNozzles.Item(n + Scnt).Location = Snl(n + Scnt)
+                    cShellNozzles.Item(n + Scnt - 1).Location = Snl(n + Scnt)
                 Next
             End If
 
@@ -282,21 +282,21 @@ Partial Public Class ChangeDimen
                     j = n + euScnt - Rcnt
                     Snl(j) = 1000 * .ExchangerDimensions(1) + 1000 * _
                         .ExchangerDimensions(4) - NozzleStart
-                    If cShellNozzles.Item(j).Position = mEnums.eNozzlePosition.pShellRear Then
+                    If cShellNozzles.Item(j - 1).Position = mEnums.eNozzlePosition.pShellRear Then
                         Snl(j) = Snl(j) + 1000 * .ExchangerDimensions(2)
                     End If
 
-                    If cShellNozzles.Item(j).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then
+                    If cShellNozzles.Item(j - 1).Position = mEnums.eNozzlePosition.pShellBothEnds And n > 1 Then
                         Snl(j) = Snl(j) + 1000 * .ExchangerDimensions(2)
                     End If
 
-                    If cShellNozzles.Item(j).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then
+                    If cShellNozzles.Item(j - 1).Position = mEnums.eNozzlePosition.pShellCentral And n > 1 Then
                         Snl(j) = Snl(j - 1) + SAdd
                     End If
-                    If cShellNozzles.Item(j).Position = mEnums.eNozzlePosition.pShellCentral And Rcnt = 1 Then
+                    If cShellNozzles.Item(j - 1).Position = mEnums.eNozzlePosition.pShellCentral And Rcnt = 1 Then
                         Snl(j) = Snl(j) + 1000 * .ExchangerDimensions(2) \ 2
                     End If
-                    cShellNozzles.Item(j).Location = Snl(j)
+                    cShellNozzles.Item(j - 1).Location = Snl(j)
                 Next
 
             End If
@@ -310,22 +310,22 @@ Partial Public Class ChangeDimen
             If RearType = "W" Then RearOverhang = SmnS
             Rnl(1) = 1000 * .ExchangerDimensions(4) - FrontOverhang
             Snll(1) = 1000 * .ExchangerDimensions(5) + RearOverhang
-            ' With any other count, Rnl(2) stays 0 and that is what gets written to item 2.
+            ' With any other count, Rnl(2) stays 0 and that is what gets written to the second nozzle.
             If cStatHeadNozzles.Count = 2 Then Rnl(2) = Rnl(1)
             ' A nozzle welding to a dished head gets location 0. WeldsTo is lowercased first, so
             ' the match ignores case.
-            If InStr(LCase(cStatHeadNozzles.Item(1).WeldsTo), "dished head") Then Rnl(1) = 0
+            If InStr(LCase(cStatHeadNozzles.Item(0).WeldsTo), "dished head") Then Rnl(1) = 0
             If cRearHeadNozzles.Count > 0 Then
-                If InStr(LCase(cRearHeadNozzles.Item(1).WeldsTo), "dished head") Then Snll(1) = 0
+                If InStr(LCase(cRearHeadNozzles.Item(0).WeldsTo), "dished head") Then Snll(1) = 0
             End If
             ' On a K shell this overrides the dished-head zero set just above.
             If Rcnt <> 0 And ShellType = "K" Then ' Fix Kettle nozzle for vapor outlet on K shells.
                 Snll(1) = 1000 * .ExchangerDimensions(5)
             End If
 
-            cStatHeadNozzles.Item(1).Location = Rnl(1) ' Write Support Nozzle Locations
-            cStatHeadNozzles.Item(2).Location = Rnl(2)
-            cRearHeadNozzles.Item(1).Location = Snll(1) ' this is the rear head support distance
+            cStatHeadNozzles.Item(0).Location = Rnl(1) ' Write Support Nozzle Locations
+            cStatHeadNozzles.Item(1).Location = Rnl(2)
+            cRearHeadNozzles.Item(0).Location = Snll(1) ' this is the rear head support distance
 
             'Fix Supports
             NozzleStart = 1000 * .ExchangerDimensions(8) + 1000 * .ExchangerDimensions(4) - 1000 * SuportL(1)
@@ -350,8 +350,8 @@ Partial Public Class ChangeDimen
             SuportL(2) = SuportL(1) + 1000 * .ExchangerDimensions(9)
 
             'Fix Supports locations
-            cSupports.Item(1).Location = SuportL(1)
-            cSupports.Item(2).Location = SuportL(2)
+            cSupports.Item(0).Location = SuportL(1)
+            cSupports.Item(1).Location = SuportL(2)
         End With
 
         Me.Close()
@@ -436,8 +436,8 @@ Partial Public Class ChangeDimen
             Kount = 5
             TopLeft = Canvas.GetTop(Text5) + Text5.Height
             SumOfLoc = 0
-            Snl(1) = cShellNozzles.Item(1).Location
-            Snl(2) = cShellNozzles.Item(2).Location
+            Snl(1) = cShellNozzles.Item(0).Location
+            Snl(2) = cShellNozzles.Item(1).Location
             ' When the first two shell nozzles share a location, there is no distance between
             ' them, so that row is hidden. At least two shell nozzles must exist.
             If Snl(1) = Snl(2) Then
@@ -449,7 +449,7 @@ Partial Public Class ChangeDimen
             End If
 
             ' Dished and cone heads have no stationary head nozzle distance to edit.
-            If (InStr(LCase(cStatHeadNozzles.Item(1).WeldsTo), "dished head") <> 0 Or InStr(LCase(cStatHeadNozzles.Item(1).WeldsTo), "single cone") <> 0 Or InStr(LCase(cStatHeadNozzles.Item(1).WeldsTo), "double cone") <> 0) Then
+            If (InStr(LCase(cStatHeadNozzles.Item(0).WeldsTo), "dished head") <> 0 Or InStr(LCase(cStatHeadNozzles.Item(0).WeldsTo), "single cone") <> 0 Or InStr(LCase(cStatHeadNozzles.Item(0).WeldsTo), "double cone") <> 0) Then
                 Text3.Visibility = Visibility.Hidden
                 Label3.Visibility = Visibility.Hidden
             End If

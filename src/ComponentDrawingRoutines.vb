@@ -50,7 +50,8 @@ Friend Module ComponentDrawingRoutines
                 'Create metafile
                 'Set up component drawing properties
                 .Control.SetupComponentDrawingDetails()
-                hdcMeta = .Drawing.CreateFile()
+                ' A DXF drawing goes into the control's DXF file.
+                hdcMeta = .Drawing.CreateFile(IIf(.DXF, .Control.DXFFilename, Nothing))
                 'Force weights to be calculated
                 '(if an invalid density is encountered then a warning message will be displayed).
                 With .Exchanger.Weights

@@ -32,6 +32,25 @@ Module Dimensions
     Public Const GI_GIVEN_INLET_ENDSPACE As Short = 26 ' not used yet
     Public Const GI_GIVEN_OUTLET_ENDSPACE As Short = 27 ' not used yet
 
+    ' Indices into the rear-end Dim1()/Dim2() arrays (0 to 60) that DrawRear fills; the
+    ' numbered indices 1 to 42 are used by the other routines.
+    Public Const ChannelDishedHeadEnd As Short = 43
+    Public Const ChannelDishedEnd As Short = 44
+    Public Const ChannelDishedToFlange As Short = 45
+    Public Const ChannelConeEnd As Short = 46
+    Public Const ChannelConeToVSmallCylinder As Short = 47
+    Public Const InnerChannelEnd As Short = 48
+    Public Const ElbowEnd As Short = 49
+    Public Const InsideEndOfRearHead As Short = 50
+    Public Const ShellFlangeEnd As Short = 51
+    Public Const ShellDishedHeadEnd As Short = 52
+    Public Const ShellCoverCylinderEnd As Short = 53
+    Public Const ShellCoverPlateEnd As Short = 54
+    Public Const FloatingTubesheetEnd As Short = 55
+    Public Const ShellRearHeadFlangeEnd As Short = 56
+    Public Const ShellRearHeadDishEnd As Short = 57
+    Public Const ShellRearHeadNozzleEnd As Short = 58
+
     ' Constant for Component_dimensions function
     Public Const INLET_CHANNEL_TOP_NOZZLE As Short = 11
     Public Const INLET_CHANNEL_BOTTOM_NOZZLE As Short = 12
@@ -132,11 +151,11 @@ Module Dimensions
                 .Cylinder = Env.Cylinder
 
             End If
-            .cbAllNozzles.Visibility = Windows.Visibility.Hidden
+            .cbAllNozzles.Visibility = System.Windows.Visibility.Hidden
             ' Only dimension codes 11 to 16 show the all-nozzles check box. Its state follows
             ' ChangeAllNozzleStandouts.
             If j >= 11 And j <= 16 Then
-                .cbAllNozzles.Visibility = Windows.Visibility.Visible
+                .cbAllNozzles.Visibility = System.Windows.Visibility.Visible
                 If SpUserControl.ChangeAllNozzleStandouts Then
                     .cbAllNozzles.IsChecked = True
                 Else
@@ -154,7 +173,7 @@ Module Dimensions
             End If
             ' The cursor is reset to the arrow before the modal dialog, so the user does not see a
             ' busy or drag cursor.
-            Windows.Application.Current.MainWindow.Cursor = Windows.Input.Cursors.Arrow
+            System.Windows.Application.Current.MainWindow.Cursor = System.Windows.Input.Cursors.Arrow
             .ShowDialog()
 
             ' Display runs only after the dialog closes, so the drawing shows the edited value,
@@ -217,7 +236,7 @@ Module Dimensions
             .RelatedVolume = Env.RelatedVolume
             .RelatedWeight = Env.RelatedWeight
 
-            Windows.Application.Current.MainWindow.Cursor = Windows.Input.Cursors.Arrow
+            System.Windows.Application.Current.MainWindow.Cursor = System.Windows.Input.Cursors.Arrow
 
             ' Nothing is redrawn here, as the dialog only shows data.
             .ShowDialog()

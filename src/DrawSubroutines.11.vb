@@ -11,7 +11,7 @@ Imports AspenTech.EDR.Resources
 Imports AspenTech.EDR.Resources.ResourceManagerAccess
 Imports AspenTech.EDR.Infrastructure.EDRDocumentManagement
 Imports AspenTech.EDR.ApplicationEnvironment
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 
 Partial Module DrawSubroutines
 
@@ -151,7 +151,7 @@ Partial Module DrawSubroutines
         If Noz.NPS <> Nothing Or Noz.NozzleFlange.NPS <> Nothing Then
             Utils.WriteTextAlign(6, Textsize, 53, Yc, 53, Yc + 3, GetNPSFromEnumeration(Noz))
         Else
-            If Details.Units = EnumUnits.UNITS_AE Then
+            If Details.Units = eUnits.English Then
                 ' e.g. 168.3 mm / 25.4 gives "6.626". The metric branch uses CShort, which rounds
                 ' to a whole mm (halves to even), so 168.3 shows as "168 mm".
                 Utils.WriteTextAlign(6, Textsize, 53, Yc, 53, Yc + 3, (Noz.Diameter / mSTDrawingConstants.mm_Per_Inch).ToString("##0.0##") & """")
@@ -167,7 +167,7 @@ Partial Module DrawSubroutines
 
         If Noz.Coupling = False Then ' no coupling
             If Noz.WallThickness = Nothing Then 'didn't specify line wall
-                If Details.Units = EnumUnits.UNITS_AE Then
+                If Details.Units = eUnits.English Then
                     Utils.WriteTextAlign(6, Textsize, Col2Ch, Yc, Col2Ch, Yc + 3, (Noz.Thickness / mSTDrawingConstants.mm_Per_Inch).ToString("##0.0###") & """")
                 Else
                     Utils.WriteTextAlign(6, Textsize, Col2Ch, Yc, Col2Ch, Yc + 3, Noz.Thickness.ToString("###0.#") & " mm")
@@ -180,7 +180,7 @@ Partial Module DrawSubroutines
             ' the inside diameter is unset or not smaller, the wall column stays blank.
             If Noz.Diameter - Noz.InsideDiameter > 0.0001 Then
                 If Noz.InsideDiameter > 0.001 Then
-                    If Details.Units = EnumUnits.UNITS_AE Then
+                    If Details.Units = eUnits.English Then
                         Utils.WriteTextAlign(6, Textsize, Col2Ch, Yc, Col2Ch, Yc + 3, (0.5 * (Noz.Diameter - Noz.InsideDiameter) / mSTDrawingConstants.mm_Per_Inch).ToString("##0.0###") & """")
                     Else
                         Utils.WriteTextAlign(6, Textsize, Col2Ch, Yc, Col2Ch, Yc + 3, (0.5 * (Noz.Diameter - Noz.InsideDiameter)).ToString("###0.#") & " mm")
@@ -465,7 +465,7 @@ Partial Module DrawSubroutines
 
                 ' AE gives whole inches. Mechanical metric gives whole mm (standout 600 shows
                 ' 600). Other metric rounds to the nearest 10 (1234 shows 1230).
-                If Details.Units = EnumUnits.UNITS_AE Then
+                If Details.Units = eUnits.English Then
                     DimensionAndItemName = CShort(2 * Math.Abs(YC1) / mSTDrawingConstants.mm_Per_Inch)
                     WriteTextAlign(iHorJustify, iVertJustify, XC, YC, XC, YC, DimensionAndItemName)
                 Else

@@ -1,4 +1,4 @@
-Imports ATVTubeLayoutDataEditor.STDrawings
+Imports LorreVio.STDrawings
 Imports System.Math
 
 Partial Module DrawSubroutines

@@ -49,7 +49,7 @@ Partial Module DrawSubroutines
                 m_InletChannelDishedHead.Identification = "Inlet channel dished head"
             End If
 
-            m_InletChannelDishedHead.Draw(Xbeg)
+            m_InletChannelDishedHead.Draw(Xbeg, 0)
             Dim1(1) = 0
             Dim1(5) = Dim1(1)
             Dim1(7) = Dim1(1)
@@ -74,7 +74,7 @@ Partial Module DrawSubroutines
                     m_Nozzle.EnvelopeIdentification = "Inlet channel "
 
                     D1 = 0
-                    NewCylinder.Draw(D1)
+                    NewCylinder.Draw(D1, 0)
                     ' Dim1(1) starts at 0, so only extents to the left of the origin change it. It
                     ' ends up holding the minimum extent across all head nozzles.
                     If D1 < Dim1(1) Then Dim1(1) = D1
@@ -124,7 +124,7 @@ Partial Module DrawSubroutines
             Else
                 XBarrel = Xbeg
                 m_StatHeadCyl.Identification = "Inlet Channel cylinder"
-                m_StatHeadCyl.Draw(Xbeg)
+                m_StatHeadCyl.Draw(Xbeg, 0)
                 Dim2(33) = Xbeg
             End If
 
@@ -156,7 +156,7 @@ Partial Module DrawSubroutines
                 TubeStart = Xbeg - .ExchTubes.TubeProjectionInlet
                 m_InletTubeSheet.Identification = "Inlet tubesheet"
 
-                m_InletTubeSheet.Draw(Xbeg)
+                m_InletTubeSheet.Draw(Xbeg, 0)
             End If
 
             'Draw Nozzles                     
@@ -242,7 +242,7 @@ Partial Module DrawSubroutines
             ' at 0.
             If Not DrawAssemblyOnly Then
                 m_InletCoverPlate.Identification = "Inlet channel cover plate"
-                m_InletCoverPlate.Draw(Xbeg)
+                m_InletCoverPlate.Draw(Xbeg, 0)
                 Xbeg = Xbeg + GapSpace
             End If
 
@@ -258,7 +258,7 @@ Partial Module DrawSubroutines
             End If
             XBarrel = Xbeg
             m_StatHeadCyl.Identification = "Inlet Channel cylinder"
-            m_StatHeadCyl.Draw(Xbeg)
+            m_StatHeadCyl.Draw(Xbeg, 0)
             If DrawAssemblyOnly Then
                 Dim2(33) = Xbeg
             End If
@@ -285,7 +285,7 @@ Partial Module DrawSubroutines
                 TubeStart = Xbeg - .ExchTubes.TubeProjectionInlet
 
                 m_InletTubeSheet.Identification = "Inlet tubesheet"
-                m_InletTubeSheet.Draw(Xbeg)
+                m_InletTubeSheet.Draw(Xbeg, 0)
             End If
         End With
         m_InletCoverPlate = Nothing

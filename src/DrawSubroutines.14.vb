@@ -6,6 +6,7 @@ Imports VB = Microsoft.VisualBasic
 Imports ATVTubeLayoutDataEditor.NozzleLayoutModule
 Imports ATVTubeLayoutDataEditor.TubeLayoutModule
 Imports System.Collections.Generic
+Imports LorreVio.STDrawings
 
 Partial Module DrawSubroutines
 
@@ -115,7 +116,7 @@ Partial Module DrawSubroutines
             ' Save current layer
             i = .Drawing.DXFLayer
             'turn on the support plate layer
-            .Drawing.DXFLayer = .Layer(LayerName:=eDXFLayer.dxfSupportPlate)
+            .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfSupportPlate)
             ' Mechanical drawings use the baffle diameter. Otherwise the plate spans the shell
             ' outside diameter.
             If .DrawingFlags.Mechanical Then
@@ -126,10 +127,10 @@ Partial Module DrawSubroutines
 
             ' The saved layer is not restored. The layer left active alternates between Baffle1
             ' and Baffle2 depending on which layer was active on entry.
-            If i = .Layer(LayerName:=eDXFLayer.dxfBaffle1) Then
-                .Drawing.DXFLayer = .Layer(LayerName:=eDXFLayer.dxfBaffle2)
+            If i = .DXFLayer(eDXFLayer.dxfBaffle1) Then
+                .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfBaffle2)
             Else
-                .Drawing.DXFLayer = .Layer(LayerName:=eDXFLayer.dxfBaffle1)
+                .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfBaffle1)
             End If
 
             ' Reflect about X axis

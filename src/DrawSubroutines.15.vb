@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports BelneLia.EDR.Drawing
 Imports BelneLia.EDR.Resources
-Imports BelneLia.EDR.Drawings.STDrawings
+Imports LorreVio.STDrawings
 Imports BelneLia.EDR.Extensions.CollectionExtension
 Imports BelneLia.EDR.Extensions.RectangleExtension
 
@@ -533,7 +533,7 @@ Partial Module DrawSubroutines
                 ' Point 4 repeats point 0 to close the rectangle. The layer is set to the title
                 ' box only for this polyline and restored to the physical unit afterwards, so
                 ' later drawing stays on that layer.
-                X(3) = X(0) : Y(3) = Y(2) : X(4) = X(3) : Y(4) = Y(0) : .Drawing.DXFLayer = .DXFLayername(eDXFLayer.dxfTitleBox) : Call DrawPolyLine(5, X, Y) : .Drawing.DXFLayer = .DXFLayername(eDXFLayer.dxfPhysicalUnit)
+                X(3) = X(0) : Y(3) = Y(2) : X(4) = X(3) : Y(4) = Y(0) : .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfTitleBox) : Call DrawPolyLine(5, X, Y) : .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfPhysicalUnit)
             End If
         End With
     End Sub

@@ -57,9 +57,9 @@ Partial Module DrawSubroutines
             If m_DataSource.ExchBaffles.Number > 0 Then mIntermedSupportQty = mIntermedSupportQty + (m_DataSource.ExchBaffles.Number - 1) * m_DataSource.ExchBaffles.NumberOfIntermediateSupports
             ' An H shell has one set of gap supports fewer.
             If m_DataSource.Exchanger.ShellType = "H" Then mIntermedSupportQty = mIntermedSupportQty - m_DataSource.ExchBaffles.NumberOfIntermediateSupports
-            ' A K rear type takes the outer layer diameter from the stationary head cylinder
+            ' A K (kettle) shell takes the outer layer diameter from the stationary head cylinder
             ' instead of the shell, converted from mm to m.
-            If m_DataSource.Exchanger.RearType = "K" Then
+            If m_DataSource.Exchanger.ShellType = "K" Then
                 mOuterLayerDiameter = m_DataSource.StationaryHeadCylinder.Diameter / 1000.0
             Else
                 mOuterLayerDiameter = m_DataSource.ShellCylinder.Diameter / 1000.0
@@ -67,6 +67,9 @@ Partial Module DrawSubroutines
 
             mTubeWeight = mTubes.ComponentWeight()
             mBaffWeight = mBaffles.ComponentWeight()
+            ' Tie rods, sealing strips and runner bars run the tube length between the tubesheets,
+            ' in metres, as for the bundle volume below.
+            mTubeLength = (m_DataSource.ExchTubes.TubeLength - m_DataSource.ExchTubes.TubeProjectionInlet - m_DataSource.ExchTubes.TubeProjectionOutlet - m_DataSource.InletTubeSheet.Width - m_DataSource.OutletTubesheet.Width) / 1000.0
 
             ' All lengths are passed in metres. The tube inside diameter is the outside diameter
             ' less two walls, for example 25 - 2 * 2 = 21 mm, passed as 0.021.
@@ -129,7 +132,7 @@ Partial Module DrawSubroutines
                 ' The bundle volume uses the tube length between the tubesheets, in metres. For
                 ' example, 6000 - 5 - 5 - 50 - 50 = 5890 mm gives 5.89.
                 mTubeLength = (m_DataSource.ExchTubes.TubeLength - m_DataSource.ExchTubes.TubeProjectionInlet - m_DataSource.ExchTubes.TubeProjectionOutlet - m_DataSource.InletTubeSheet.Width - m_DataSource.OutletTubesheet.Width) / 1000.0
-                If m_DataSource.Exchanger.RearType = "K" Then
+                If m_DataSource.Exchanger.ShellType = "K" Then
                     mOuterLayerDiameter = m_DataSource.StationaryHeadCylinder.Diameter / 1000.0
                 Else
                     mOuterLayerDiameter = m_DataSource.ShellCylinder.Diameter / 1000.0
@@ -175,7 +178,7 @@ Partial Module DrawSubroutines
                 Call DiagnosticPrint(False, "Shellside Volume ", mWeights.ShellsideVolume)
                 ' This is the same length between tubesheets as in the U branch, in metres.
                 mTubeLength = (m_DataSource.ExchTubes.TubeLength - m_DataSource.ExchTubes.TubeProjectionInlet - m_DataSource.ExchTubes.TubeProjectionOutlet - m_DataSource.InletTubeSheet.Width - m_DataSource.OutletTubesheet.Width) / 1000.0
-                If m_DataSource.Exchanger.RearType = "K" Then
+                If m_DataSource.Exchanger.ShellType = "K" Then
                     mOuterLayerDiameter = m_DataSource.StationaryHeadCylinder.Diameter / 1000.0
                 Else
                     mOuterLayerDiameter = m_DataSource.ShellCylinder.Diameter / 1000.0

@@ -248,9 +248,9 @@ Partial Friend Module DrawSubroutines
 
         ' Draw center of dome if end dish and kstar is non-zero
         Select Case Noz.Dome.DomeType
-            Case ProgramSettings.BEDomeHeadType.EBW
+            Case DomeTypes.dtEdisonWeld
                 'Do nothing for Edison-Weld heads
-            Case ProgramSettings.BEDomeHeadType.CON
+            Case DomeTypes.dtConical
                 ' The cone runs from the full dome half-width down to the small cone
                 ' half-width, starting at the end of the dome cylinder.
                 XS = Noz.Dome.OutsideDiameter / Factor
@@ -262,8 +262,8 @@ Partial Friend Module DrawSubroutines
                 XS = -Noz.Dome.OutsideDiameter / Factor
                 XE = -Noz.Dome.ConeSmallDiameter / Factor
                 DrawRotatedLine(XS, YS, XE, YE, Cth, Sth, XTrans, YTrans)
-            Case ProgramSettings.BEDomeHeadType.EONC, ProgramSettings.BEDomeHeadType.TOR, ProgramSettings.BEDomeHeadType.HEM, _
-                 ProgramSettings.BEDomeHeadType.TOHE, ProgramSettings.BEDomeHeadType.CF
+            Case DomeTypes.dtEllipsoidal, DomeTypes.dtTorispherical, DomeTypes.dtHemispherical, _
+                 DomeTypes.dtBarrel, DomeTypes.dtCircular
                 ' Kstar is only computed when the dish radius differs from both half the
                 ' outside diameter and the knuckle radius. A knuckle radius equal to the dish
                 ' radius would put a zero in the divisor, so that case falls to the single-arc

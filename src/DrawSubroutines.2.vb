@@ -81,7 +81,7 @@ Partial Module DrawSubroutines
                 If YJ13 * YJ13 > (APX - Noz.Offset / 2) * (APX - Noz.Offset / 2) Then _
                     FC3 = CType(Math.Sqrt(YJ13 * YJ13 - (APX - Noz.Offset / 2) * (APX - Noz.Offset / 2)), Single)
 
-                If Noz.Dome.DomeType <> eDomeType.None Then
+                If Noz.Dome.DomeType <> DomeTypes.None Then
                     ' Standout includes the dome height at its centre, so that height is removed
                     ' before halving.
                     YJL = -FC2 + (Noz.Standout - Noz.FlangeHeightL - Noz.Dome.FindYCoordinateFromX(0.0#)) / 2
@@ -170,7 +170,7 @@ Partial Module DrawSubroutines
             ' 4.
             DWPL = Noz.Diameter / Factor
 
-            If Noz.Dome.DomeType <> eDomeType.None Then
+            If Noz.Dome.DomeType <> DomeTypes.None Then
                 ' A dome overrides both junction heights with one value taken at half the nozzle
                 ' diameter, so both walls meet at the same height.
                 XENTH = CType(YJ13 + Noz.Dome.FindYCoordinateFromX(Noz.Diameter / 2) / 2, Single)
@@ -223,7 +223,7 @@ Partial Module DrawSubroutines
                 Y(13) = Y(11)
                 X(14) = -DWPL * Cos1 + YPX * Sin1 + Offset
                 Y(14) = YPX * Cos1 + DWPL * Sin1 + DOffset
-                .Drawing.DXFLayer = .Layers(STDrawings.eDXFLayer.dxfPhysicalUnit)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
                 Utils.DrawPolyLine(15, X, Y)
             Else
 
@@ -262,14 +262,14 @@ Partial Module DrawSubroutines
                 Y(17) = YPX * Cos1 + DWPL * Sin1 + DOffset
 
 
-                .Drawing.DXFLayer = .Layers(STDrawings.eDXFLayer.dxfPhysicalUnit)
+                .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
                 Utils.DrawPolyLine(18, X, Y)
             End If
             ' Only the Mechanical view adds the dome, pad, label or arrow and envelope; other
             ' views stop at the outline.
             If .DrawingFlags.Mechanical Then
 
-                If Noz.Dome.DomeType <> eDomeType.None Then
+                If Noz.Dome.DomeType <> DomeTypes.None Then
                     DrawSubroutines.CrossSectionDome(Noz, Factor, YJ13, Cos1, Sin1, Offset, DOffset)
                 End If
                 If Noz.ReinforcingPad Then
@@ -318,7 +318,7 @@ Partial Module DrawSubroutines
                     If Not .DXF Then
                         .Drawing.ObjectSelect(.Pens.NewPen)
                     Else
-                        .Drawing.DXFLayer = .Layers(STDrawings.eDXFLayer.dxfDimensions)
+                        .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                     End If
 
                     iFont = Utils.CreateAndSelectFontSize(FontSize, 0, Nothing)
@@ -376,7 +376,7 @@ Partial Module DrawSubroutines
                         .Drawing.ObjectDelete(iFont)
                         .Drawing.ObjectSelect(.Pens.BoldPen)
                     Else
-                        .Drawing.DXFLayer = .Layers(STDrawings.eDXFLayer.dxfPhysicalUnit)
+                        .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
                     End If
                     If Not .DXF Then .Drawing.ObjectSelect(.Pens.BoldPen)
                 End If

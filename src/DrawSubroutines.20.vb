@@ -5,6 +5,7 @@ Imports LorreVio.Utils
 Imports STDrawUtils
 Imports LorreVio.mEnums
 Imports LorreVio.mdlConstants
+Imports LorreVio.STDrawings
 #End Region
 
 Partial Module DrawSubroutines
@@ -110,7 +111,7 @@ Partial Module DrawSubroutines
                 .Drawing.ObjectSelect(PenNumber)
             End If
 
-            .Drawing.DXFLayer = .DXFArray(eDXFLayer.dxfDimensions)
+            .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfDimensions)
             '++ 01/24/2014 VSTF#112985: In Divided Flow Exchanger channel cover/girth flanges are not being drawn correctly
             If colNozzles IsNot Nothing Then
                 If colNozzles.Count > 0 Then
@@ -315,7 +316,7 @@ Partial Module DrawSubroutines
                                 .Drawing.ObjectSelect(.Pens.BoldPen)
                             End If
 
-                            .Drawing.DXFLayer = .DXFArray(eDXFLayer.dxfPhysicalUnit)
+                            .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfPhysicalUnit)
                             If Not colSupports Is Nothing Then
                                 For Each support In colSupports
                                     ' Sup1 is drawn on its own only when colSupports is Nothing,
@@ -339,7 +340,7 @@ Partial Module DrawSubroutines
 
                             FontNumber = CreateAndSelectFontSize(FontSize, 90)
 
-                            .Drawing.DXFLayer = .DXFArray(eDXFLayer.dxfDimensions)
+                            .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfDimensions)
                             If .DrawingFlags.DrawDimensions Then
                                 DrawLine(-Radius - 0.5 * .Scale10, -Sup1.Standout / 2, -Radius - 2 * .Scale10, -Sup1.Standout / 2)
                                 Dim tempBool As Boolean
@@ -366,7 +367,7 @@ Partial Module DrawSubroutines
                                 .Drawing.ObjectSelect(.Pens.BoldPen)
                             End If
 
-                            .Drawing.DXFLayer = .DXFArray(eDXFLayer.dxfPhysicalUnit)
+                            .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfPhysicalUnit)
 
                             SaddleThickness = Sup1.BaseplateThickness
                             ' These lines use the ContactAngle values, so they must come before
@@ -408,7 +409,7 @@ Partial Module DrawSubroutines
 
                             FontNumber = CreateAndSelectFontSize(FontSize, 90)
 
-                            .Drawing.DXFLayer = .DXFArray(eDXFLayer.dxfDimensions)
+                            .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfDimensions)
                             If .DrawingFlags.DrawDimensions Then
                                 DrawLine(-Radius - 0.5 * .Scale10, -Sup1.Standout / 2, -Radius - 2 * .Scale10, -Sup1.Standout / 2)
                                 Dim tempBool As Boolean
@@ -442,7 +443,7 @@ Partial Module DrawSubroutines
                         End If
                     Else
                         'DO Expansion joint graphics
-                        .Drawing.DXFLayer = .DXFArray(eDXFLayer.dxfPhysicalUnit)
+                        .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfPhysicalUnit)
 
                         ' With Mechanical off, a frame under the shell is drawn instead: sides at
                         ' ±Radius down to -Standout/2, plus a line Scale10/4 above the base.

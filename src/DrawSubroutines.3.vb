@@ -47,11 +47,11 @@ Partial Module DrawSubroutines
             End If
             'Draw Baffles first - to make sure they are not overlapped by Cylinder and Tubesheet
             If Flags.DrawInternals = True Then
-                Details.Drawing.DXFLayer = Details.DXFLayerName(STDrawings.eDXFLayer.dxfBaffle1)
+                Details.Drawing.DXFLayer = Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
                 If .ExchBaffles.BaffleProperties.Count > 0 Then
                     DrawBaffles(.KettleCylinder, .ExchBaffles, NumCut, Xbeg)
                 End If
-                Details.Drawing.DXFLayer = Details.DXFLayerName(STDrawings.eDXFLayer.dxfPhysicalUnit)
+                Details.Drawing.DXFLayer = Details.DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
             End If
             'Draw the tubesheet at the front
             If .Exchanger.FrontType = "N" Then
@@ -172,7 +172,7 @@ Partial Module DrawSubroutines
                     Utils.AddDetailsToEnvelope(colEnv, Xbeg - .ShellCylinder.Length + CutLength, Xbeg, 0.5 * .ShellCylinder.Diameter + .ShellCylinder.Thickness, _
                                                -0.5 * .ShellCylinder.Diameter - .ShellCylinder.Thickness, "Shell cylinder", _
                                                .ShellCylinder.Diameter + 2 * .ShellCylinder.Thickness, .ShellCylinder.OverallLength, ShellCylinder.InternalVolume, _
-                                               ShellCylinder.ComponentWeight, , ShellCylinder.ComponentName)
+                                               ShellCylinder.ComponentWeight, "", ShellCylinder.ComponentName)
                     FlangeX = Xbeg
                 Else
                     Utils.DrawLine(Xbeg, .ShellCylinder.Thickness + .ShellCylinder.Diameter / 2, FlangeX, .ShellCylinder.Thickness + .ShellCylinder.Diameter / 2)
@@ -197,7 +197,7 @@ Partial Module DrawSubroutines
                     Utils.AddDetailsToEnvelope(colEnv, Xbeg - .ShellCylinder.Length + CutLength, Xbeg, 0.5 * .ShellCylinder.Diameter + .ShellCylinder.Thickness, _
                                                -0.5 * .ShellCylinder.Diameter - .ShellCylinder.Thickness, "Shell cylinder", _
                                                .ShellCylinder.Diameter + 2 * .ShellCylinder.Thickness, .ShellCylinder.OverallLength, ShellCylinder.InternalVolume, _
-                                               ShellCylinder.ComponentWeight, , ShellCylinder.ComponentName)
+                                               ShellCylinder.ComponentWeight, "", ShellCylinder.ComponentName)
                 End If
                 If .ShellOutletCone.Length < 0.0001 Then
                     If .ShellOutletCone.Angle > 0.001 Then

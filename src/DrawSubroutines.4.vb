@@ -7,6 +7,7 @@ Imports System.Collections.Generic
 Imports ATVInterfaces
 Imports ATVTLDE
 Imports SectionData
+Imports ATVDrawUtils
 
 Partial Module DrawSubroutines
 
@@ -344,16 +345,16 @@ Partial Module DrawSubroutines
                         .Exchanger.Weights.DryWeight += (backingRingFlange.ComponentWeight + FloatingDish.ComponentWeight)
                         FloatingHeadFlange = .colFlanges.Item("FLOATING_HEAD_FLANGE")
                         .Exchanger.Weights.DryWeight += FloatingHeadFlange.ComponentWeight
-                        Utils.DiagnosticPrint(, "Tubeside Volume ", .Exchanger.Weights.TubesideVolume)
+                        Utils.DiagnosticPrint(False, "Tubeside Volume ", .Exchanger.Weights.TubesideVolume)
                         ' The inside volumes of the floating dish and floating head flange hold
                         ' tube-side fluid. They are moved from the shell-side volume to the
                         ' tube-side volume. Example: 0.05 + 0.01 adds 0.06 to one and takes 0.06
                         ' from the other.
                         Dim2FloatingInternalVol = FloatingDish.InternalVolume + FloatingHeadFlange.InternalVolume
-                        Utils.DiagnosticPrint(, "Add Floating Assembly Volume to Tubeside Volume, Floating Dish + Floating Head Flange Inside Volume = ", Dim2FloatingInternalVol)
+                        Utils.DiagnosticPrint(False, "Add Floating Assembly Volume to Tubeside Volume, Floating Dish + Floating Head Flange Inside Volume = ", Dim2FloatingInternalVol)
                         .Exchanger.Weights.TubesideVolume += Dim2FloatingInternalVol
-                        Utils.DiagnosticPrint(, "Shellside Volume ", .Exchanger.Weights.ShellsideVolume)
-                        Utils.DiagnosticPrint(, "Subtract Floating Assembly Volume from Shellside Volume, Floating Dish + Floating Head Flange Inside Volume = ", Dim2FloatingInternalVol)
+                        Utils.DiagnosticPrint(False, "Shellside Volume ", .Exchanger.Weights.ShellsideVolume)
+                        Utils.DiagnosticPrint(False, "Subtract Floating Assembly Volume from Shellside Volume, Floating Dish + Floating Head Flange Inside Volume = ", Dim2FloatingInternalVol)
                         .Exchanger.Weights.ShellsideVolume -= Dim2FloatingInternalVol
 
                         ' The metal volume is weight over density, and it displaces shell-side
@@ -361,27 +362,27 @@ Partial Module DrawSubroutines
                         ' zero or unset density from dividing by zero.
                         If FaceplateTubesheet.Density > 0.0001 Then
                             Dim2FloatingInternalVol = FaceplateTubesheet.ComponentWeight / FaceplateTubesheet.Density
-                            Utils.DiagnosticPrint(, "Subtract Floating Tubesheet Volume from Shellside Volume ", Dim2FloatingInternalVol)
+                            Utils.DiagnosticPrint(False, "Subtract Floating Tubesheet Volume from Shellside Volume ", Dim2FloatingInternalVol)
                             .Exchanger.Weights.ShellsideVolume -= Dim2FloatingInternalVol
                         End If
 
                         If FloatingDish.Density > 0.0001 Then
                             Dim2FloatingInternalVol = FloatingDish.ComponentWeight / FloatingDish.Density
-                            Utils.DiagnosticPrint(, "Subtract Floating Dish Volume from Shellside Volume ", Dim2FloatingInternalVol)
+                            Utils.DiagnosticPrint(False, "Subtract Floating Dish Volume from Shellside Volume ", Dim2FloatingInternalVol)
                             .Exchanger.Weights.ShellsideVolume -= Dim2FloatingInternalVol
                         End If
 
                         FloatingHeadFlange = .colFlanges.Item("FLOATING_HEAD_FLANGE")
                         If FloatingHeadFlange.Density > 0.0001 Then
                             Dim2FloatingInternalVol = FloatingHeadFlange.ComponentWeight / FloatingHeadFlange.Density
-                            Utils.DiagnosticPrint(, "Subtract Floating Head Flange Volume from Shellside Volume ", Dim2FloatingInternalVol)
+                            Utils.DiagnosticPrint(False, "Subtract Floating Head Flange Volume from Shellside Volume ", Dim2FloatingInternalVol)
                             .Exchanger.Weights.ShellsideVolume -= Dim2FloatingInternalVol
                         End If
 
                         backingRingFlange = .colFlanges.Item("SPLIT_BACKING_RING")
                         If backingRingFlange.Density > 0.0001 Then
                             Dim2FloatingInternalVol = backingRingFlange.ComponentWeight / backingRingFlange.Density
-                            Utils.DiagnosticPrint(, "Subtract Backing Ring Flange Volume from Shellside Volume ", Dim2FloatingInternalVol)
+                            Utils.DiagnosticPrint(False, "Subtract Backing Ring Flange Volume from Shellside Volume ", Dim2FloatingInternalVol)
                             .Exchanger.Weights.ShellsideVolume -= Dim2FloatingInternalVol
                         End If
                     End If
@@ -395,7 +396,7 @@ Partial Module DrawSubroutines
 
                         backingRingFlange = .colFlanges.Item("SPLIT_BACKING_RING")
                         ' The envelope spans one ring width ending at the current Xbeg.
-                        Utils.AddDetailsToEnvelope(colEnv, Xbeg - .colFlanges("SPLIT_BACKING_RING").Width, Xbeg, 0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, -0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, "Split backing ring  flange", .colFlanges("SPLIT_BACKING_RING").Diameter, 0, backingRingFlange.InternalVolume, backingRingFlange.ComponentWeight, , backingRingFlange.ComponentName)
+                        Utils.AddDetailsToEnvelope(colEnv, Xbeg - .colFlanges("SPLIT_BACKING_RING").Width, Xbeg, 0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, -0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, "Split backing ring  flange", .colFlanges("SPLIT_BACKING_RING").Diameter, 0, backingRingFlange.InternalVolume, backingRingFlange.ComponentWeight, "", backingRingFlange.ComponentName)
 
                         Xbeg = TubeStart + .ExchTubes.TubeLength - CutLength - .OutletTubesheet.Width - .ExchTubes.TubeProjectionOutlet
 
@@ -408,19 +409,19 @@ Partial Module DrawSubroutines
                         ' Kept for the S-type cylinder length check further down.
                         FloatingHeadFlangeEnd = Xbeg
                         FloatingHeadFlange = .colFlanges.Item("FLOATING_HEAD_FLANGE")
-                        Utils.AddDetailsToEnvelope(colEnv, Xbeg - .colFlanges("FLOATING_HEAD_FLANGE").Width, Xbeg, 0.5 * .colFlanges("FLOATING_HEAD_FLANGE").Diameter, -0.5 * .colFlanges("FLOATING_HEAD_FLANGE").Diameter, "Floating head flange", .colFlanges("FLOATING_HEAD_FLANGE").Diameter, 0, FloatingHeadFlange.InternalVolume, FloatingHeadFlange.ComponentWeight, , FloatingHeadFlange.ComponentName)
+                        Utils.AddDetailsToEnvelope(colEnv, Xbeg - .colFlanges("FLOATING_HEAD_FLANGE").Width, Xbeg, 0.5 * .colFlanges("FLOATING_HEAD_FLANGE").Diameter, -0.5 * .colFlanges("FLOATING_HEAD_FLANGE").Diameter, "Floating head flange", .colFlanges("FLOATING_HEAD_FLANGE").Diameter, 0, FloatingHeadFlange.InternalVolume, FloatingHeadFlange.ComponentWeight, "", FloatingHeadFlange.ComponentName)
 
                         DrawFloatingDish(Xbeg, CLp, .Exchanger, .FloatingDish, .Exchanger.FrontType, .Exchanger.RearType, .ShellCylinder, .colRearHeadNozzles, Dim2, Gap, AxialLimit, XFloatingLimit, colEnv, iEnvCount)
 
                         FloatingDish = .FloatingDish
                         ' AddDetailsToEnvelope End of Floating dish
-                        Utils.AddDetailsToEnvelope(colEnv, Xbeg, Xbeg + .FloatingDish.Height, 0.5 * .FloatingDish.Diameter, -0.5 * .FloatingDish.Diameter, "Floating dish", .FloatingDish.Diameter + (2 * .FloatingDish.Thickness), .FloatingDish.Height, FloatingDish.InternalVolume, FloatingDish.ComponentWeight, , FloatingDish.ComponentName)
+                        Utils.AddDetailsToEnvelope(colEnv, Xbeg, Xbeg + .FloatingDish.Height, 0.5 * .FloatingDish.Diameter, -0.5 * .FloatingDish.Diameter, "Floating dish", .FloatingDish.Diameter + (2 * .FloatingDish.Thickness), .FloatingDish.Height, FloatingDish.InternalVolume, FloatingDish.ComponentWeight, "", FloatingDish.ComponentName)
 
                     ElseIf DrawingFlags.Mechanical Then
                         Xbeg = TubeStart + .ExchTubes.TubeLength - CutLength - .OutletTubesheet.Width - .ExchTubes.TubeProjectionOutlet - GapSpace - .colFlanges("SPLIT_BACKING_RING").Width
                         LooseFlange(Xbeg, .colFlanges("SPLIT_BACKING_RING"), .ExchDim.FF4A, Gap, .ShellCylinder)
                         backingRingFlange = .colFlanges.Item("SPLIT_BACKING_RING")
-                        Utils.AddDetailsToEnvelope(colEnv, Xbeg - .colFlanges("SPLIT_BACKING_RING").Width, Xbeg, 0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, -0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, "Split backing ring  flange", .colFlanges("SPLIT_BACKING_RING").Diameter, 0, backingRingFlange.InternalVolume, backingRingFlange.ComponentWeight, , backingRingFlange.ComponentName)
+                        Utils.AddDetailsToEnvelope(colEnv, Xbeg - .colFlanges("SPLIT_BACKING_RING").Width, Xbeg, 0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, -0.5 * .colFlanges("SPLIT_BACKING_RING").Diameter, "Split backing ring  flange", .colFlanges("SPLIT_BACKING_RING").Diameter, 0, backingRingFlange.InternalVolume, backingRingFlange.ComponentWeight, "", backingRingFlange.ComponentName)
 
                         Xbeg = TubeStart + .ExchTubes.TubeLength - CutLength - .OutletTubesheet.Width - .ExchTubes.TubeProjectionOutlet
 

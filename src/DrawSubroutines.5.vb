@@ -64,7 +64,7 @@ Partial Module DrawSubroutines
         Dim PlateSpacing As Single
         Dim hInletChevron, hOutletChevron As Single
         Dim Ap, AP1, AP2, AP3, AP4 As _ISPComponent
-        Dim PhysicalUnit As SPComponent
+        Dim PhysicalUnit As _ISPComponent
         Dim ipt As Short
         Dim Lines As Short
         Dim SupportNo As Short

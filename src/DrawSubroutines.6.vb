@@ -1,4 +1,4 @@
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 Imports System.Runtime.InteropServices
 Imports System.Security.Permissions
 Imports System.Runtime.Versioning

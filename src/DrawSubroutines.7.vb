@@ -12,6 +12,7 @@ Imports BelneLia.EDR.TubeLayout
 Imports BelneLia.EDR.Mechanical.DatasetFunctions
 Imports ATVBaseTubing.BaseTubingDrawingFunctions
 Imports ATVDrawCommon.BaseDrawingFunctions.DrawSubroutines
+Imports ATVDrawUtils
 
 Partial Module DrawSubroutines
 
@@ -256,8 +257,8 @@ Partial Module DrawSubroutines
             theDrawingDetails.Drawing.drawingType = eDrawingType.toHDC
             hdcMeta = theDrawingDetails.Drawing.CreateFile
         Else
-            theDrawingDetails.Drawing.drawingType = eDrawingType.toMetafile
-            ' Create the metafile.
+            theDrawingDetails.Drawing.drawingType = IIf(iDXF, eDrawingType.ToDXF, eDrawingType.toMetafile)
+            ' Create the metafile, or the DXF file.
             hdcMeta = theDrawingDetails.Drawing.CreateFile(CStr(sMetaFileName))
         End If
 
@@ -361,7 +362,7 @@ Partial Module DrawSubroutines
 
             If theDrawingDetails.DrawingFlags.DrawEndViewsOnly = False Then
 
-                Current_DXF_text = theDrawingDetails.Item(STDrawings.eDXFLayer.dxfDimensions)
+                Current_DXF_text = theDrawingDetails.DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
 
                 '- Define pens for imaging ---
                 If Not theDrawingDetails.DXF Then theDrawingDetails.Pens.BoldPen = theDrawingDetails.Drawing.PenCreate(0, 1, RGB(0, 0, 0))
@@ -439,7 +440,7 @@ Partial Module DrawSubroutines
                 If Not theDrawingDetails.DXF Then theDrawingDetails.Drawing.ObjectDelete(theDrawingDetails.Pens.BoldPen)
                 theDrawingDetails.Pens.BoldPen = -1
                 If Not theDrawingDetails.DXF Then theDrawingDetails.Drawing.ObjectDelete(theDrawingDetails.Pens.ThickWhitePen)
-                theDrawingDetails.Drawing.DXFLayer = theDrawingDetails.Item(STDrawings.eDXFLayer.dxfDimensions)
+                theDrawingDetails.Drawing.DXFLayer = theDrawingDetails.DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                 If Not theDrawingDetails.DXF Then
                     Font10.hFont = theDrawingDetails.Drawing.CharSize(CShort(dy * theDrawingDetails.ScaleD * XSize / 70), 0)
                     ' Font10 was removed after the shell was drawn, so it can be added again here
@@ -536,7 +537,7 @@ Partial Module DrawSubroutines
                         colFonts.Add("Font9", Font9)
 
                     Else
-                        theDrawingDetails.Drawing.DXFLayer = theDrawingDetails.Item(STDrawings.eDXFLayer.dxfTitleText)
+                        theDrawingDetails.Drawing.DXFLayer = theDrawingDetails.DXFLayer(STDrawings.eDXFLayer.dxfTitleText)
                         theDrawingDetails.Drawing.DXFTextHeight = 10
                         theDrawingDetails.Drawing.DXFTextRot = 0
                     End If

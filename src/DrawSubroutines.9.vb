@@ -469,6 +469,191 @@ Partial Module DrawSubroutines
     End Sub
 
     ''' <summary>
+    ''' Draws the title block of a mechanical drawing, the setting plan or the tube bundle, in the
+    ''' fixed 1160 x 860 page the callers map: notes on the left, and at the bottom right the box
+    ''' with Title, run title, customer and item, drawing number and revision, type and size, under
+    ''' the nozzle and design table and the weights row. The box and table keep the columns of
+    ''' DrawTitles, moved 150 to the right edge of the wider page. ShellInlet gives the first
+    ''' diameter of a kettle's size and may be Nothing; the shell is used then. Weights are taken
+    ''' in kg and lengths in mm. The five fonts are the callers' sizes 21, 11, 17, 15 and 9.
+    ''' </summary>
+    Friend Sub DrawMechTitles(ByRef Exch As SPExchanger, ByRef ExchProcess As SPProcessData _
+            , ByRef ExchGeneral As SPGeneralData, ByRef NoOfTubePasses As Short _
+            , ByRef BundleWeight As Single, ByRef WetWeight As Single, ByRef DryWeight As Single _
+            , ByRef ExchRun As SPRunDetails _
+            , ByRef colStatHeadNozzles As List(Of SPNozzle), ByRef colShellNozzles As List(Of SPNozzle) _
+            , ByRef colRearHeadNozzles As List(Of SPNozzle) _
+            , ByRef ShellInlet As SPCylinder, ByRef Shell As SPCylinder, ByRef TubeLength As Single _
+            , ByRef InletEndLength As Single, ByRef OutletEndLength As Single, ByRef Mechanical As Boolean _
+            , ByRef FontTitle As Integer, ByRef FontNote As Integer, ByRef FontText As Integer _
+            , ByRef FontTable As Integer, ByRef FontSmall As Integer _
+            , ByRef Title As String _
+             )
+
+        Dim Noz As SPNozzle
+        Dim NozzleTitle As String
+        Dim NoOfNozzles As Short
+        Dim i As Integer
+        Dim CurY As Single
+        Dim Delta As Single
+        Dim LConv As Single, WConv As Single
+        Dim PUnit As String, TUnit As String, LUnit As String, PFormat As String
+        Dim OldScaleD As Single, OldXAdd As Single, OldYAdd As Single
+        Dim ShellType As String = Exch.ShellType
+
+        With Details
+            ' Page units throughout, whatever scale and origin the views left behind. They are put
+            ' back at the end.
+            OldScaleD = .ScaleD : OldXAdd = .xAdd : OldYAdd = .yAdd
+            .ScaleD = 1 : .xAdd = 0 : .yAdd = 0
+
+            ' Pressures and temperatures already come in the drawing's units. Lengths are held in
+            ' mm and weights in kg, so they are converted here as the weights file does.
+            If .Units = 2 Then
+                PUnit = "psi" : TUnit = "F" : LUnit = "in" : LConv = 1 / 25.4 : PFormat = "{0:F0}"
+            ElseIf .Units = 3 Then
+                PUnit = "kgf/cm" & Convert.ToChar(178) : TUnit = "C" : LUnit = "mm" : LConv = 1 : PFormat = "{0:F1}"
+            Else
+                PUnit = "bar" : TUnit = "C" : LUnit = "mm" : LConv = 1 : PFormat = "{0:F1}"
+            End If
+            WConv = UNITS.fpaCon(UNITS.G_UNITS_MASS, .Units)
+
+            ' Notes, written bottom line first since y grows upward.
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleText)
+            Utils.CreateAndSelectFontSize(11, 0, FontNote)
+            CurY = 25
+            If Mechanical Then
+                Utils.WriteText(0, CurY, " Outlet Endlength  = " & String.Format("{0:F1}", OutletEndLength * LConv))
+                CurY = CurY + 15
+                Utils.WriteText(0, CurY, " Inlet Endlength   = " & String.Format("{0:F1}", InletEndLength * LConv))
+                CurY = CurY + 15
+            End If
+            If Not Exch.Horizontal Then
+                Utils.WriteText(0, CurY, " Vertical Exchanger")
+                CurY = CurY + 15
+            End If
+            If .Units = 2 Then
+                Utils.WriteText(0, CurY, " All Measurements Are In Inches")
+            Else
+                Utils.WriteText(0, CurY, " All Measurements Are In mm")
+            End If
+
+            ' From here on the columns are those of DrawTitles and NozzleDetails.
+            .xAdd = 150
+
+            ' The table has a header row, one row per nozzle and six design rows above the
+            ' weights row (125 to 150), which sits on the 125-high title box.
+            NoOfNozzles = CShort(colStatHeadNozzles.Count + colShellNozzles.Count + colRearHeadNozzles.Count)
+            Delta = 150 + (NoOfNozzles + 7) * 25
+
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleBox)
+            X(0) = 400 : Y(0) = 0
+            X(1) = 1000 : Y(1) = 0
+            X(2) = 1000 : Y(2) = 150
+            X(3) = 400 : Y(3) = 150
+            X(4) = 400 : Y(4) = 0
+            Call Utils.DrawPolyLine(5, X, Y)
+            Call Utils.DrawLine(400, 62, 1000, 62)
+            Call Utils.DrawLine(400, 125, 1000, 125)
+            Call Utils.DrawLine(620, 0, 620, 62)
+            Call Utils.DrawLine(840, 0, 840, 62)
+            For i = 1 To NoOfNozzles + 7
+                Call Utils.DrawLine(700, 150 + 25 * i, 1000, 150 + 25 * i)
+            Next i
+            Call Utils.DrawLine(700, 150, 700, Delta)
+            Call Utils.DrawLine(840, 125, 840, Delta)
+            Call Utils.DrawLine(920, 125, 920, Delta)
+            Call Utils.DrawLine(1000, 150, 1000, Delta)
+            ' The 740 divider parts the weights unit from its values, and the designation from
+            ' the function in the header and nozzle rows.
+            Call Utils.DrawLine(740, 125, 740, 150)
+            Call Utils.DrawLine(740, Delta, 740, Delta - (NoOfNozzles + 1) * 25)
+
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleText)
+            Utils.CreateAndSelectFontSize(21, 0, FontTitle)
+            Utils.WriteText(410, 118, Title)
+            Utils.CreateAndSelectFontSize(9, 0, FontSmall)
+            Utils.WriteText(405, 60, "Customer / Item")
+            Utils.WriteText(625, 60, "Drawing No. / Revision")
+            Utils.WriteText(845, 60, "Type / Size")
+            Utils.CreateAndSelectFontSize(17, 0, FontText)
+            Utils.WriteText(410, 90, ExchRun.RunTitle)
+            Utils.WriteText(410, 45, ExchGeneral.Customer)
+            Utils.WriteText(410, 25, ExchGeneral.ItemNumber)
+            Utils.WriteText(630, 45, ExchGeneral.DrawingNumber)
+            Utils.WriteText(630, 25, "Rev. " & ExchGeneral.Revision)
+            Utils.WriteText(855, 45, Exch.FrontType & ShellType & Exch.RearType)
+            Utils.WriteText(855, 25, DiameterString(Exch, If(ShellInlet, Shell), Shell, TubeLength))
+
+            ' The text baseline sits 4 below each rule, and a further 3 in DXF output.
+            Utils.CreateAndSelectFontSize(15, 0, FontTable)
+            CurY = Delta - 4
+            If .DXF = True Then CurY = CurY - 3
+            Utils.WriteText(862, CurY, "Size")
+            Utils.WriteText(922, CurY, "Rating lb")
+            CurY = CurY - 25
+
+            ' Nozzles are listed and named as in DrawTitles, each with its own flange rating.
+            For Each Noz In colStatHeadNozzles
+                Call NozzleDetails(CurY, Noz.NozzleFunction, Noz, Noz.Rating, .Units, ShellType)
+                CurY = CurY - 25
+            Next Noz
+            For Each Noz In colRearHeadNozzles
+                Call NozzleDetails(CurY, If(Noz.NozzleFunction = "weir", "Liquid Out", Noz.NozzleFunction), Noz, Noz.Rating, .Units, ShellType)
+                CurY = CurY - 25
+            Next Noz
+            For Each Noz In colShellNozzles
+                If ShellType <> "K" Then
+                    NozzleTitle = If(Noz.NozzleFunction = "Inlet", "Shell In", "Shell Out")
+                ElseIf Noz.NozzleFunction = "Inlet" Then
+                    NozzleTitle = "Feed Inlet"
+                Else
+                    NozzleTitle = If(Noz.Angle = 180, "Liquid Out", "Vapour Out")
+                End If
+                Call NozzleDetails(CurY, NozzleTitle, Noz, Noz.Rating, .Units, ShellType)
+                CurY = CurY - 25
+            Next Noz
+
+            'Design
+            Utils.WriteText(710, CurY, "Design")
+            Utils.WriteText(860, CurY, "Shell")
+            Utils.WriteText(940, CurY, "Tube")
+            CurY = CurY - 25
+            Utils.WriteText(710, CurY, "Pressure " & PUnit)
+            Utils.WriteText(850, CurY, String.Format(PFormat, ExchProcess.ShellPressure))
+            Utils.WriteText(930, CurY, String.Format(PFormat, ExchProcess.TubePressure))
+            CurY = CurY - 25
+            Utils.WriteText(710, CurY, "Test " & PUnit)
+            Utils.WriteText(850, CurY, String.Format(PFormat, ExchProcess.ShellTestPressure))
+            Utils.WriteText(930, CurY, String.Format(PFormat, ExchProcess.TubeTestPressure))
+            CurY = CurY - 25
+            ' A negative temperature is treated as unset, as in DrawTitles.
+            Utils.WriteText(710, CurY, "Temperature " & TUnit)
+            Utils.WriteText(850, CurY, If(ExchProcess.ShellTemperature < 0, "Not Set", Str(CShort(ExchProcess.ShellTemperature))))
+            Utils.WriteText(930, CurY, If(ExchProcess.TubeTemperature < 0, "Not Set", Str(CShort(ExchProcess.TubeTemperature))))
+            CurY = CurY - 25
+            Utils.WriteText(710, CurY, "Corr. All. " & LUnit)
+            Utils.WriteText(850, CurY, String.Format("{0:F1}", ExchProcess.ShellCorrosionAllowance * LConv))
+            Utils.WriteText(930, CurY, String.Format("{0:F1}", ExchProcess.TubeCorrosionAllowance * LConv))
+            CurY = CurY - 25
+            ' Only an F shell reports two shell passes.
+            Utils.WriteText(710, CurY, "Passes")
+            Utils.WriteText(850, CurY, Str(If(ShellType = "F", 2, 1)))
+            Utils.WriteText(930, CurY, Str(NoOfTubePasses))
+            CurY = CurY - 25
+
+            ' A weight at or below 0.0001 leaves its cell blank.
+            Utils.WriteText(460, CurY, "Weight   Bundle/Dry/Wet")
+            Utils.WriteText(710, CurY, UNITS.chaUnits(UNITS.G_UNITS_MASS, .Units))
+            If BundleWeight > 0.0001 Then Utils.WriteText(740, CurY, Str(CInt(BundleWeight * WConv)))
+            If DryWeight > 0.0001 Then Utils.WriteText(850, CurY, Str(CInt(DryWeight * WConv)))
+            If WetWeight > 0.0001 Then Utils.WriteText(930, CurY, Str(CInt(WetWeight * WConv)))
+
+            .ScaleD = OldScaleD : .xAdd = OldXAdd : .yAdd = OldYAdd
+        End With
+    End Sub
+
+    ''' <summary>
     ''' Draws the two halves of a loose flange, or floating-head flange boxes outside mechanical
     ''' mode, starting at Xbeg, then advances Xbeg past them.
     ''' </summary>

@@ -117,7 +117,7 @@ Partial Module DrawSubroutines
                     End If
 
                     If .DXF Then
-                        .Drawing.DXFLayer = .DXFLayers(STDrawings.eDXFLayer.dxfDimensions)
+                        .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
                         DrawPolygon(j, X, Y)
                     Else
                         .Drawing.ObjectSelect(.Pens.BlackBrush)
@@ -404,7 +404,7 @@ Partial Module DrawSubroutines
             Y(16) = DD
             X(17) = XOrigin
             Y(17) = DD
-            .Drawing.DXFLayer = .DXFLayers(STDrawings.eDXFLayer.dxfPhysicalUnit)
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
             DrawPolyLine(18, X, Y)
             D = XOrigin + XLip
             XAx = XOrigin

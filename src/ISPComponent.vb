@@ -20,17 +20,13 @@
         Get
         End Get
     End Property
-    ''' <summary>
-    ''' Has no Implements clause, so Density and ComponentName are reached only through the class
-    ''' type, not through _ISPComponent.
-    ''' </summary>
-    Public Property Density() As Single
+    Public Property Density() As Single Implements _ISPComponent.Density
         Get        
         End Get
         Set(ByVal Value As Single)        
         End Set
     End Property
-    Public Property ComponentName() As String
+    Public Property ComponentName() As String Implements _ISPComponent.ComponentName
         Get        
         End Get
         Set(ByVal Value As String)        

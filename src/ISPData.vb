@@ -6,11 +6,7 @@
 
     Implements _ISPData
 
-    ''' <summary>
-    ''' Members with no Implements clause are callable only through an ISPData reference, not
-    ''' through _ISPData.
-    ''' </summary>
-    Public Property Diameter() As Single
+    Public Property Diameter() As Single Implements _ISPData.Diameter
         Get
             
         End Get
@@ -18,7 +14,7 @@
             
         End Set
     End Property
-    Public Property Width() As Single
+    Public Property Width() As Single Implements _ISPData.Width
         Get
             
         End Get
@@ -26,7 +22,7 @@
             
         End Set
     End Property
-    Public Property Density() As Single
+    Public Property Density() As Single Implements _ISPData.Density
         Get
             
         End Get
@@ -36,7 +32,7 @@
     End Property
 
 
-    Public Property ShellsideHubLength() As Single
+    Public Property ShellsideHubLength() As Single Implements _ISPData.ShellsideHubLength
         Get
             
         End Get
@@ -52,7 +48,7 @@
             
         End Set
     End Property
-    Public Property BellowsDiameter() As Single
+    Public Property BellowsDiameter() As Single Implements _ISPData.BellowsDiameter
         Get
             
         End Get
@@ -60,7 +56,7 @@
             
         End Set
     End Property
-    Public Property BellowsThickness() As Single
+    Public Property BellowsThickness() As Single Implements _ISPData.BellowsThickness
         Get
             
         End Get
@@ -68,7 +64,7 @@
             
         End Set
     End Property
-    Public Property ShellsideJointType() As Short
+    Public Property ShellsideJointType() As Short Implements _ISPData.ShellsideJointType
         Get
             
         End Get
@@ -78,7 +74,7 @@
     End Property
 
 
-    Public Property Thickness() As Single
+    Public Property Thickness() As Single Implements _ISPData.Thickness
         Get
             
         End Get
@@ -86,7 +82,7 @@
             
         End Set
     End Property
-    Public Property Length() As Single
+    Public Property Length() As Single Implements _ISPData.Length
         Get
             
         End Get
@@ -94,7 +90,7 @@
             
         End Set
     End Property
-    Public Property CrownRadius() As Single
+    Public Property CrownRadius() As Single Implements _ISPData.CrownRadius
         Get
             
         End Get
@@ -102,7 +98,7 @@
             
         End Set
     End Property
-    Public Property KnuckleRadius() As Single
+    Public Property KnuckleRadius() As Single Implements _ISPData.KnuckleRadius
         Get
             
         End Get
@@ -110,7 +106,7 @@
             
         End Set
     End Property
-    Public Property Height() As Single
+    Public Property Height() As Single Implements _ISPData.Height
         Get
             
         End Get
@@ -118,7 +114,7 @@
             
         End Set
     End Property
-    Public Property DishedHeadType() As Short
+    Public Property DishedHeadType() As Short Implements _ISPData.DishedHeadType
         Get
             
         End Get
@@ -126,7 +122,7 @@
             
         End Set
     End Property
-    Public Property FlatHead() As Boolean
+    Public Property FlatHead() As Boolean Implements _ISPData.FlatHead
         Get
             
         End Get
@@ -134,7 +130,7 @@
             
         End Set
     End Property
-    Public Property Angle() As Single
+    Public Property Angle() As Single Implements _ISPData.Angle
         Get
             
         End Get
@@ -142,7 +138,7 @@
             
         End Set
     End Property
-    Public Property Concentric() As Boolean
+    Public Property Concentric() As Boolean Implements _ISPData.Concentric
         Get
             
         End Get
@@ -150,7 +146,7 @@
             
         End Set
     End Property
-    Public Property LargeDiameter() As Single
+    Public Property LargeDiameter() As Single Implements _ISPData.LargeDiameter
         Get
             
         End Get
@@ -158,7 +154,7 @@
             
         End Set
     End Property
-    Public Property FlatHeadType() As Short
+    Public Property FlatHeadType() As Short Implements _ISPData.FlatHeadType
         Get
             
         End Get
@@ -166,7 +162,7 @@
             
         End Set
     End Property
-    Public Property FlatHeadWidth() As Single
+    Public Property FlatHeadWidth() As Single Implements _ISPData.FlatHeadWidth
         Get
             
         End Get
@@ -174,7 +170,7 @@
             
         End Set
     End Property
-    Public Property FlatHeadSetInDistance() As Single
+    Public Property FlatHeadSetInDistance() As Single Implements _ISPData.FlatHeadSetInDistance
         Get
             
         End Get
@@ -182,7 +178,7 @@
             
         End Set
     End Property
-    Public Property WeldedTo() As Short
+    Public Property WeldedTo() As Short Implements _ISPData.WeldedTo
         Get
             
         End Get
@@ -192,7 +188,7 @@
     End Property
 
 
-    Public Property Location() As Single
+    Public Property Location() As Single Implements _ISPData.Location
         Get
             
         End Get
@@ -202,7 +198,7 @@
     End Property
 
 
-    Public Property Standout() As Single
+    Public Property Standout() As Single Implements _ISPData.Standout
         Get
             
         End Get
@@ -225,11 +221,7 @@
     End Property
 
 
-    ''' <summary>
-    ''' Has no Implements clause, matching SPGeneralData, where the same member is also not tied to
-    ''' the interface.
-    ''' </summary>
-    Public ReadOnly Property BaffleProperties() As BaffleProperties
+    Public ReadOnly Property BaffleProperties() As BaffleProperties Implements _ISPData.BaffleProperties
         Get
             
         End Get
@@ -250,7 +242,7 @@
             
         End Get
     End Property
-    Public Property ExchangerOrientation() As String
+    Public Property ExchangerOrientation() As String Implements _ISPData.ExchangerOrientation
         Get
             
         End Get
@@ -258,7 +250,7 @@
             
         End Set
     End Property
-    Public Property Clearance() As Single
+    Public Property Clearance() As Single Implements _ISPData.Clearance
         Get
             
         End Get
@@ -288,7 +280,7 @@
             
         End Get
     End Property
-    Public Property ComponentName() As String
+    Public Property ComponentName() As String Implements _ISPData.ComponentName
         Get
             
         End Get
@@ -301,7 +293,7 @@
             
         End Get
     End Property
-    Public Property ReinforcingPad() As Boolean
+    Public Property ReinforcingPad() As Boolean Implements _ISPData.ReinforcingPad
         Get
             
         End Get
@@ -309,7 +301,7 @@
             
         End Set
     End Property
-    Public Property NetThickness() As Single
+    Public Property NetThickness() As Single Implements _ISPData.NetThickness
         Get
             
         End Get
@@ -317,7 +309,7 @@
             
         End Set
     End Property
-    Public Property UnsupportedLength() As Single
+    Public Property UnsupportedLength() As Single Implements _ISPData.UnsupportedLength
         Get
             
         End Get
@@ -325,7 +317,7 @@
             
         End Set
     End Property
-    Public Property ShellsideWeldedJointType() As String
+    Public Property ShellsideWeldedJointType() As String Implements _ISPData.ShellsideWeldedJointType
         Get
             
         End Get
@@ -333,7 +325,7 @@
             
         End Set
     End Property
-    Public Property ChannelsideWeldedJointType() As String
+    Public Property ChannelsideWeldedJointType() As String Implements _ISPData.ChannelsideWeldedJointType
         Get
             
         End Get
@@ -341,7 +333,7 @@
             
         End Set
     End Property
-    Public Property ChannelsideHubLength() As Single
+    Public Property ChannelsideHubLength() As Single Implements _ISPData.ChannelsideHubLength
         Get
            
         End Get
@@ -349,7 +341,7 @@
            
         End Set
     End Property
-    Public Property ChannelsideSpigotDepth() As Single
+    Public Property ChannelsideSpigotDepth() As Single Implements _ISPData.ChannelsideSpigotDepth
         Get
            
         End Get
@@ -357,7 +349,7 @@
            
         End Set
     End Property
-    Public Property ShellsideSpigotDepth() As Single
+    Public Property ShellsideSpigotDepth() As Single Implements _ISPData.ShellsideSpigotDepth
         Get
          
         End Get
@@ -393,7 +385,7 @@
     ''' <summary>
     ''' PropertyIdentification is ignored. Every key reads Nothing and every write is dropped.
     ''' </summary>
-    Public Property DataProperty(ByVal PropertyIdentification As String) As Object
+    Public Property DataProperty(ByVal PropertyIdentification As String) As Object Implements _ISPData.Item
         Get
             
         End Get

@@ -60,5 +60,41 @@ Public Interface _ISPData
     ReadOnly Property ExpansionJointProperties As ExpansionJointProperties
     ReadOnly Property BeltProperties As BeltProperties
     ReadOnly Property NozzleDomeProperties As NozzleDomeProperties
+    Property Angle As Single
+    Property BellowsDiameter As Single
+    Property BellowsThickness As Single
+    Property ChannelsideHubLength As Single
+    Property ChannelsideSpigotDepth As Single
+    Property Clearance As Single
+    Property CrownRadius As Single
+    Property Density As Single
+    Property Diameter As Single
+    Property FlatHeadSetInDistance As Single
+    Property FlatHeadWidth As Single
+    Property Height As Single
+    Property KnuckleRadius As Single
+    Property LargeDiameter As Single
+    Property Length As Single
+    Property Location As Single
+    Property NetThickness As Single
+    Property ShellsideHubLength As Single
+    Property ShellsideSpigotDepth As Single
+    Property Standout As Single
+    Property Thickness As Single
+    Property UnsupportedLength As Single
+    Property Width As Single
+    Property DishedHeadType As Short
+    Property FlatHeadType As Short
+    Property ShellsideJointType As Short
+    Property WeldedTo As Short
+    Property ChannelsideWeldedJointType As String
+    Property ComponentName As String
+    Property ExchangerOrientation As String
+    Property ShellsideWeldedJointType As String
+    Property Concentric As Boolean
+    Property FlatHead As Boolean
+    Property ReinforcingPad As Boolean
+    ReadOnly Property BaffleProperties As BaffleProperties
+    Property Item(PropertyIdentification As String) As Object
 
 End Interface

@@ -1006,7 +1006,7 @@ Module MechanicalGeometry
     ''' A shell-side hub adds its length when the joint type contains "Hub". Example: 80 + 25 gives
     ''' 105. Nothing gives 0.
     ''' </summary>
-    Private Function CalculateTotalTubesheetThickness(ByRef TubeSheet As AspenTech.EDR.Resources.SPPlate) As Single
+    Private Function CalculateTotalTubesheetThickness(ByRef TubeSheet As SPPlate) As Single
 
         'Sets the tubesheet thickness for use in calculating the distance to the end of the element
         If Not TubeSheet Is Nothing Then

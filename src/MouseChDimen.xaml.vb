@@ -144,7 +144,7 @@ Partial Public Class MouseChDimen
 
 				' This is marked before the length check below, so it stays set even if that
 				' check rejects the value.
-				LastInstance.Item(iEnvelope) = -1
+				LastInstance.DimensionAtIndexChanged(iEnvelope) = -1
 				LastInstance.MarkDimensionChanges()
 
 				nUnitConv = 1
@@ -192,8 +192,8 @@ Partial Public Class MouseChDimen
 					' The gap between the full and visible channel length stays fixed.
 					' Example: Length 0.6 and VisibleLength 0.55 give a gap of 0.05; entering
 					' 800 mm sets Length 0.8 and VisibleLength 0.75.
-					nOverall = .Item("Inlet Channel:Cylinder:Inlet Channel").Length
-					nLength = .Item("Inlet Channel:Cylinder:Inlet Channel").VisibleLength
+					nOverall = .Component("Inlet Channel:Cylinder:Inlet Channel").Length
+					nLength = .Component("Inlet Channel:Cylinder:Inlet Channel").VisibleLength
 					nGapTFtoTS = nOverall - nLength
 					nMinLoc = 0
 					' Item(0) is read without a count check, so the stationary head collection
@@ -224,8 +224,8 @@ Partial Public Class MouseChDimen
 					' untouched.
 					If kOnSh = vbOK Then
 						'Update the exchanger dataset
-						.Item("Inlet Channel:Cylinder:Inlet Channel").Length = nLengthValue
-						.Item("Inlet Channel:Cylinder:Inlet Channel").VisibleLength = nLengthValue - nGapTFtoTS
+						.Component("Inlet Channel:Cylinder:Inlet Channel").Length = nLengthValue
+						.Component("Inlet Channel:Cylinder:Inlet Channel").VisibleLength = nLengthValue - nGapTFtoTS
 						newval = 1000 * (nLengthValue - nGapTFtoTS) / 2
 
 
@@ -554,7 +554,7 @@ Partial Public Class MouseChDimen
 			nUnits = .ExchangerUnits
 			' This reads the same item that OK sets to -1, and the result is the flag passed
 			' to NumToString.
-			Dim IsMetric As Boolean = LastInstance.Item(iEnvelope) <> 0
+			Dim IsMetric As Boolean = LastInstance.DimensionAtIndexChanged(iEnvelope) <> 0
 
 			If iDimension = 11 Then
 				'Stat head nozzle standout at the stated pass
@@ -590,7 +590,7 @@ Partial Public Class MouseChDimen
 				'Length of channel cylinder and nozzle to tubesheet face distances
 				Label2.Text = "Inlet channel cylinder length"
 				' The channel length is stored in metres and shown in mm or inches.
-				myval = 1000 * .Item("Inlet Channel:Cylinder:Inlet Channel").Length / UnitConversion
+				myval = 1000 * .Component("Inlet Channel:Cylinder:Inlet Channel").Length / UnitConversion
 				Lab_Dimension.Text = NumToString(myval, nUnits, IsMetric) & sUnits
 			ElseIf iDimension = 18 Then
 				'Saddle support standout

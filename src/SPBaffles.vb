@@ -288,7 +288,7 @@ Friend Class SPBaffles
   ''' <summary>
   ''' These private members read and write the same fields as the public ComponentName and Density.
   ''' </summary>
-  Private Property _ISPComponent_ComponentName() As String
+  Private Property _ISPComponent_ComponentName() As String Implements _ISPComponent.ComponentName
     Get
       _ISPComponent_ComponentName = m_ComponentName
     End Get
@@ -297,7 +297,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPComponent_Density() As Single
+  Private Property _ISPComponent_Density() As Single Implements _ISPComponent.Density
     Get
       _ISPComponent_Density = m_Density
     End Get
@@ -332,7 +332,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_Angle() As Single
+  Private Property _ISPData_Angle() As Single Implements _ISPData.Angle
     Get
       _ISPData_Angle = 0
     End Get
@@ -345,13 +345,13 @@ Friend Class SPBaffles
   ''' The one property-group member here that returns data: the same BaffleProperties instance the
   ''' public properties use.
   ''' </summary>
-  Private ReadOnly Property _ISPData_BaffleProperties() As BaffleProperties
+  Private ReadOnly Property _ISPData_BaffleProperties() As BaffleProperties Implements _ISPData.BaffleProperties
     Get
       _ISPData_BaffleProperties = Me.m_BaffleProperties
     End Get
   End Property
 
-  Private Property _ISPData_BellowsDiameter() As Single
+  Private Property _ISPData_BellowsDiameter() As Single Implements _ISPData.BellowsDiameter
     Get
       _ISPData_BellowsDiameter = 0
     End Get
@@ -360,7 +360,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_BellowsThickness() As Single
+  Private Property _ISPData_BellowsThickness() As Single Implements _ISPData.BellowsThickness
     Get
       _ISPData_BellowsThickness = 0
     End Get
@@ -375,7 +375,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_ChannelsideHubLength() As Single
+  Private Property _ISPData_ChannelsideHubLength() As Single Implements _ISPData.ChannelsideHubLength
     Get
       _ISPData_ChannelsideHubLength = 0
     End Get
@@ -384,7 +384,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ChannelsideSpigotDepth() As Single
+  Private Property _ISPData_ChannelsideSpigotDepth() As Single Implements _ISPData.ChannelsideSpigotDepth
     Get
       _ISPData_ChannelsideSpigotDepth = 0
     End Get
@@ -393,7 +393,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ChannelsideWeldedJointType() As String
+  Private Property _ISPData_ChannelsideWeldedJointType() As String Implements _ISPData.ChannelsideWeldedJointType
     Get
       _ISPData_ChannelsideWeldedJointType = vbNullString
     End Get
@@ -402,7 +402,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Clearance() As Single
+  Private Property _ISPData_Clearance() As Single Implements _ISPData.Clearance
     Get
       _ISPData_Clearance = 0
     End Get
@@ -411,7 +411,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ComponentName() As String
+  Private Property _ISPData_ComponentName() As String Implements _ISPData.ComponentName
     Get
       _ISPData_ComponentName = m_ComponentName
     End Get
@@ -420,7 +420,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Concentric() As Boolean
+  Private Property _ISPData_Concentric() As Boolean Implements _ISPData.Concentric
     Get
       _ISPData_Concentric = False
     End Get
@@ -429,7 +429,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_CrownRadius() As Single
+  Private Property _ISPData_CrownRadius() As Single Implements _ISPData.CrownRadius
     Get
       _ISPData_CrownRadius = 0
     End Get
@@ -438,7 +438,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Density() As Single
+  Private Property _ISPData_Density() As Single Implements _ISPData.Density
     Get
       _ISPData_Density = m_Density
     End Get
@@ -447,7 +447,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Diameter() As Single
+  Private Property _ISPData_Diameter() As Single Implements _ISPData.Diameter
     Get
       _ISPData_Diameter = 0
     End Get
@@ -456,7 +456,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_DishedHeadType() As Short
+  Private Property _ISPData_DishedHeadType() As Short Implements _ISPData.DishedHeadType
     Get
       _ISPData_DishedHeadType = 0
     End Get
@@ -465,7 +465,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ExchangerOrientation() As String
+  Private Property _ISPData_ExchangerOrientation() As String Implements _ISPData.ExchangerOrientation
     Get
       _ISPData_ExchangerOrientation = vbNullString
     End Get
@@ -495,7 +495,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_FlatHead() As Boolean
+  Private Property _ISPData_FlatHead() As Boolean Implements _ISPData.FlatHead
     Get
       _ISPData_FlatHead = False
     End Get
@@ -504,7 +504,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_FlatHeadSetInDistance() As Single
+  Private Property _ISPData_FlatHeadSetInDistance() As Single Implements _ISPData.FlatHeadSetInDistance
     Get
       _ISPData_FlatHeadSetInDistance = 0
     End Get
@@ -513,7 +513,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_FlatHeadType() As Short
+  Private Property _ISPData_FlatHeadType() As Short Implements _ISPData.FlatHeadType
     Get
       _ISPData_FlatHeadType = 0
     End Get
@@ -522,7 +522,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_FlatHeadWidth() As Single
+  Private Property _ISPData_FlatHeadWidth() As Single Implements _ISPData.FlatHeadWidth
     Get
       _ISPData_FlatHeadWidth = 0
     End Get
@@ -537,7 +537,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_Height() As Single
+  Private Property _ISPData_Height() As Single Implements _ISPData.Height
     Get
       _ISPData_Height = 0
     End Get
@@ -555,7 +555,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_KnuckleRadius() As Single
+  Private Property _ISPData_KnuckleRadius() As Single Implements _ISPData.KnuckleRadius
     Get
       _ISPData_KnuckleRadius = 0
     End Get
@@ -564,7 +564,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_LargeDiameter() As Single
+  Private Property _ISPData_LargeDiameter() As Single Implements _ISPData.LargeDiameter
     Get
       _ISPData_LargeDiameter = 0
     End Get
@@ -573,7 +573,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Length() As Single
+  Private Property _ISPData_Length() As Single Implements _ISPData.Length
     Get
       _ISPData_Length = 0
     End Get
@@ -582,7 +582,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Location() As Single
+  Private Property _ISPData_Location() As Single Implements _ISPData.Location
     Get
       _ISPData_Location = 0
     End Get
@@ -591,7 +591,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_NetThickness() As Single
+  Private Property _ISPData_NetThickness() As Single Implements _ISPData.NetThickness
     Get
       _ISPData_NetThickness = 0
     End Get
@@ -624,7 +624,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_Property(ByVal PropertyIdentification As String) As Object
+  Private Property _ISPData_Property(ByVal PropertyIdentification As String) As Object Implements _ISPData.Item
     Get
       _ISPData_Property = Nothing
     End Get
@@ -633,7 +633,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ReinforcingPad() As Boolean
+  Private Property _ISPData_ReinforcingPad() As Boolean Implements _ISPData.ReinforcingPad
     Get
       _ISPData_ReinforcingPad = False
     End Get
@@ -648,7 +648,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_ShellsideHubLength() As Single
+  Private Property _ISPData_ShellsideHubLength() As Single Implements _ISPData.ShellsideHubLength
     Get
       _ISPData_ShellsideHubLength = 0
     End Get
@@ -657,7 +657,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ShellsideJointType() As Short
+  Private Property _ISPData_ShellsideJointType() As Short Implements _ISPData.ShellsideJointType
     Get
       _ISPData_ShellsideJointType = 0
     End Get
@@ -666,7 +666,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ShellsideSpigotDepth() As Single
+  Private Property _ISPData_ShellsideSpigotDepth() As Single Implements _ISPData.ShellsideSpigotDepth
     Get
       _ISPData_ShellsideSpigotDepth = 0
     End Get
@@ -675,7 +675,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_ShellsideWeldedJointType() As String
+  Private Property _ISPData_ShellsideWeldedJointType() As String Implements _ISPData.ShellsideWeldedJointType
     Get
       _ISPData_ShellsideWeldedJointType = vbNullString
     End Get
@@ -684,7 +684,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Standout() As Single
+  Private Property _ISPData_Standout() As Single Implements _ISPData.Standout
     Get
       _ISPData_Standout = 0
     End Get
@@ -699,7 +699,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_Thickness() As Single
+  Private Property _ISPData_Thickness() As Single Implements _ISPData.Thickness
     Get
       _ISPData_Thickness = 0
     End Get
@@ -714,7 +714,7 @@ Friend Class SPBaffles
     End Get
   End Property
 
-  Private Property _ISPData_UnsupportedLength() As Single
+  Private Property _ISPData_UnsupportedLength() As Single Implements _ISPData.UnsupportedLength
     Get
       _ISPData_UnsupportedLength = 0
     End Get
@@ -745,7 +745,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_WeldedTo() As Short
+  Private Property _ISPData_WeldedTo() As Short Implements _ISPData.WeldedTo
     Get
       _ISPData_WeldedTo = 0
     End Get
@@ -754,7 +754,7 @@ Friend Class SPBaffles
     End Set
   End Property
 
-  Private Property _ISPData_Width() As Single
+  Private Property _ISPData_Width() As Single Implements _ISPData.Width
     Get
       _ISPData_Width = 0
     End Get

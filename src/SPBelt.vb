@@ -54,7 +54,7 @@ Public Class SPBelt
     End Set
   End Property
 
-  Private Property _ISPComponent_ComponentName() As String
+  Private Property _ISPComponent_ComponentName() As String Implements _ISPComponent.ComponentName
     Get
       _ISPComponent_ComponentName = m_ComponentName
     End Get
@@ -63,7 +63,7 @@ Public Class SPBelt
     End Set
   End Property
 
-  Private Property _ISPComponent_Density() As Single
+  Private Property _ISPComponent_Density() As Single Implements _ISPComponent.Density
     Get
       _ISPComponent_Density = m_Density
     End Get

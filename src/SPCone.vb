@@ -472,7 +472,7 @@ Friend Class SPCone
 		End Get
 	End Property
 
-	Private Property ISPData_PropertyValue(PropertyIdentification As String) As Object Implements _ISPData.PropertyValue
+	Private Property ISPData_PropertyValue(PropertyIdentification As String) As Object Implements _ISPData.Item
 		Get
 
 		End Get

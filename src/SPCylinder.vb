@@ -491,7 +491,7 @@ Friend Class SPCylinder
         End Get
     End Property
 
-    Private Property _ISPData_PropertyIdentification(ByVal PropertyIdentification As String) As Object Implements _ISPData.PropertyIdentification
+    Private Property _ISPData_PropertyIdentification(ByVal PropertyIdentification As String) As Object Implements _ISPData.Item
         Get
         End Get
         Set(ByVal value As Object)
@@ -676,7 +676,7 @@ Friend Class SPCylinder
 
         ' Sizes are divided by 1000 before the call, the same scale the _ISPData properties
         ' expose. The result is kept in m_Weight as well as returned.
-        m_Weight = DORLAZADrawUtils.WeightsAndVolumes.HollowCylinderWeight(m_Diam / 1000.0, m_Thick / 1000.0, m_Length / 1000.0, m_Density)
+        m_Weight = WeightsAndVolumes.HollowCylinderWeight(m_Diam / 1000.0, m_Thick / 1000.0, m_Length / 1000.0, m_Density)
         Return m_Weight
 
     End Function
@@ -713,31 +713,31 @@ Friend Class SPCylinder
                     Size = 2 * .Scale10
                     ' Text height is twice Scale10. The font objects made in this view are deleted
                     ' at the end only when not writing DXF.
-                    TextStyle = DORLAZADrawUtils.Utils.CreateAndSelectFontSize(Size, 0, Nothing)
+                    TextStyle = Utils.CreateAndSelectFontSize(Size, 0, Nothing)
                     Call DrawCylinder(X, Y)
                     ' Inner wall lines; the outline from DrawCylinder is the outer wall. The
                     ' length dimension below sits 4 * Scale10 above the outer wall.
-                    DORLAZADrawUtils.Utils.DrawLine(X, Y + 0.5 * m_Diam, X + m_Length, Y + 0.5 * m_Diam)
-                    DORLAZADrawUtils.Utils.DrawLine(X, Y - 0.5 * m_Diam, X + m_Length, Y - 0.5 * m_Diam)
+                    Utils.DrawLine(X, Y + 0.5 * m_Diam, X + m_Length, Y + 0.5 * m_Diam)
+                    Utils.DrawLine(X, Y - 0.5 * m_Diam, X + m_Length, Y - 0.5 * m_Diam)
                     'dash line
-                    Call DORLAZADrawUtils.Utils.DashLine(X - .Scale10, 0, X + m_Length + .Scale10, 0)
+                    Call Utils.DashLine(X - .Scale10, 0, X + m_Length + .Scale10, 0)
 
                     'length dimension
-                    Call DORLAZADrawUtils.Utils.HorizontalDimension(X, X + m_Length, Y + 0.5 * m_Diam + m_Thick + 4 * .Scale10, m_Length, Size, True, Str3, True, Y + 0.5 * m_Diam + m_Thick + .Scale10)
+                    Call Utils.HorizontalDimension(X, X + m_Length, Y + 0.5 * m_Diam + m_Thick + 4 * .Scale10, m_Length, Size, True, Str3, True, Y + 0.5 * m_Diam + m_Thick + .Scale10)
 
                     ' The wall thickness is dimensioned on the lower wall, 4 * Scale10 right of
                     ' the end.
-                    Call DORLAZADrawUtils.Utils.VerticalDimensionWithTwoArrows(X + m_Length + 4 * .Scale10, X + m_Length + 4 * .Scale10, Y - 0.5 * m_Diam - m_Thick, Y - 0.5 * m_Diam, m_Thick, True, True, False, Str2)
+                    Call Utils.VerticalDimensionWithTwoArrows(X + m_Length + 4 * .Scale10, X + m_Length + 4 * .Scale10, Y - 0.5 * m_Diam - m_Thick, Y - 0.5 * m_Diam, m_Thick, True, True, False, Str2)
 
                     'diam dimension
-                    DimStyle = DORLAZADrawUtils.Utils.CreateAndSelectFontSize(Size, 90, Nothing)
+                    DimStyle = Utils.CreateAndSelectFontSize(Size, 90, Nothing)
                     ' The font made just above is turned 90 degrees for vertical text. The inner
                     ' diameter sits 4 * Scale10 and the outer diameter 7 * Scale10 right of the
                     ' end, so the two vertical dimensions stand side by side.
-                    DORLAZADrawUtils.Utils.VerticalDimension(X + m_Length + 4 * .Scale10, Y - 0.5 * m_Diam, Y + 0.5 * m_Diam, m_Diam, True, Str4, True, X + m_Length + .Scale10)
+                    Utils.VerticalDimension(X + m_Length + 4 * .Scale10, Y - 0.5 * m_Diam, Y + 0.5 * m_Diam, m_Diam, True, Str4, True, X + m_Length + .Scale10)
 
                     'diameter dimension
-                    Call DORLAZADrawUtils.Utils.VerticalDimension(X + m_Length + 7 * .Scale10, Y - 0.5 * m_Diam - m_Thick, Y + 0.5 * m_Diam + m_Thick, m_Diam + 2 * m_Thick, True, Str5, True, X + m_Length + .Scale10)
+                    Call Utils.VerticalDimension(X + m_Length + 7 * .Scale10, Y - 0.5 * m_Diam - m_Thick, Y + 0.5 * m_Diam + m_Thick, m_Diam + 2 * m_Thick, True, Str5, True, X + m_Length + .Scale10)
 
                     If Not .DXF Then .Drawing.ObjectDelete(TextStyle)
                     If Not .DXF Then .Drawing.ObjectDelete(DimStyle)
@@ -748,25 +748,25 @@ Friend Class SPCylinder
 
                 ' Only the upper half is drawn, from the axis at y = 0 up to the outer wall,
                 ' closed by the two end lines.
-                Call DORLAZADrawUtils.Utils.DrawLine(X, 0, X + m_Length, 0)
-                Call DORLAZADrawUtils.Utils.DrawLine(X, Y + 0.5 * m_Diam, X + m_Length, Y + 0.5 * m_Diam)
-                Call DORLAZADrawUtils.Utils.DrawLine(X, Y + 0.5 * m_Diam + m_Thick, X + m_Length, Y + 0.5 * m_Diam + m_Thick)
+                Call Utils.DrawLine(X, 0, X + m_Length, 0)
+                Call Utils.DrawLine(X, Y + 0.5 * m_Diam, X + m_Length, Y + 0.5 * m_Diam)
+                Call Utils.DrawLine(X, Y + 0.5 * m_Diam + m_Thick, X + m_Length, Y + 0.5 * m_Diam + m_Thick)
 
-                Call DORLAZADrawUtils.Utils.DrawLine(X, 0, X, Y + 0.5 * m_Diam + m_Thick)
-                Call DORLAZADrawUtils.Utils.DrawLine(X + m_Length, 0, X + m_Length, Y + 0.5 * m_Diam + m_Thick)
+                Call Utils.DrawLine(X, 0, X, Y + 0.5 * m_Diam + m_Thick)
+                Call Utils.DrawLine(X + m_Length, 0, X + m_Length, Y + 0.5 * m_Diam + m_Thick)
 
             Case STDrawings.eComponentDrawingView.cdEndViewFromFrontHead, STDrawings.eComponentDrawingView.cdEndViewFromRearHead
 
                 With DrawSubroutines.Details
                     ' Inner and outer circles share a centre one outer radius to the right of X,
                     ' shifted by xAdd and yAdd, so the view fits within the XSize width.
-                    Call DORLAZADrawUtils.Utils.DrawEllipse(0, 0.5 * m_Diam, 0.5 * m_Diam, 0, 360, X + 0.5 * m_Diam + m_Thick + .xAdd, Y + .yAdd)
-                    Call DORLAZADrawUtils.Utils.DrawEllipse(0, 0.5 * m_Diam + m_Thick, 0.5 * m_Diam + m_Thick, 0, 360, X + 0.5 * m_Diam + m_Thick + .xAdd, Y + .yAdd)
+                    Call Utils.DrawEllipse(0, 0.5 * m_Diam, 0.5 * m_Diam, 0, 360, X + 0.5 * m_Diam + m_Thick + .xAdd, Y + .yAdd)
+                    Call Utils.DrawEllipse(0, 0.5 * m_Diam + m_Thick, 0.5 * m_Diam + m_Thick, 0, 360, X + 0.5 * m_Diam + m_Thick + .xAdd, Y + .yAdd)
 
                     ' Centre lines run through 0 and overhang the outer wall by Scale10 at each
                     ' end.
-                    Call DORLAZADrawUtils.Utils.DashLine(X - .Scale10, 0, X + m_Diam + 2 * m_Thick + .Scale10, 0)
-                    Call DORLAZADrawUtils.Utils.DashLine(0, Y - 0.5 * m_Diam - m_Thick - .Scale10, 0, Y + 0.5 * m_Diam + m_Thick + .Scale10)
+                    Call Utils.DashLine(X - .Scale10, 0, X + m_Diam + 2 * m_Thick + .Scale10, 0)
+                    Call Utils.DashLine(0, Y - 0.5 * m_Diam - m_Thick - .Scale10, 0, Y + 0.5 * m_Diam + m_Thick + .Scale10)
                 End With
 
             Case Else
@@ -776,22 +776,22 @@ Friend Class SPCylinder
                     Call DrawCylinder(X, Y)
 
                 Else
-                    Call DORLAZADrawUtils.Utils.DrawLine(X, Y - 0.5 * m_Diam - m_Thick, X + m_Length, Y - 0.5 * m_Diam - m_Thick)
+                    Call Utils.DrawLine(X, Y - 0.5 * m_Diam - m_Thick, X + m_Length, Y - 0.5 * m_Diam - m_Thick)
                     If m_DrawRightSide Then
 
-                        Call DORLAZADrawUtils.Utils.DrawLine(X + m_Length, Y - 0.5 * m_Diam - m_Thick, X + m_Length, Y + 0.5 * m_Diam + m_Thick)
+                        Call Utils.DrawLine(X + m_Length, Y - 0.5 * m_Diam - m_Thick, X + m_Length, Y + 0.5 * m_Diam + m_Thick)
                     End If
 
-                    Call DORLAZADrawUtils.Utils.DrawLine(X + m_Length, Y + 0.5 * m_Diam + m_Thick, X, Y + 0.5 * m_Diam + m_Thick)
+                    Call Utils.DrawLine(X + m_Length, Y + 0.5 * m_Diam + m_Thick, X, Y + 0.5 * m_Diam + m_Thick)
                     If m_DrawLeftSide Then
 
-                        Call DORLAZADrawUtils.Utils.DrawLine(X, Y + 0.5 * m_Diam + m_Thick, X, Y - 0.5 * m_Diam - m_Thick)
+                        Call Utils.DrawLine(X, Y + 0.5 * m_Diam + m_Thick, X, Y - 0.5 * m_Diam - m_Thick)
                     End If
                 End If
 
                 ' The fill point is the middle of the section on its centre line, inside the
                 ' outline.
-                If m_Filled Then Call DORLAZADrawUtils.Utils.AddFillDetails(X + 0.5 * m_Length, Y, m_FillColour)
+                If m_Filled Then Call Utils.AddFillDetails(X + 0.5 * m_Length, Y, m_FillColour)
                 ' X is ByRef and is advanced only in the side view, so the next component starts
                 ' at the far end of this one; the section and end views leave X where it was. The
                 ' envelope below relies on this order, taking X - m_Length as the start.
@@ -819,7 +819,7 @@ Friend Class SPCylinder
                     ' A density below 0.0001 is treated as missing. The weight computed from it is
                     ' still added, and the identification is also listed in the weight message.
                     If m_Density < 0.0001 Then
-                        Call DORLAZADrawUtils.Utils.AddToWeightMessage(DrawSubroutines.Details.Exchanger, m_Identification)
+                        Call Utils.AddToWeightMessage(DrawSubroutines.Details.Exchanger, m_Identification)
                     End If
 
                     With DrawSubroutines.Details
@@ -827,7 +827,7 @@ Friend Class SPCylinder
                         ' The envelope entry spans from the start to the end of this section and
                         ' from the top to the bottom of the outer wall, with the outer diameter as
                         ' its size.
-                        Call DORLAZADrawUtils.Utils.AddDetailsToEnvelope(.colEnv, X - m_Length, X, Y + 0.5 * m_Diam + m_Thick, Y - 0.5 * m_Diam - m_Thick, m_Identification, m_Diam + 2 * m_Thick, m_Length, m_Volume, m_Weight, "", m_ComponentName)
+                        Call Utils.AddDetailsToEnvelope(.colEnv, X - m_Length, X, Y + 0.5 * m_Diam + m_Thick, Y - 0.5 * m_Diam - m_Thick, m_Identification, m_Diam + 2 * m_Thick, m_Length, m_Volume, m_Weight, "", m_ComponentName)
 
                     End With
                 End If
@@ -846,7 +846,7 @@ Friend Class SPCylinder
 
         ' Only the inner diameter is used, so this is the space inside the wall, not the metal.
         ' With the default sizes, D = 1.0 and L = 2.5.
-        m_Volume = DORLAZADrawUtils.WeightsAndVolumes.SolidCylinderVolume(D, L)
+        m_Volume = WeightsAndVolumes.SolidCylinderVolume(D, L)
         Return m_Volume
 
     End Function
@@ -944,7 +944,7 @@ Friend Class SPCylinder
         Coords_Y(4) = Y + 0.5 * m_Diam + m_Thick
 
 
-        Call DORLAZADrawUtils.Utils.DrawPolyLine(5, Coords_X, Coords_Y)
+        Call Utils.DrawPolyLine(5, Coords_X, Coords_Y)
 
     End Function
 End Class

@@ -5,7 +5,7 @@ Imports System.Linq
 Imports ATVDB2Exchanger.TubeLayout
 Imports ATVTubeLayoutDataEditor
 Imports System.Runtime.InteropServices
-Imports STDrawings
+Imports LorreVio.STDrawings
 
 ''' <summary>
 ''' COM-visible dataset for one exchanger drawing. Fixed parts are created once in the constructor

@@ -695,7 +695,7 @@ Friend Class SPDishedHead
 		End Get
 	End Property
 	
-	Private Property ISPData_Properties(ByVal PropertyIdentification As String) As Object Implements _ISPData.Properties
+	Private Property ISPData_Properties(ByVal PropertyIdentification As String) As Object Implements _ISPData.Item
 		Get
 			
 		End Get

@@ -140,7 +140,7 @@ Friend Class SPDrawingDetails
     ''' Indexes by the numeric value of eDXFLayer. A member outside 0 to 20 throws
     ''' IndexOutOfRangeException in both get and set.
     ''' </summary>
-    Public Property DXFLayer(ByVal Index As STDrawings.eDXFLayer) As Short
+    Default Public Property DXFLayer(ByVal Index As STDrawings.eDXFLayer) As Short
         Get
             Return m_DXFLayer(Index)
         End Get

@@ -461,7 +461,7 @@ Public Class SPExpansionJoint
     Private ReadOnly Property _ISPData_NozzleProperties As NozzleProperties Implements _ISPData.NozzleProperties
     Private ReadOnly Property _ISPData_ProcessProperties As ProcessProperties Implements _ISPData.ProcessProperties
 
-    Private Property _ISPData_Property(PropertyIdentification As String) As Object Implements _ISPData.[Property]
+    Private Property _ISPData_Property(PropertyIdentification As String) As Object Implements _ISPData.Item
         Get
         End Get
         Set(value As Object)

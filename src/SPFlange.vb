@@ -69,7 +69,7 @@ Friend Class SPFlange
     ''' This property and ComponentName1 share one field, as do Density and Density1. Setting either
     ''' form updates both interfaces.
     ''' </summary>
-    Private Property ComponentName As String Implements _ISPComponent.ComponentName
+    Friend Property ComponentName As String Implements _ISPComponent.ComponentName
         Get
             Return m_ComponentName
         End Get
@@ -1853,6 +1853,133 @@ Friend Class SPFlange
         End With
 
     End Function
+
+    ''' <summary>
+    ''' Draws the detailed view: the section of the ring above the bore, from InsideDiameter out to
+    ''' Diameter, at 1.5 times size, with the land, hub, lap ring and gasket facing, one bolt hole
+    ''' and its centre line, the hub and ring widths dimensioned above and a bolting note below. X is
+    ''' the left edge and Y the middle of the view, so the section fills the XSize by YSize box that
+    ''' the detailed view reports. The hub is always on the left and the facing on the right. X
+    ''' moves on by XSize.
+    ''' </summary>
+    Private Sub DrawDetailedView(ByRef X As Single, ByRef Y As Single)
+        Const F As Single = 1.5
+        Dim R0, RMid, ROut, RFace, RBolt, RSeed As Single
+        Dim Land, Hub, W, Lap, UFace, G, Ra, Rb, Slant As Single
+        ' 1 where the facing stands proud by G, 0 where it is set back: outside the gasket
+        ' diameter, on the gasket annulus and inside the gasket inside diameter.
+        Dim POut, PAnn, PIn As Single
+        Dim YTop, YV, Conv As Single
+        Dim Size As Short
+        Dim TextStyle As Integer
+        Dim i As Short
+
+        R0 = 0.5 * InsideDiameter
+        ROut = 0.5 * Diameter
+        ' The section is centred on Y at mid-depth of the ring.
+        RMid = 0.5 * (R0 + ROut)
+        Land = HubLandLength
+        Hub = HubWidth
+        W = Width
+        Lap = LapFlangeThickness
+        If Lap > 0.0001 And LapFlangeDiameter > 0.0001 Then RFace = 0.5 * LapFlangeDiameter Else RFace = ROut
+        UFace = Land + Hub + W + Lap
+        ' The facing depth follows the XSize rule: none for "(1)"/"(1a)" types or a flat face.
+        G = 0
+        If (InStr(FlangeTypeString, "(1)") = 0) And (InStr(FlangeTypeString, "(1a)") = 0) And
+                GasketFacingType <> mEnums.eGasketFacingType.gFlatFace Then
+            G = GasketFacingDepth
+        End If
+        ' A gasket diameter outside the face falls back to the whole face, and an inside diameter
+        ' outside the gasket falls back to the bore.
+        Ra = 0.5 * GasketDiameter
+        If Ra <= R0 Or Ra > RFace Then Ra = RFace
+        Rb = 0.5 * GasketInsideDiameter
+        If Rb < R0 Or Rb > Ra Then Rb = R0
+        Slant = 0
+        Select Case GasketFacingType
+            Case mEnums.eGasketFacingType.gRaisedFace
+                POut = 0 : PAnn = 1 : PIn = 1
+            Case mEnums.eGasketFacingType.gRecessed
+                POut = 1 : PAnn = 0 : PIn = 0
+            Case mEnums.eGasketFacingType.gTongue
+                POut = 0 : PAnn = 1 : PIn = 0
+            Case mEnums.eGasketFacingType.gGrooved
+                POut = 1 : PAnn = 0 : PIn = 1
+            Case Else
+                ' Ring joints: a groove on the gasket annulus whose walls lean in by 23 degrees.
+                ' A flat face has G = 0, so its outline comes out flat whatever is set here.
+                POut = 1 : PAnn = 0 : PIn = 1
+                Slant = Min(G * Tan(Pi * 23 / 180.0#), 0.25 * (Ra - Rb))
+        End Select
+
+        ' The outline is built as (axial, radius) pairs from the land end along the outside,
+        ' round the facing and back along the bore, then mapped to the drawing.
+        XPT(0) = 0 : YPT(0) = R0
+        XPT(1) = 0 : YPT(1) = R0 + Thickness1
+        XPT(2) = Land : YPT(2) = R0 + Thickness1
+        XPT(3) = Land + Hub : YPT(3) = R0 + Thickness2
+        XPT(4) = Land + Hub : YPT(4) = ROut
+        XPT(5) = Land + Hub + W : YPT(5) = ROut
+        XPT(6) = Land + Hub + W : YPT(6) = RFace
+        XPT(7) = UFace + G * POut : YPT(7) = RFace
+        XPT(8) = UFace + G * POut : YPT(8) = Ra
+        XPT(9) = UFace + G * PAnn : YPT(9) = Ra - Slant
+        XPT(10) = UFace + G * PAnn : YPT(10) = Rb + Slant
+        XPT(11) = UFace + G * PIn : YPT(11) = Rb
+        XPT(12) = UFace + G * PIn : YPT(12) = R0
+        XPT(13) = 0 : YPT(13) = R0
+        For i = 0 To 13
+            XPT(i) = X + F * XPT(i)
+            YPT(i) = Y + F * (YPT(i) - RMid)
+        Next i
+
+        With Details
+            .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
+            Utils.DrawPolyLine(14, XPT, YPT)
+            ' The lap ring is parted from the ring behind it.
+            If Lap > 0.0001 Then
+                Utils.DrawLine(XPT(5), YPT(0), XPT(6), YPT(6))
+            End If
+
+            ' One bolt hole cut through the ring at the bolt circle, with its centre line running
+            ' Scale10 past both faces.
+            RSeed = RMid
+            If NumberOfBolts > 0 And BoltCircleDiameter > 0.0001 Then
+                RBolt = 0.5 * BoltCircleDiameter
+                Utils.DrawLine(XPT(4), Y + F * (RBolt - 0.5 * BoltHoleDiameter - RMid), XPT(5), Y + F * (RBolt - 0.5 * BoltHoleDiameter - RMid))
+                Utils.DrawLine(XPT(4), Y + F * (RBolt + 0.5 * BoltHoleDiameter - RMid), XPT(5), Y + F * (RBolt + 0.5 * BoltHoleDiameter - RMid))
+                Utils.DashLine(XPT(4) - .Scale10, Y + F * (RBolt - RMid), XPT(5) + .Scale10, Y + F * (RBolt - RMid))
+                RSeed = 0.5 * (R0 + RBolt - 0.5 * BoltHoleDiameter)
+            End If
+            ' The fill seed sits in the ring, between the bore and the bolt hole.
+            If m_Filled Then
+                Utils.AddFillDetails(X + F * (Land + Hub + 0.5 * W), Y + F * (RSeed - RMid), m_FillColour)
+            End If
+
+            ' Ring and hub widths are dimensioned side by side, 4 * Scale10 above the ring, as the
+            ' cylinder's section view does.
+            Size = 2 * .Scale10
+            TextStyle = Utils.CreateAndSelectFontSize(Size, 0, Nothing)
+            YTop = YPT(4)
+            YV = YTop + 4 * .Scale10
+            Utils.HorizontalDimension(XPT(4), XPT(5), YV, W, Size, True, "", True, YTop + .Scale10)
+            ' The hub's extension lines start above its large end, clear of the hub section.
+            If Hub > 0.0001 Then
+                Utils.HorizontalDimension(XPT(2), XPT(3), YV, Hub, Size, True, "", True, Max(YPT(2), YPT(3)) + .Scale10)
+            End If
+            ' Bolting note under the bore line, in inches for unit system 2 and mm otherwise.
+            If NumberOfBolts > 0 Then
+                If .Units = 2 Then Conv = 1 / 25.4 Else Conv = 1
+                Utils.WriteTextAlign(0, 0, XPT(0), YPT(0) - 2 * .Scale10, XPT(0), YPT(0) - 2 * .Scale10,
+                    String.Format("{0} holes {1:F1} on {2:F1} bolt circle", NumberOfBolts, BoltHoleDiameter * Conv, BoltCircleDiameter * Conv))
+            End If
+            If Not .DXF Then .Drawing.ObjectDelete(TextStyle)
+        End With
+
+        ' X moves past the whole section, the XSize of this view.
+        X = X + F * (UFace + G)
+    End Sub
 
 #End Region 'Class Methods
 

@@ -134,23 +134,23 @@ Friend Class SPGeneralData
     ''' The ISPData_ members below have empty bodies. Getters return the type default (0, False or
     ''' Nothing) and setters discard the value.
     ''' </summary>
-    Private Property ISPData_Angle() As Single
+    Private Property ISPData_Angle() As Single Implements _ISPData.Angle
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private ReadOnly Property ISPData_BaffleProperties() As BaffleProperties
+    Private ReadOnly Property ISPData_BaffleProperties() As BaffleProperties Implements _ISPData.BaffleProperties
         Get
         End Get
     End Property
-    Private Property ISPData_BellowsDiameter() As Single
+    Private Property ISPData_BellowsDiameter() As Single Implements _ISPData.BellowsDiameter
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_BellowsThickness() As Single
+    Private Property ISPData_BellowsThickness() As Single Implements _ISPData.BellowsThickness
         Get
         End Get
         Set(ByVal Value As Single)
@@ -163,67 +163,67 @@ Friend Class SPGeneralData
         Get
         End Get
     End Property
-    Private Property ISPData_ChannelsideHubLength() As Single
+    Private Property ISPData_ChannelsideHubLength() As Single Implements _ISPData.ChannelsideHubLength
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_ChannelsideSpigotDepth() As Single
+    Private Property ISPData_ChannelsideSpigotDepth() As Single Implements _ISPData.ChannelsideSpigotDepth
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_ChannelsideWeldedJointType() As String
+    Private Property ISPData_ChannelsideWeldedJointType() As String Implements _ISPData.ChannelsideWeldedJointType
         Get
         End Get
         Set(ByVal Value As String)
         End Set
     End Property
-    Private Property ISPData_Clearance() As Single
+    Private Property ISPData_Clearance() As Single Implements _ISPData.Clearance
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_ComponentName() As String
+    Private Property ISPData_ComponentName() As String Implements _ISPData.ComponentName
         Get
         End Get
         Set(ByVal Value As String)
         End Set
     End Property
-    Private Property ISPData_Concentric() As Boolean
+    Private Property ISPData_Concentric() As Boolean Implements _ISPData.Concentric
         Get
         End Get
         Set(ByVal Value As Boolean)
         End Set
     End Property
-    Private Property ISPData_CrownRadius() As Single
+    Private Property ISPData_CrownRadius() As Single Implements _ISPData.CrownRadius
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_Density() As Single
+    Private Property ISPData_Density() As Single Implements _ISPData.Density
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_Diameter() As Single
+    Private Property ISPData_Diameter() As Single Implements _ISPData.Diameter
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_DishedHeadType() As Short
+    Private Property ISPData_DishedHeadType() As Short Implements _ISPData.DishedHeadType
         Get
         End Get
         Set(ByVal Value As Short)
         End Set
     End Property
-    Private Property ISPData_ExchangerOrientation() As String
+    Private Property ISPData_ExchangerOrientation() As String Implements _ISPData.ExchangerOrientation
         Get
         End Get
         Set(ByVal Value As String)
@@ -249,25 +249,25 @@ Friend Class SPGeneralData
         Get
         End Get
     End Property
-    Private Property ISPData_FlatHead() As Boolean
+    Private Property ISPData_FlatHead() As Boolean Implements _ISPData.FlatHead
         Get
         End Get
         Set(ByVal Value As Boolean)
         End Set
     End Property
-    Private Property ISPData_FlatHeadSetInDistance() As Single
+    Private Property ISPData_FlatHeadSetInDistance() As Single Implements _ISPData.FlatHeadSetInDistance
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_FlatHeadType() As Short
+    Private Property ISPData_FlatHeadType() As Short Implements _ISPData.FlatHeadType
         Get
         End Get
         Set(ByVal Value As Short)
         End Set
     End Property
-    Private Property ISPData_FlatHeadWidth() As Single
+    Private Property ISPData_FlatHeadWidth() As Single Implements _ISPData.FlatHeadWidth
         Get
         End Get
         Set(ByVal Value As Single)
@@ -282,7 +282,7 @@ Friend Class SPGeneralData
             ISPData_GeneralDataProperties = m_GeneralDataProperties
         End Get
     End Property
-    Private Property ISPData_Height() As Single
+    Private Property ISPData_Height() As Single Implements _ISPData.Height
         Get
         End Get
         Set(ByVal Value As Single)
@@ -298,31 +298,31 @@ Friend Class SPGeneralData
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_KnuckleRadius() As Single
+    Private Property ISPData_KnuckleRadius() As Single Implements _ISPData.KnuckleRadius
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_LargeDiameter() As Single
+    Private Property ISPData_LargeDiameter() As Single Implements _ISPData.LargeDiameter
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_Length() As Single
+    Private Property ISPData_Length() As Single Implements _ISPData.Length
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_Location() As Single
+    Private Property ISPData_Location() As Single Implements _ISPData.Location
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_NetThickness() As Single
+    Private Property ISPData_NetThickness() As Single Implements _ISPData.NetThickness
         Get
         End Get
         Set(ByVal Value As Single)
@@ -347,13 +347,13 @@ Friend Class SPGeneralData
     ''' <summary>
     ''' Returns Nothing for every PropertyIdentification, and assignments are dropped.
     ''' </summary>
-    Private Property ISPData_DataProperty(ByVal PropertyIdentification As String) As Object
+    Private Property ISPData_DataProperty(ByVal PropertyIdentification As String) As Object Implements _ISPData.Item
         Get
         End Get
         Set(ByVal Value As Object)
         End Set
     End Property
-    Private Property ISPData_ReinforcingPad() As Boolean
+    Private Property ISPData_ReinforcingPad() As Boolean Implements _ISPData.ReinforcingPad
         Get
         End Get
         Set(ByVal Value As Boolean)
@@ -363,31 +363,31 @@ Friend Class SPGeneralData
         Get
         End Get
     End Property
-    Private Property ISPData_ShellsideHubLength() As Single
+    Private Property ISPData_ShellsideHubLength() As Single Implements _ISPData.ShellsideHubLength
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_ShellsideJointType() As Short
+    Private Property ISPData_ShellsideJointType() As Short Implements _ISPData.ShellsideJointType
         Get
         End Get
         Set(ByVal Value As Short)
         End Set
     End Property
-    Private Property ISPData_ShellsideSpigotDepth() As Single
+    Private Property ISPData_ShellsideSpigotDepth() As Single Implements _ISPData.ShellsideSpigotDepth
         Get
         End Get
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_ShellsideWeldedJointType() As String
+    Private Property ISPData_ShellsideWeldedJointType() As String Implements _ISPData.ShellsideWeldedJointType
         Get
         End Get
         Set(ByVal Value As String)
         End Set
     End Property
-    Private Property ISPData_Standout() As Single
+    Private Property ISPData_Standout() As Single Implements _ISPData.Standout
         Get
         End Get
         Set(ByVal Value As Single)
@@ -397,7 +397,7 @@ Friend Class SPGeneralData
         Get
         End Get
     End Property
-    Private Property ISPData_Thickness() As Single
+    Private Property ISPData_Thickness() As Single Implements _ISPData.Thickness
         Get
         End Get
         Set(ByVal Value As Single)
@@ -407,7 +407,7 @@ Friend Class SPGeneralData
         Get
         End Get
     End Property
-    Private Property ISPData_UnsupportedLength() As Single
+    Private Property ISPData_UnsupportedLength() As Single Implements _ISPData.UnsupportedLength
         Get
         End Get
         Set(ByVal Value As Single)
@@ -425,13 +425,13 @@ Friend Class SPGeneralData
         Set(ByVal Value As Single)
         End Set
     End Property
-    Private Property ISPData_WeldedTo() As Short
+    Private Property ISPData_WeldedTo() As Short Implements _ISPData.WeldedTo
         Get
         End Get
         Set(ByVal Value As Short)
         End Set
     End Property
-    Private Property ISPData_Width() As Single
+    Private Property ISPData_Width() As Single Implements _ISPData.Width
         Get
         End Get
         Set(ByVal Value As Single)

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ATVDrawUtils
 Imports ATVDB2Exchanger
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 
 ''' <summary>
 ''' A single nozzle on a shell-and-tube exchanger. It keeps the nozzle, pad and belt records, draws
@@ -317,7 +317,7 @@ Friend Class SPNozzle
     End Set
   End Property
 
-  Private Property Identification() As String Implements _ISPComponent.Identification
+  Friend Property Identification() As String Implements _ISPComponent.Identification
     Get
       Identification = m_Identification
     End Get
@@ -1307,7 +1307,7 @@ Friend Class SPNozzle
     End Get
   End Property
 
-  Private Property Data(ByVal PropertyIdentification As String) As Object Implements _ISPData.Data
+  Private Property Data(ByVal PropertyIdentification As String) As Object Implements _ISPData.Item
     Get
     End Get
     Set(ByVal Value As Object)
@@ -1963,7 +1963,7 @@ Friend Class SPNozzle
 
   End Function
 
-  Private Function Draw(ByRef X As Single, ByRef Y As Single) As Integer Implements _ISPComponent.Draw
+  Friend Function Draw(ByRef X As Single, ByRef Y As Single) As Integer Implements _ISPComponent.Draw
 
     ' Any weld target containing "dished head" is drawn axially. Everything else is drawn radially
     ' on a cylinder or cone.

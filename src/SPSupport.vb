@@ -1,10 +1,11 @@
+Imports ATVDrawUtils
 ''' <summary>
 ''' Draws one saddle support on the exchanger drawing. The public properties are in mm, while the
 ''' SaddleSupportProperties behind them hold metres. ISPData Location and Standout are also in
 ''' metres, read from TrueLocation and Standout.
 ''' </summary>
 Friend Class SPSupport
-    Implements _ISPComponent, _ISPData
+    Implements _ISPComponent, _ISPData, _ISPDraw
 
     ''' <summary>
     ''' Holds lengths in metres and angles in degrees. Each mm property multiplies or divides by
@@ -2285,5 +2286,21 @@ Friend Class SPSupport
         End If   'Check if we are drawing a support
 
     End Sub
+
+    Private m_DrawingView As STDrawings.eComponentDrawingView
+
+    Private Property _ISPDraw_DrawingView() As STDrawings.eComponentDrawingView Implements _ISPDraw.DrawingView
+        Get
+            Return m_DrawingView
+        End Get
+        Set(ByVal Value As STDrawings.eComponentDrawingView)
+            m_DrawingView = Value
+        End Set
+    End Property
+
+    Private Function _ISPDraw_Draw() As Integer Implements _ISPDraw.Draw
+        'delegate to the central routine
+        ComponentDrawingRoutines.DrawComponent(Me)
+    End Function
 
 End Class

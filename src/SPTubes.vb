@@ -569,11 +569,11 @@ Friend Class SPTubes
 
     End Set
   End Property
-  Private ReadOnly Property _ISPData_TubeProperties() As TubeProperties Implements _ISPData.TubeProperties
+  Friend ReadOnly Property TubeProperties() As TubeProperties Implements _ISPData.TubeProperties
     Get
       ' Returns the live instance rather than a copy. Writes through it skip the millimetre
       ' conversion, so they must be in metres.
-      _ISPData_TubeProperties = m_TubeProperties
+      TubeProperties = m_TubeProperties
     End Get
   End Property
   Private Property _ISPData_UnsupportedLength() As Single Implements _ISPData.UnsupportedLength

@@ -1,17 +1,15 @@
 Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 Imports System.Xml.Serialization
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 Imports AspenTech.EDR.Infrastructure.Adapter
-Imports AspenTech.EDR.Infrastructure.Interfaces
+Imports BelneLia.EDR.Infrastructure.Interfaces
 Imports TubeLayoutDataEditor
 
 Partial Public Class STDrawings
     Inherits System.Windows.Controls.UserControl
 
 #Region "Control Variables"
-
-    Public WithEvents Diagram As DrawingBox
 
 #End Region
 
@@ -27,6 +25,20 @@ Partial Public Class STDrawings
         Set(ByVal Value As Short)
             ' Any nonzero value counts as changed.
             colEnv.ElementAt(DimensionIndex).Value.Changed = CBool(Value)
+        End Set
+    End Property
+
+    Private m_DimensionformateFlag(10) As Short
+    ''' <summary>
+    ''' Format flag of a box in the change-dimensions table, by its dimension index 0 to 10
+    ''' (-1 once the user has edited the box, 0 if not)
+    ''' </summary>
+    Friend Property DimensionformateFlag(ByVal DimensionIndex As Short) As Short
+        Get
+            Return m_DimensionformateFlag(DimensionIndex)
+        End Get
+        Set(ByVal Value As Short)
+            m_DimensionformateFlag(DimensionIndex) = Value
         End Set
     End Property
 
@@ -234,8 +246,9 @@ Partial Public Class STDrawings
         End If
 
         'set the metafilename to the DXF name.
-        gsMetaFileName = sDXFFilename
-        DrawSubroutines.Details.DXF = True
+        gsDXFFilename = sDXFFilename
+        gsMetaFileName = gsDXFFilename
+        giDXF = True
 
         ' Display types other than the three listed write nothing but still return 0.
         Select Case m_DisplayType
@@ -251,7 +264,8 @@ Partial Public Class STDrawings
 
         'clear the metafilename
         gsMetaFileName = Nothing
-        DrawSubroutines.Details.DXF = False
+        gsDXFFilename = ""
+        giDXF = False
 
         ' False converts to 0, so every path returns zero.
         Return False

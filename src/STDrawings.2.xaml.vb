@@ -46,6 +46,9 @@ Partial Public Class STDrawings
         dxfTitleBox
         dxfTitleText
         dxfShroud
+        dxfCenterLine
+        dxfVTypeRear
+        dxfHoldProcessDimensions
     End Enum
 
     ''' <summary>
@@ -78,9 +81,9 @@ Partial Public Class STDrawings
     Public Delegate Sub TubeLayoutComponentHighLightedEventHandler(Sender As Object, e As TubeLayoutComponentHighLightedEventArgs)
     Public Delegate Sub DimensionChangedEventHandler(ByVal Sender As Object, ByVal e As DimensionChangedEventArgs)
     Public Delegate Sub MouseClickEventHandler(ByVal Sender As Object, ByVal e As MouseClickEventArgs)
-    Public Delegate Sub ShellZoomChangedEventHandler(ByVal Sender As Object, ByVal e As Infrastructure.Events.ShellZoomChangedEventArgs)
+    Public Delegate Sub ShellZoomChangedEventHandler(ByVal Sender As Object, ByVal e As ShellZoomChangedEventArgs)
 
-    Public Event ShellZoomChanged As ShellZoomChangedEventHandler Implements Interfaces.IShellZoomable.ShellZoomChanged
+    Public Event ShellZoomChanged As Interfaces.ShellZoomChangedEventHandler Implements Interfaces.IShellZoomable.ShellZoomChanged
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 #End Region
 
@@ -95,13 +98,13 @@ Partial Public Class STDrawings
         ' is written. The first data-source nozzle (index 0) feeds database nozzle 1.
         If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate.Count = 1 Then
             Dim j As Integer = 1
-            ' Each of the five values is divided by 1000 and stored as a user-sourced value.
-            ' For example, 6 becomes 0.006.
+            ' The four lengths are divided by 1000 and stored as user-sourced values; for
+            ' example, 6 becomes 0.006. The angle is stored unscaled, as the loader reads it.
             SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate(1).thicknessValue(ATVDB2Exchanger._IDataItem.eDataSource.dsUser) = SpUserControl.DataSource.colShellNozzles(j - 1).ImpingementPlateThickness / 1000
             SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate(1).width.Value(ATVDB2Exchanger._IDataItem.eDataSource.dsUser) = SpUserControl.DataSource.colShellNozzles(j - 1).ImpingementPlateDiameter / 1000
             SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate(1).CentrePosition.xValue(ATVDB2Exchanger._IDataItem.eDataSource.dsUser) = SpUserControl.DataSource.colShellNozzles(j - 1).ImpingementPlateXPosition / 1000
             SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate(1).CentrePosition.yValue(ATVDB2Exchanger._IDataItem.eDataSource.dsUser) = SpUserControl.DataSource.colShellNozzles(j - 1).ImpingementPlateYPosition / 1000
-            SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate(1).degreesFromVerticalValue(ATVDB2Exchanger._IDataItem.eDataSource.dsUser) = SpUserControl.DataSource.colShellNozzles(j - 1).ImpingementPlateDegreesFromVertical / 1000
+            SpUserControl.DBSys2Exchanger.HXShell.Nozzle(1).ImpingementPlate(1).degreesFromVerticalValue(ATVDB2Exchanger._IDataItem.eDataSource.dsUser) = SpUserControl.DataSource.colShellNozzles(j - 1).ImpingementPlateDegreesFromVertical
         End If
 
     End Function
@@ -419,10 +422,9 @@ Partial Public Class STDrawings
             .Units = CShort(m_DataSource.ExchangerUnits)
             .DiagnosticFile = -1
             .WeightsFile = -1
-            ' Copies layers 1 to 12 only. dxfShroud comes after dxfTitleText and is not
-            ' copied.
-            For idx As eDXFLayer = eDXFLayer.dxfDimensions To eDXFLayer.dxfTitleText
-                .Layer(idx) = m_DXFLayer(idx)
+            ' Copies every layer from dxfDimensions up to 20, as DrawPicture does.
+            For idx As eDXFLayer = eDXFLayer.dxfDimensions To 20
+                .DXFLayer(idx) = m_DXFLayer(idx)
             Next
             .xAdd = 0
             .yAdd = 0
@@ -450,6 +452,7 @@ Partial Public Class STDrawings
                 giDXF = True
                 Drawing.DXF = -1
             Else
+                Drawing.DXF = 0
                 If gsMetaFileName = "" Then
                     If ghmf Then Drawing.DeleteFile(ghmf)
                 End If
@@ -520,7 +523,7 @@ Partial Public Class STDrawings
     Private Sub OnMouseRightButtonDown(sender As Object, e As MouseButtonEventArgs) Handles ZDiagram.MouseRightButtonDown
         ' Right clicks are ignored while printing.
         If m_bPrinting Then Return
-        drawingBox_MouseRightButtonDown(sender, e)
+        ' MouseClickHandler raises MouseClick itself when the click goes to the host.
         MouseClickHandler(sender, e)
     End Sub
 
@@ -569,7 +572,7 @@ Partial Public Class STDrawings
         ' The flag is held only while ShellZoomChanged is raised. If the host calls back into
         ' Zoom, that call returns at once instead of applying the same zoom again.
         m_bIgnoreShellZoom = True
-        RaiseEvent ShellZoomChanged(Me, New Infrastructure.Events.ShellZoomChangedEventArgs(newZoomFactor))
+        RaiseEvent ShellZoomChanged(Me, New ShellZoomChangedEventArgs(newZoomFactor))
         m_bIgnoreShellZoom = False
     End Sub
 

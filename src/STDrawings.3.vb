@@ -6,7 +6,7 @@ Imports ATVDB2Exchanger
 Imports AspenTech.EDR.Resources.Tools
 Imports ATVDrawUtils
 Imports AspenTech.EDR.Resources
-Imports AspenTech.EDR.Infrastructure.Interfaces
+Imports BelneLia.EDR.Infrastructure.Interfaces
 Imports AspenTech.EDR.Infrastructure.Constants
 
 Partial Public Class STDrawings

@@ -68,6 +68,7 @@ Partial Public Class STDrawings
         dtGIF = 8
         dtTIFF = 9
         dtWMP = 10
+        dtShellInWord = 11
     End Enum
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports AspenTech.EDR.Infrastructure.Interfaces
+Imports BelneLia.EDR.Infrastructure.Interfaces
 Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Input
@@ -10,7 +10,7 @@ Imports System.Windows.Media
 
 Imports AspenTech.DataAbstract
 
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 
 Imports ATVDrawUtils.Utility
 Imports ATVDrawUtils.EDRDrawMode
@@ -262,7 +262,7 @@ Partial Public Class STDrawings
 			colEnv.Clear()
 			colFillDetails.Clear()
 			TidyFonts(colFonts)
-			giDXF = Details.DXF
+			Details.DXF = giDXF
 
 			Try
 
@@ -380,10 +380,10 @@ Partial Public Class STDrawings
 			End Select
 		End If
 
-		If bExcel And e.LeftButton = Windows.Input.MouseButtonState.Pressed And (MouseX < Diagram.ScaleLeft Or MouseY < Diagram.ScaleTop + Diagram.ClientRectangle.Height Or MouseX > Diagram.ScaleLeft + Diagram.ClientRectangle.Width Or MouseY > Diagram.ScaleTop) Then
+		If bExcel And e.LeftButton = System.Windows.Input.MouseButtonState.Pressed And (MouseX < Diagram.ScaleLeft Or MouseY < Diagram.ScaleTop + Diagram.ClientRectangle.Height Or MouseX > Diagram.ScaleLeft + Diagram.ClientRectangle.Width Or MouseY > Diagram.ScaleTop) Then
 			Diagram.Line(XS, YS, XL, YL, LineMode.Hollow)
 			Diagram.OLEDrag()
-		ElseIf iBox = 1 And e.LeftButton = Windows.Input.MouseButtonState.Pressed Then
+		ElseIf iBox = 1 And e.LeftButton = System.Windows.Input.MouseButtonState.Pressed Then
 			' XL and YL must hold the last drawn corner, because each move draws the old box again
 			' before the new one.
 			Diagram.DrawMode = 6

@@ -64,9 +64,12 @@ Partial Public Class STDrawings
                         Dim index As Short
                         index = Utils.GetMouseIndex(foundEnv.Key)
                         ' A zero index means the envelope key has no editable dimension, so
-                        ' nothing opens.
+                        ' the component's own dimensions are shown instead.
                         If index Then
                             Mouse_Change_Dimensions(seleml, index, Me, Diagram, FindParent(), Xx, YY, gsDecimalPoint, gsThousandSep, m_DataSource.colStatHeadNozzles, m_DataSource.colShellNozzles, m_DataSource.colRearHeadNozzles, m_DataSource.colSupports, oMechEventHandler, oMechLabelledValue, foundEnv, m_DataSource, aMouseChDimen)
+                        Else
+                            afComponentDimensions = New fComponentDimensions
+                            Component_Dimensions(index, Xx, YY, Diagram, FindParent(), foundEnv, afComponentDimensions)
                         End If
                     Case eSPDisplayType.spdtTubeLayout
                         e.Handled = True
@@ -103,9 +106,9 @@ Partial Public Class STDrawings
                             afMenus.Y = YY
                             ' The "view data" entry is shown only when the parent is an SpDisplay.
                             If Me.ParentTypeName() = "SpDisplay" Then
-                                afMenus.mnu_ViewTubeLineData.Visibility = Windows.Visibility.Visible
+                                afMenus.mnu_ViewTubeLineData.Visibility = System.Windows.Visibility.Visible
                             Else
-                                afMenus.mnu_ViewTubeLineData.Visibility = Windows.Visibility.Collapsed
+                                afMenus.mnu_ViewTubeLineData.Visibility = System.Windows.Visibility.Collapsed
                             End If
 
 
@@ -140,9 +143,9 @@ Partial Public Class STDrawings
                             afMenus.Y = YY
 
                             If Me.ParentTypeName() = "SpDisplay" Then
-                                afMenus.mnu_ViewTieRodData.Visibility = Windows.Visibility.Visible
+                                afMenus.mnu_ViewTieRodData.Visibility = System.Windows.Visibility.Visible
                             Else
-                                afMenus.mnu_ViewTieRodData.Visibility = Windows.Visibility.Collapsed
+                                afMenus.mnu_ViewTieRodData.Visibility = System.Windows.Visibility.Collapsed
                             End If
 
                             PopupMenu(afMenus.mnu_TieRods)
@@ -454,7 +457,7 @@ Partial Public Class STDrawings
     ''' <summary>
     ''' The return value is never set, so callers always get 0.
     ''' </summary>
-    Private Function SetupFlags(ByRef iDiagnosticFile As Short) As Integer
+    Private Function SetupFlags(Optional ByRef iDiagnosticFile As Short = -1) As Integer
 
         ' Set-up the flags for the drawing functions
         Flags.Visible = giVisible
@@ -502,7 +505,9 @@ Partial Public Class STDrawings
     Public Function ChangeDimensions() As Integer
 
         ' The editor gets the live nozzle and support collections, so its changes apply to
-        ' m_DataSource directly. Display(0) afterwards redraws with them.
+        ' m_DataSource directly. Display(0) afterwards redraws with them. A closed window cannot
+        ' be shown again, so each call opens a new one.
+        aChangeDimen = New ChangeDimen
         aChangeDimen.SpUserControl = Me
         aChangeDimen.DataSource = m_DataSource
         ' m_DataSource must be set before this call, or these property reads fail.
@@ -528,6 +533,7 @@ Partial Public Class STDrawings
         ' The dialog opens only when there are messages. NumberOfErrors alone does not show it.
         If ExchErrors.NumberOfMessages Then
 
+            aErrorMessages = New ErrorMessages
             aErrorMessages.SpExchErrors = ExchErrors
             aErrorMessages.ShowDialog()
 
@@ -629,6 +635,7 @@ Partial Public Class STDrawings
 
         ' The comparison runs against m_DataSource using the afEndLengths form. The return value
         ' is always 0.
+        afEndLengths = New fEndLengths
         Compare_Endlengths(Me, oMechEventHandler, oMechLabelledValue, m_DataSource, afEndLengths)
     End Function
 

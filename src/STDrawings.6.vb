@@ -3,14 +3,13 @@ Imports ATVDrawUtils
 Imports ATVTubeLayoutDataEditor
 Imports ATVTubeLayoutDataEditor.HelperClass
 Imports System.Windows.Markup
-Imports AspenTech.EDR.Infrastructure.Interfaces
+Imports BelneLia.EDR.Infrastructure.Interfaces
 
 
 Partial Public Class STDrawings
     Inherits System.Windows.Controls.UserControl
     Implements IShellZoomable
     Implements INotifyPropertyChanged
-    Implements IComponentConnector
 
     Friend Function Create_BaffleLayout() As Integer
 
@@ -137,21 +136,21 @@ Partial Public Class STDrawings
                 Vertical = False
 
                 If .Exchanger.ShellType = "E" Then
-                    ' Shell nozzle items 1 and 2 are read directly, so E shells need both nozzles
-                    ' in the collection.
-                    If .colShellNozzles.Item(1).Location < .colShellNozzles.Item(2).Location Then
-                        If .colShellNozzles.Item(1).Angle < 0.001 Then
+                    ' The first two shell nozzles (items 0 and 1) are read directly, so E shells
+                    ' need both nozzles in the collection.
+                    If .colShellNozzles.Item(0).Location < .colShellNozzles.Item(1).Location Then
+                        If .colShellNozzles.Item(0).Angle < 0.001 Then
                             dangle2 = 0
                             Vertical = True
                         End If
                     Else
                         ' (Number \ 2) * 2 <> Number tests for an odd baffle count. For example, 5
                         ' \ 2 = 2 and 2 * 2 = 4, which is not 5.
-                        If .colShellNozzles.Item(1).Angle < 0.001 And (.ExchBaffles.Number \ 2) * 2 <> .ExchBaffles.Number Then
+                        If .colShellNozzles.Item(0).Angle < 0.001 And (.ExchBaffles.Number \ 2) * 2 <> .ExchBaffles.Number Then
                             dangle2 = 0
                             Vertical = True
                         End If
-                        If .colShellNozzles.Item(1).Angle > 0.001 And (.ExchBaffles.Number \ 2) * 2 = .ExchBaffles.Number Then
+                        If .colShellNozzles.Item(0).Angle > 0.001 And (.ExchBaffles.Number \ 2) * 2 = .ExchBaffles.Number Then
                             dangle2 = 0
                             Vertical = True
                         End If
@@ -159,11 +158,11 @@ Partial Public Class STDrawings
                 End If
 
                 If .Exchanger.ShellType = "I" Or .Exchanger.ShellType = "J" Then
-                    If .Exchanger.ShellType = "I" And .colShellNozzles.Item(1).Angle < 0.001 Then
+                    If .Exchanger.ShellType = "I" And .colShellNozzles.Item(0).Angle < 0.001 Then
                         dangle2 = 0
                         Vertical = True
                     End If
-                    If .Exchanger.ShellType = "J" And .colShellNozzles.Item(2).Angle < 0.001 Then
+                    If .Exchanger.ShellType = "J" And .colShellNozzles.Item(1).Angle < 0.001 Then
                         dangle2 = 0
                         Vertical = True
                     End If
@@ -230,7 +229,7 @@ Partial Public Class STDrawings
                     MinY = 0.9 * .ExchBaffles.Diameter
                     MaxY = 0.1 * .ExchBaffles.Diameter
                 Else
-                    m_DataSource.ExchBaffles.TierodDiameter = m_TLDataSource.colTierods.Item(1).Diameter
+                    m_DataSource.ExchBaffles.TierodDiameter = m_TLDataSource.colTierods.Item(0).Diameter
                 End If
 
                 ' The BL spaces start as copies of the design spaces and are then adjusted. The
@@ -471,7 +470,7 @@ Partial Public Class STDrawings
                 If .colPassRegions.Count = 1 And .colTubeLines.Count = 1 And .Exchanger.ShellType = "" Then GoTo exitFunction
 
 
-                Readerrcode = TLDrawRoutines.DrawTLPicture(m_DataSource, gsMetaFileName, Drawing, Pens, Flags, .ShellCylinder, .colShellNozzles, .ExchTubes, .colTubeLines, .colTierods, .colBaffleSupportPlates, .colPassRegions, .colSealingStrips, gsLeft, gsTop, gsXSize, gsYSize, colEnv, DrawSubroutines.Details.DXF, CShort(.ExchangerUnits), .colBundleRunners, .colLongitudinalBaffles, .colPPLaneSealingStrips, .KettleCylinder, .Shroud, .Exchanger.ShellType, sInputFile, m_InputJobTitle, Me, m_DXFLayer)
+                Readerrcode = TLDrawRoutines.DrawTLPicture(m_DataSource, gsMetaFileName, Drawing, Pens, Flags, .ShellCylinder, .colShellNozzles, .ExchTubes, .colTubeLines, .colTierods, .colBaffleSupportPlates, .colPassRegions, .colSealingStrips, gsLeft, gsTop, gsXSize, gsYSize, colEnv, giDXF, CShort(.ExchangerUnits), .colBundleRunners, .colLongitudinalBaffles, .colPPLaneSealingStrips, .KettleCylinder, .Shroud, .Exchanger.ShellType, sInputFile, m_InputJobTitle, Me, m_DXFLayer)
 
             End With
         Catch

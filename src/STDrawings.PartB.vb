@@ -49,9 +49,9 @@ Partial Public Class STDrawings
                 index1 += 1
                 ' Writes go to the Session data source. The Update* routines below write to Other
                 ' or to source 1 instead.
-                DBQ.Item(index1).diameter.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = Tierod.Diameter / 1000
-                DBQ.Item(index1).CentrePosition.x.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = Tierod.XPosition / 1000
-                DBQ.Item(index1).CentrePosition.y.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = Tierod.YPosition / 1000
+                DBQ.Item(index1).diameter.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = Tierod.Diameter / 1000
+                DBQ.Item(index1).CentrePosition.x.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = Tierod.XPosition / 1000
+                DBQ.Item(index1).CentrePosition.y.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = Tierod.YPosition / 1000
             Next
         End If
 
@@ -73,11 +73,11 @@ Partial Public Class STDrawings
                             ' changed. Surplus model lines keep their values, and surplus list
                             ' entries are dropped.
                             If index1 = current_index Then
-                                .Item(tubelineIndex).CentrePosition.Item(1).x.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = TubeLine.X1 / 1000
-                                .Item(tubelineIndex).CentrePosition.Item(2).x.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = TubeLine.X2 / 1000
-                                .Item(tubelineIndex).CentrePosition.Item(1).y.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = TubeLine.Y1 / 1000
-                                .Item(tubelineIndex).CentrePosition.Item(2).y.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = TubeLine.Y2 / 1000
-                                .Item(tubelineIndex).tubeLineIdentifier.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = TubeLine.Identifier
+                                .Item(tubelineIndex).CentrePosition.Item(1).x.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = TubeLine.X1 / 1000
+                                .Item(tubelineIndex).CentrePosition.Item(2).x.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = TubeLine.X2 / 1000
+                                .Item(tubelineIndex).CentrePosition.Item(1).y.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = TubeLine.Y1 / 1000
+                                .Item(tubelineIndex).CentrePosition.Item(2).y.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = TubeLine.Y2 / 1000
+                                .Item(tubelineIndex).tubeLineIdentifier.Value(ATVDB2Exchanger._IDataItem.eDataSource.Session) = TubeLine.Identifier
                             End If
                         Next
                     End With
@@ -131,12 +131,7 @@ Partial Public Class STDrawings
 
             End If
 
-            Return DrawOutletAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, t_DataSource.Exchanger, colEnv, t_DataSource.ExchangerUnits,
-                        DXF, t_DataSource.StationaryHeadCylinder, t_DataSource.RearHeadCylinder, t_DataSource.OutletChannelDishedHead, t_DataSource.VTypeOutlet,
-                             t_DataSource.colStatHeadNozzles, t_DataSource.colShellNozzles, t_DataSource.colRearHeadNozzles, t_DataSource.OutletCoverPlate,
-                             t_DataSource.colFlanges, t_DataSource.ExchDim, colFonts, t_DataSource.ExchTubes, t_DataSource.ExchBaffles, t_DataSource.OutletTubesheet,
-                             t_DataSource.ShellCylinder, NozzleHeight, t_DataSource.FloatingDish, t_DataSource.ShellInletCylinder, t_DataSource.FloatingDishToShellClearance,
-                                    t_DataSource.WeirPlate, m_DXFLayer, gsLeft, gsTop, gsXSize, gsYSize, colFillDetails)
+            Return DrawInletAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, colEnv, DXF, colFonts, NozzleHeight, m_DXFLayer, gsLeft, gsTop, gsXSize, gsYSize, colFillDetails)
         Catch ex As Exception
             ' The cursor is reset and fonts are tidied before the error is rethrown to the caller.
             Application.Current.MainWindow.Cursor = System.Windows.Input.Cursors.Arrow
@@ -399,7 +394,7 @@ Partial Public Class STDrawings
     Public Function CreateImpingementPlate(ByRef SpUserControl As STDrawings)
         'Used to create new impingement plate subgroups in new plate
         For NozNo = 1 To SpUserControl.DBSys2Exchanger.HXShell.Nozzle.Count
-            If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(NozNo).NozzleUse.useTypeValue(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = ATVDB2Exchanger.ExchangerPackage.NozzleUseType.Straight_Cut_Tubesheet Then
+            If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(NozNo).NozzleUse.useTypeValue(ATVDB2Exchanger._IDataItem.eDataSource.Session) = ATVDB2Exchanger.ExchangerPackage.NozzleUseType.Straight_Cut_Tubesheet Then
                 If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(NozNo).ImpingementPlate.Count < 1 Then
                     Dim myNozzles = SpUserControl.DBSys2Exchanger.HXShell.Nozzle
                     myNozzles(NozNo).CreateSubGroup("ImpingementPlate")
@@ -457,7 +452,7 @@ Partial Public Class STDrawings
     Public Function DeleteImpingementPlate(ByRef SpUserControl As STDrawings)
         'Delete Impingement Plate
         For NozNo = 1 To SpUserControl.DBSys2Exchanger.HXShell.Nozzle.Count
-            If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(NozNo).NozzleUse.useTypeValue(BelneLia.EDR.Data.DataItemBase.eDataSource.Session) = ATVDB2Exchanger.ExchangerPackage.NozzleUseType.Straight_Cut_Tubesheet Then
+            If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(NozNo).NozzleUse.useTypeValue(ATVDB2Exchanger._IDataItem.eDataSource.Session) = ATVDB2Exchanger.ExchangerPackage.NozzleUseType.Straight_Cut_Tubesheet Then
 
                 If SpUserControl.DBSys2Exchanger.HXShell.Nozzle(NozNo).ImpingementPlate.Count > 0 Then
                     Dim myNozzles = SpUserControl.DBSys2Exchanger.HXShell.Nozzle
@@ -584,9 +579,9 @@ Partial Public Class STDrawings
             ' A Short index limits this to 32767 tie rods.
             For index As Short = 1 To .Count
                 ' Writes go to the Other data source, not Session as in SaveChangedTubeLayoutData.
-                .Item(index).diameter.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Other) = SpUserControl.DataSource.colTierods(index - 1).Diameter / 1000
-                .Item(index).CentrePosition.x.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Other) = SpUserControl.DataSource.colTierods(index - 1).XPosition / 1000
-                .Item(index).CentrePosition.y.Value(BelneLia.EDR.Data.DataItemBase.eDataSource.Other) = SpUserControl.DataSource.colTierods(index - 1).YPosition / 1000
+                .Item(index).diameter.Value(ATVDB2Exchanger._IDataItem.eDataSource.Other) = SpUserControl.DataSource.colTierods(index - 1).Diameter / 1000
+                .Item(index).CentrePosition.x.Value(ATVDB2Exchanger._IDataItem.eDataSource.Other) = SpUserControl.DataSource.colTierods(index - 1).XPosition / 1000
+                .Item(index).CentrePosition.y.Value(ATVDB2Exchanger._IDataItem.eDataSource.Other) = SpUserControl.DataSource.colTierods(index - 1).YPosition / 1000
             Next
         End With
     End Function

@@ -35,16 +35,16 @@ Partial Public Class STDrawings
     Private m_bIgnoreShellZoom As Boolean
     Dim m_bPrinting As Boolean
     Dim m_DataSource As SPDataset
-    Private WithEvents afMenus As fMenus
+    Private WithEvents afMenus As New fMenus
     Dim m_TubeLayoutDataSource As SPDataset
     Dim m_TLDataSource As SPDataset
     Dim m_OldDBSys2Exchanger As ATVDB2Exchanger.Exchanger
     Dim m_DBSys2Exchanger As ATVDB2Exchanger.Exchanger
-    Dim aChangeDimen As ChangeDimen 'FPD2924
-    Dim aErrorMessages As ErrorMessages
-    Dim afComponentDimensions As fComponentDimensions
-    Dim afEndLengths As fEndLengths
-    Dim aMouseChDimen As MouseChDimen
+    Dim aChangeDimen As New ChangeDimen 'FPD2924
+    Dim aErrorMessages As New ErrorMessages
+    Dim afComponentDimensions As New fComponentDimensions
+    Dim afEndLengths As New fEndLengths
+    Dim aMouseChDimen As New MouseChDimen
     Dim m_InhibitDrawing As Boolean
     Dim m_InhibitMessages As Boolean
     Dim m_DisplayType As eSPDisplayType
@@ -55,10 +55,10 @@ Partial Public Class STDrawings
     Dim m_TubeLayoutDataChanged As Boolean
     Dim m_TubeCount As Short
 
-    Dim colEnv As Dictionary(Of String, SPEnvelope)
-    Dim colEnvChanged As Dictionary(Of String, Boolean)
-    Dim colFonts As Dictionary(Of String, SPFont)
-    Dim colFillDetails As List(Of SPFillDetails)
+    Dim colEnv As New Dictionary(Of String, SPEnvelope)
+    Dim colEnvChanged As New Dictionary(Of String, Boolean)
+    Dim colFonts As New Dictionary(Of String, SPFont)
+    Dim colFillDetails As New List(Of SPFillDetails)
 
     Dim Zoomed As Boolean
     Dim ReDraw As Boolean
@@ -144,7 +144,7 @@ Partial Public Class STDrawings
 
     Dim Pens As SPPenDetails
     Dim Flags As SPDrawingFlags
-    Dim Drawing As DORLAZADrawUtils.EDRDraw
+    Dim Drawing As ATVDrawUtils.EDRDraw
     Dim ghmf As Integer
     Dim gsTempDir As String
     Dim m_LoadLibraryPath As String
@@ -201,7 +201,7 @@ Partial Public Class STDrawings
     Dim gsLeft As Single
     Dim gsTop As Single
     Dim gsYSize As Single
-    Dim iEndLengthUpdateArray() As Boolean
+    Dim iEndLengthUpdateArray(3) As Boolean
     Dim giFatalErrorsInThermal As Boolean
     Dim giTemaSheet As Boolean
     Dim giNoOfMess As Short
@@ -223,7 +223,7 @@ Partial Public Class STDrawings
     Dim m_InputJobTitle As String 'PR9698
     Dim m_Editable As Boolean 'CDS_3323 Changed to boolean from short.
     Dim m_DrawFractionsForBritishUnits As Boolean ' FPD-1853 PR 56, display fractions for british units
-    Dim m_DXFLayer() As Short
+    Dim m_DXFLayer(20) As Short
     Dim bExcel As Boolean
 
 #Region " Purpose: To draw Shell and Tube Exchanger & Condenser Cylinder Geometry and any nozzles as required. "
@@ -297,7 +297,7 @@ Partial Public Class STDrawings
             Return (gsXSize)
         End Get
         Set(ByVal Value As Single)
-
+            gsXSize = Value
         End Set
     End Property
 
@@ -306,7 +306,7 @@ Partial Public Class STDrawings
             Return (gsTop)
         End Get
         Set(ByVal Value As Single)
-
+            gsTop = Value
         End Set
     End Property
 
@@ -315,7 +315,7 @@ Partial Public Class STDrawings
             Return (gsLeft)
         End Get
         Set(ByVal Value As Single)
-
+            gsLeft = Value
         End Set
     End Property
 
@@ -489,11 +489,6 @@ Partial Public Class STDrawings
 #End Region
 
 #Region "PropertyNotifyChanged"
-    ''' <summary>
-    ''' None of the setters in this file raise this event, so an assignment through them does not
-    ''' refresh bindings.
-    ''' </summary>
-    Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
 
 #End Region
 

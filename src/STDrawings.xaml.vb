@@ -15,11 +15,11 @@ Partial Public Class STDrawings
     Inherits System.Windows.Controls.UserControl
     Implements IShellZoomable
 
-    Public Property TubeLayoutDataSource As STDrawings_CS.SPDataset
+    Public Property TubeLayoutDataSource As SPDataset
         Get
             Return m_TubeLayoutDataSource
         End Get
-        Set(value As STDrawings_CS.SPDataset)
+        Set(value As SPDataset)
             m_TubeLayoutDataSource = value
         End Set
     End Property
@@ -311,10 +311,10 @@ Partial Public Class STDrawings
                 Case "Shell:Cone:Shell Outlet"
                     DrawObj = m_DataSource.ShellOutletCone
                 Case "Shell:Saddle Support:Shell Fixed", "Shell:Saddle Support:Shell Sliding"
-                    ' Supports are searched 1-based through the whole collection with no early
-                    ' exit, so if two supports share the name, the last one wins. An empty
-                    ' collection leaves DrawObj as Nothing.
-                    For i = 1 To m_DataSource.colSupports.Count
+                    ' Supports are searched through the whole collection with no early exit, so
+                    ' if two supports share the name, the last one wins. An empty collection
+                    ' leaves DrawObj as Nothing.
+                    For i = 0 To m_DataSource.colSupports.Count - 1
                         comp = m_DataSource.colSupports.Item(i)
                         If comp.ComponentName = sComponentName Then
                             DrawObj = m_DataSource.colSupports.Item(i)
@@ -323,8 +323,8 @@ Partial Public Class STDrawings
                 Case "Girth Flange:Flange:Inlet Channel:Bolted Cover", "Girth Flange:Flange:Inlet Channel:Inlet Tubesheet", "Girth Flange:Flange:Shell:Inlet Tubesheet", "Girth Flange:Flange:Shell:Outlet Channel", "Girth Flange:Flange:Outlet Channel", "Girth Flange:Flange:Shell:Shell Cover", "Girth Flange:Flange:Shell Cover", "Girth Flange:Flange:Outlet Channel:Bolted Cover", "Girth Flange:Flange:Outlet Channel:Shell", "Girth Flange:Flange:Outlet Channel:Outlet Tubesheet", "Floating Head:Floating Head Flange", "Floating Head:Floating Head Backing Ring"
                     ' Flanges follow the same rule as supports: the last match wins, and an empty
                     ' collection returns Nothing.
-                    For i = 1 To m_DataSource.colFlanges.Count
-                        If m_DataSource.colFlanges.Item((i)).ComponentName = sComponentName Then DrawObj = m_DataSource.colFlanges.Item((i))
+                    For Each flange As SPFlange In m_DataSource.colFlanges.Values
+                        If flange.ComponentName = sComponentName Then DrawObj = flange
                     Next
             End Select
             ' This is assigned on every lookup, before returning, even when no part matched.

@@ -1,6 +1,6 @@
 Imports ATVDrawUtils
 Imports ATVDB2Exchanger
-Imports AspenTech.EDR.Drawing
+Imports BelneLia.EDR.Drawing
 
 Module TLDrawRoutines
     ''' <summary>
@@ -62,10 +62,9 @@ Module TLDrawRoutines
             iPWidth = 2
             sUnits = "English units"
 
-            ' Copies the layer number for every eDXFLayer value from dxfDimensions through
-            ' dxfTitleText. This relies on those members being contiguous and on iDXFLayers being
-            ' indexed by the enum value.
-            For dxfCount = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfTitleText
+            ' Copies the layer number for every layer from dxfDimensions up to 20, as DrawPicture
+            ' does. iDXFLayers is indexed by the enum value.
+            For dxfCount = STDrawings.eDXFLayer.dxfDimensions To 20
                 .DXFLayer(dxfCount) = iDXFLayers(dxfCount)
             Next
 
@@ -77,7 +76,7 @@ Module TLDrawRoutines
                 .Drawing.drawingType = Draw_OTMT
                 iMetaFile = .Drawing.CreateFile
             Else
-                .Drawing.drawingType = Draw_MetaFile
+                .Drawing.drawingType = IIf(iDXF, eDrawingType.ToDXF, Draw_MetaFile)
                 iMetaFile = .Drawing.CreateFile(sMetaFileName)
             End If
 
@@ -645,13 +644,13 @@ Module TLDrawRoutines
         DrawDetails = Nothing
     End Function
 
-    Private Function DrawImpingementRodLines(ByRef ImpRods As List(Of SPTubeLine), ByRef colEnv As Dictionary(Of String, SPEnvelope)) As Integer
+    Private Function DrawImpingementRodLines(ByRef ImpRods As List(Of SPTubeLine), ByRef colEnv As Dictionary(Of String, SPEnvelope), ByVal iNozzle As Short) As Integer
         Dim Line As SPTubeLine
         Dim X1, X2, Y1, Y2 As Single
         Dim TL As Short
 
-        ' Numbering restarts at 1 on every call, so two nozzles with impingement rods both produce
-        ' "ImpingementRodLine 1" keys.
+        ' Numbering restarts at 1 for every nozzle, so the key also names the nozzle, which is
+        ' item iNozzle of the shell nozzles: "ImpingementRodLine 1 nozzle 2".
         TL = 0
 
         For Each Line In ImpRods
@@ -672,8 +671,10 @@ Module TLDrawRoutines
                 End If
             End If
 
-            Call AddDetailsToEnvelope(colEnv, (vMin(Line.X1, Line.X2) - 0.5 * Line.ExchTubes.TubeDiameter), (vMax(Line.X1, Line.X2) + 0.5 * Line.ExchTubes.TubeDiameter), (vMax(Line.Y1, Line.Y2) + 0.5 * Line.ExchTubes.TubeDiameter), (vMin(Line.Y1, Line.Y2) - 0.5 * Line.ExchTubes.TubeDiameter), "ImpingementRodLine " & TL, 0, 0, 0, 0, "", "")
-            Call AddTubeLineToEnvelope(colEnv, "ImpingementRodLine " & TL, Line)
+            Dim sKey As String = "ImpingementRodLine " & TL & " nozzle " & (iNozzle + 1)
+            Call AddDetailsToEnvelope(colEnv, (vMin(Line.X1, Line.X2) - 0.5 * Line.ExchTubes.TubeDiameter), (vMax(Line.X1, Line.X2) + 0.5 * Line.ExchTubes.TubeDiameter), (vMax(Line.Y1, Line.Y2) + 0.5 * Line.ExchTubes.TubeDiameter), (vMin(Line.Y1, Line.Y2) - 0.5 * Line.ExchTubes.TubeDiameter), sKey, 0, 0, 0, 0, "", "")
+            Call AddTubeLineToEnvelope(colEnv, sKey, Line)
+            colEnv(sKey).NozzleNumber = iNozzle
         Next Line
     End Function
 
@@ -1067,7 +1068,7 @@ Label1:
                                     End If
                                 End If
                             ElseIf N.ImpingementRod Then
-                                Call DrawImpingementRodLines(N.ImpingementRodLines, colEnv)
+                                Call DrawImpingementRodLines(N.ImpingementRodLines, colEnv, colNozzles.IndexOf(N))
                             End If
                         End If
                     End If

@@ -1,3 +1,4 @@
+Imports LorreVio.STDrawings
 Module ThermosyphonDrawRoutines
     ''' <summary>
     ''' Draws the thermosyphon into DrawInst after filling the shared DrawSubroutines.Details, and

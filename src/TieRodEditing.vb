@@ -65,11 +65,11 @@ Module TieRodEditing
 			If Xshift = -1 Then 'the first point is the upper one of the tube line
 				Select Case SpUserControl.DataSource.ExchTubes.TubeLineOrientation
 					Case mEnums.eTubeLineOrientation.lTLRow
-						XT = .X2 - Xshift * TubePitch
+						XT = .X2 + Xshift * TubePitch
 						YT = .Y2
 					Case mEnums.eTubeLineOrientation.lTLColumn
 						XT = .X2
-						YT = .Y2 - Xshift * TubePitch
+						YT = .Y2 + Xshift * TubePitch
 				End Select
 				If CheckTieRodInOTL(XT, YT, SpUserControl) Then
 					Call AddTieRod(SpUserControl, XT, YT)
@@ -173,11 +173,11 @@ Module TieRodEditing
 			If Xshift = -1 Then 'the first point is the upper one of the tube line
 				Select Case SpUserControl.DataSource.ExchTubes.TubeLineOrientation
 					Case mEnums.eTubeLineOrientation.lTLRow
-						XT = .X1 + Xshift * TubePitch
+						XT = .X1 - Xshift * TubePitch
 						YT = .Y1
 					Case mEnums.eTubeLineOrientation.lTLColumn
 						XT = .X1
-						YT = .Y1 + Xshift * TubePitch
+						YT = .Y1 - Xshift * TubePitch
 				End Select
 				If CheckTieRodInOTL(XT, YT, SpUserControl) Then
 					Call AddTieRod(SpUserControl, XT, YT)
@@ -209,7 +209,7 @@ Module TieRodEditing
 	'highlights a tierod and displays its data in spreadsheet
 	'
 	'
-	Function ViewTieRodData(ByRef SpUserControl As STDrawings, ByRef TieRod As SPTieRod, ByRef SetplanPicture As AspenTech.EDR.Drawing.DrawingBox, ByRef SetplanParent As System.Windows.Controls.UserControl, ByRef X As Single, ByRef Y As Single) As Integer
+	Function ViewTieRodData(ByRef SpUserControl As STDrawings, ByRef TieRod As SPTieRod, ByRef SetplanPicture As BelneLia.EDR.Drawing.DrawingBox, ByRef SetplanParent As System.Windows.Controls.UserControl, ByRef X As Single, ByRef Y As Single) As Integer
 		
 		Dim i As Short
 		Dim SPTieRodTemp As SPTieRod

@@ -135,7 +135,7 @@ Module TubeLineEditing
                 End If
             End With
         End If
-        If SpUserControl.DataSource.ExchTubes.UTubeType <> ATVDB2Exchanger.ExchangerPackage.UTubeType.UType1 Then
+        If CheckInOTL And TubeLine.Identifier <> 0 And SpUserControl.DataSource.ExchTubes.UTubeType <> ATVDB2Exchanger.ExchangerPackage.UTubeType.UType1 Then
             If CheckTubeRows Then '- OK there is space
                 Dim TL2 As New SPTubeLine '- Update TB with new tubeline
                 TL2.ExchTubes = SpUserControl.DataSource.ExchTubes
@@ -407,7 +407,7 @@ Tubelineexit:
     ''' Toggles the line's highlight, redraws, opens the data editor on the tube-line category and
     ''' highlights this line's spreadsheet column.
     ''' </summary>
-    Public Function ViewTubeLineData(ByRef SpUserControl As STDrawings, ByRef TubeLine As SPTubeLine, ByRef SetplanPicture As AspenTech.EDR.Drawing.DrawingBox, ByRef SetplanParent As System.Windows.Controls.UserControl, ByRef X As Single, ByRef Y As Single) As Integer
+    Public Function ViewTubeLineData(ByRef SpUserControl As STDrawings, ByRef TubeLine As SPTubeLine, ByRef SetplanPicture As BelneLia.EDR.Drawing.DrawingBox, ByRef SetplanParent As System.Windows.Controls.UserControl, ByRef X As Single, ByRef Y As Single) As Integer
         With CType(TubeLine, _ISPDrawSpecial)
             .Highlight = Not .Highlight
         End With
@@ -459,6 +459,8 @@ Tubelineexit:
                         TL.Item(j).tubeLineIdentifier.Value = otherTubeLine.Identifier
                     End If
                 Next
+                ' Lines left over from before a delete or merge are dropped.
+                Call otherPassRegion.SetSubGroupCount("TubeLine", j)
                 TL = Nothing
             Next i
         End With
@@ -493,12 +495,13 @@ Tubelineexit:
         End With
     End Function
     ''' <summary>
-    ''' Writes one impingement rod's ends, divided by 1000. NozNum is 0-based. Everything after the
-    ''' first 19 characters of Identification must parse as the 1-based rod number. A shorter string
-    ''' throws ArgumentOutOfRangeException, and non-numeric text throws FormatException.
+    ''' Writes one impingement rod's ends, divided by 1000. NozNum is 0-based. The word after the
+    ''' first 19 characters of Identification must parse as the 1-based rod number within that
+    ''' nozzle. A shorter string throws ArgumentOutOfRangeException, and non-numeric text throws
+    ''' FormatException.
     ''' </summary>
     Public Function ModifyImpRodXY(ByRef SpUserControl As STDrawings, X1 As Integer, X2 As Integer, Y1 As Integer, Y2 As Integer, Identification As String, NozNum As Integer) As Integer
-        Dim TubeID As String = Identification.Substring(19)
+        Dim TubeID As String = Identification.Substring(19).Split(" "c)(0)
         Dim TubeNum As Integer = Integer.Parse(TubeID)
         SpUserControl.DBSys2Exchanger.HXShell.Nozzle.Item(NozNum + 1).ImpingementRodLine.Item(TubeNum).CentrePosition.Item(1).x.Value = X1 / 1000
         SpUserControl.DBSys2Exchanger.HXShell.Nozzle.Item(NozNum + 1).ImpingementRodLine.Item(TubeNum).CentrePosition.Item(2).x.Value = X2 / 1000
@@ -727,7 +730,7 @@ Tubelineexit:
                 End If
             End With
         End If
-        If SpUserControl.DataSource.ExchTubes.UTubeType <> ATVDB2Exchanger.ExchangerPackage.UTubeType.UType1 Then
+        If CheckInOTL And TubeLine.Identifier <> 0 And SpUserControl.DataSource.ExchTubes.UTubeType <> ATVDB2Exchanger.ExchangerPackage.UTubeType.UType1 Then
             If CheckTubeRows Then '- OK there is space
                 Dim TL2 As New SPTubeLine '- Update TB with new tubeline
                 TL2.ExchTubes = SpUserControl.DataSource.ExchTubes
@@ -1506,20 +1509,21 @@ Tubelineexit:
         End With
     End Function
     Private Function CheckXInLimits(ByRef X As Single, ByRef SpUserControl As STDrawings, ByRef iPass As Short) As Boolean
-        CheckXInLimits = False
-        If X >= SpUserControl.DataSource.ExchTubes.TubeRegionXMin Then CheckXInLimits = True
-        If X <= SpUserControl.DataSource.ExchTubes.TubeRegionXMax Then CheckXInLimits = True
-        If X >= SpUserControl.DataSource.colPassRegions(iPass - 1).XMin Then CheckXInLimits = True
-        If X <= SpUserControl.DataSource.colPassRegions(iPass - 1).XMax Then CheckXInLimits = True
+        ' X is within limits only inside both the tube region and its pass region.
+        CheckXInLimits = True
+        If X < SpUserControl.DataSource.ExchTubes.TubeRegionXMin Then CheckXInLimits = False
+        If X > SpUserControl.DataSource.ExchTubes.TubeRegionXMax Then CheckXInLimits = False
+        If X < SpUserControl.DataSource.colPassRegions(iPass - 1).XMin Then CheckXInLimits = False
+        If X > SpUserControl.DataSource.colPassRegions(iPass - 1).XMax Then CheckXInLimits = False
     End Function
     Private Function CheckYInLimits(ByRef Y As Single, ByRef SpUserControl As STDrawings, ByRef iPass As Short) As Boolean
-        CheckYInLimits = False
+        CheckYInLimits = True
 
 
-        If Y >= SpUserControl.DataSource.ExchTubes.TubeRegionYMin Then CheckYInLimits = True
-        If Y <= SpUserControl.DataSource.ExchTubes.TubeRegionYMax Then CheckYInLimits = True
-        If Y >= SpUserControl.DataSource.colPassRegions(iPass - 1).YMin Then CheckYInLimits = True
-        If Y <= SpUserControl.DataSource.colPassRegions(iPass - 1).YMax Then CheckYInLimits = True
+        If Y < SpUserControl.DataSource.ExchTubes.TubeRegionYMin Then CheckYInLimits = False
+        If Y > SpUserControl.DataSource.ExchTubes.TubeRegionYMax Then CheckYInLimits = False
+        If Y < SpUserControl.DataSource.colPassRegions(iPass - 1).YMin Then CheckYInLimits = False
+        If Y > SpUserControl.DataSource.colPassRegions(iPass - 1).YMax Then CheckYInLimits = False
     End Function
     ''' <summary>
     ''' Two lines are equal when their four end coordinates match within 0.0001. Pass and Identifier
@@ -1579,7 +1583,7 @@ Tubelineexit:
                     'OK
 
                 Else
-                    If MsgBox(AspenTech.EDR.Resources.Localization.LorreVio.txt_AddTubeRowInRegionMessage, MsgBoxStyle.OkCancel, "Aspen EDR") = MsgBoxResult.Cancel Then
+                    If MsgBox(BelneLia.EDR.Localization.LorreVio.txt_AddTubeRowInRegionMessage, MsgBoxStyle.OkCancel, "Aspen EDR") = MsgBoxResult.Cancel Then
                         CheckIfSpaceForTubeLine = False
                         Exit Function
                     End If

@@ -250,7 +250,8 @@ Friend Module WeightsAndVolumes
             FullDiameterSupportWeight = FullDiameterSupportWeight + BaffleWeight(RearType, 1, SupportPlateDiameter, BaffleThickness, 0, NumberOfTubes, TubeHoleDiameter, BaffleDensity)
         End If
 
-        BundleTotalWeight = TubeWeight + BafflesWeight + TierodsWeight + RunnerbarWeight + SealingStripWeight + SupportWeight
+        BundleTotalWeight = TubeWeight + BafflesWeight + TierodsWeight + RunnerbarWeight + SealingStripWeight + SupportWeight +
+                            FullDiameterSupportWeight
 
     End Function
 

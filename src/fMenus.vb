@@ -20,8 +20,8 @@ Public Class fMenus
     ''' new items.
     ''' </summary>
     Private m_X, m_Y As Single
-    Private m_Picture As AspenTech.EDR.Drawing.DrawingBox
-    Private m_Parent As Windows.Controls.UserControl
+    Private m_Picture As BelneLia.EDR.Drawing.DrawingBox
+    Private m_Parent As System.Windows.Controls.UserControl
     Private m_Identification As String
     Private m_NozNum As Integer
 
@@ -68,46 +68,46 @@ Public Class fMenus
     End Sub
 
     Private Sub InitializeComponent()
-        Dim oResourceManager As Resources.ResourceManager = New Resources.ResourceManager(GetType(fMenus))
-        Me.mnu_TubeLines = New Windows.Controls.ContextMenu()
-        Me.mnu_ViewTubeLineData = New Windows.Controls.MenuItem()
-        Me.mnu_AddLine = New Windows.Controls.MenuItem()
-        Me.mnu_LineTopRight = New Windows.Controls.MenuItem()
-        Me.mnu_LineBottomLeft = New Windows.Controls.MenuItem()
-        Me.mnu_DeleteLine = New Windows.Controls.MenuItem()
-        Me.mnu_AddTube = New Windows.Controls.MenuItem()
-        Me.mnu_AddTubeTopRight = New Windows.Controls.MenuItem()
-        Me.mnu_AddTubeBottomLeft = New Windows.Controls.MenuItem()
-        Me.mnu_DeleteTube = New Windows.Controls.MenuItem()
-        Me.mnu_ConvertTube = New Windows.Controls.MenuItem()
-        Me.mnu_AddTieRod = New Windows.Controls.MenuItem()
-        Me.mnu_AddTieRodTopRight = New Windows.Controls.MenuItem()
-        Me.mnu_AddTieRodBottomLeft = New Windows.Controls.MenuItem()
-        Me.mnu_CancelTubeLine = New Windows.Controls.MenuItem()
-        Me.mnu_TieRods = New Windows.Controls.ContextMenu()
-        Me.mnu_ViewTieRodData = New Windows.Controls.MenuItem()
-        Me.mnu_DeleteTieRod = New Windows.Controls.MenuItem()
-        Me.mnu_TierodCancel = New Windows.Controls.MenuItem()
-        Me.mnu_ImpRodLine = New Windows.Controls.ContextMenu()
-        Me.mnu_AddImpRods = New Windows.Controls.MenuItem()
-        Me.mnu_DelImpRods = New Windows.Controls.MenuItem()
-        Me.mnu_CancelImpRod = New Windows.Controls.MenuItem()
-        Me.mnu_DelImpRodBot = New Windows.Controls.MenuItem()
-        Me.mnu_DelImpRodTop = New Windows.Controls.MenuItem()
-        Me.mnu_ImpRodAddBot = New Windows.Controls.MenuItem()
-        Me.mnu_ImpRodAddTop = New Windows.Controls.MenuItem()
-        Me.mnu_Plugged = New Windows.Controls.MenuItem()
-        Me.mnu_PluggedMark = New Windows.Controls.MenuItem()
-        Me.mnu_PluggedUnmark = New Windows.Controls.MenuItem()
-        Me.mnu_Vibration = New Windows.Controls.MenuItem()
-        Me.mnu_VibrationMark = New Windows.Controls.MenuItem()
-        Me.mnu_VibrationUnmark = New Windows.Controls.MenuItem()
+        Dim oResourceManager As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(fMenus))
+        Me.mnu_TubeLines = New System.Windows.Controls.ContextMenu()
+        Me.mnu_ViewTubeLineData = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddLine = New System.Windows.Controls.MenuItem()
+        Me.mnu_LineTopRight = New System.Windows.Controls.MenuItem()
+        Me.mnu_LineBottomLeft = New System.Windows.Controls.MenuItem()
+        Me.mnu_DeleteLine = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddTube = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddTubeTopRight = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddTubeBottomLeft = New System.Windows.Controls.MenuItem()
+        Me.mnu_DeleteTube = New System.Windows.Controls.MenuItem()
+        Me.mnu_ConvertTube = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddTieRod = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddTieRodTopRight = New System.Windows.Controls.MenuItem()
+        Me.mnu_AddTieRodBottomLeft = New System.Windows.Controls.MenuItem()
+        Me.mnu_CancelTubeLine = New System.Windows.Controls.MenuItem()
+        Me.mnu_TieRods = New System.Windows.Controls.ContextMenu()
+        Me.mnu_ViewTieRodData = New System.Windows.Controls.MenuItem()
+        Me.mnu_DeleteTieRod = New System.Windows.Controls.MenuItem()
+        Me.mnu_TierodCancel = New System.Windows.Controls.MenuItem()
+        Me.mnu_ImpRodLine = New System.Windows.Controls.ContextMenu()
+        Me.mnu_AddImpRods = New System.Windows.Controls.MenuItem()
+        Me.mnu_DelImpRods = New System.Windows.Controls.MenuItem()
+        Me.mnu_CancelImpRod = New System.Windows.Controls.MenuItem()
+        Me.mnu_DelImpRodBot = New System.Windows.Controls.MenuItem()
+        Me.mnu_DelImpRodTop = New System.Windows.Controls.MenuItem()
+        Me.mnu_ImpRodAddBot = New System.Windows.Controls.MenuItem()
+        Me.mnu_ImpRodAddTop = New System.Windows.Controls.MenuItem()
+        Me.mnu_Plugged = New System.Windows.Controls.MenuItem()
+        Me.mnu_PluggedMark = New System.Windows.Controls.MenuItem()
+        Me.mnu_PluggedUnmark = New System.Windows.Controls.MenuItem()
+        Me.mnu_Vibration = New System.Windows.Controls.MenuItem()
+        Me.mnu_VibrationMark = New System.Windows.Controls.MenuItem()
+        Me.mnu_VibrationUnmark = New System.Windows.Controls.MenuItem()
         '
         'mnu_TubeLines
         '
         Me.mnu_TubeLines.Name = "mnu_TubeLines"
         Me.mnu_TubeLines.IsEnabled = True
-        Me.mnu_TubeLines.Visibility = Windows.Visibility.Visible
+        Me.mnu_TubeLines.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_ViewTubeLineData
         '
@@ -115,7 +115,7 @@ Public Class fMenus
         Me.mnu_ViewTubeLineData.Header = "_View tube line data"
         Me.mnu_ViewTubeLineData.IsChecked = False
         Me.mnu_ViewTubeLineData.IsEnabled = True
-        Me.mnu_ViewTubeLineData.Visibility = Windows.Visibility.Visible
+        Me.mnu_ViewTubeLineData.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddLine
         '
@@ -123,7 +123,7 @@ Public Class fMenus
         Me.mnu_AddLine.Header = "_Add tube line"
         Me.mnu_AddLine.IsChecked = False
         Me.mnu_AddLine.IsEnabled = True
-        Me.mnu_AddLine.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddLine.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_LineTopRight
         '
@@ -131,7 +131,7 @@ Public Class fMenus
         Me.mnu_LineTopRight.Header = "_Top"
         Me.mnu_LineTopRight.IsChecked = False
         Me.mnu_LineTopRight.IsEnabled = True
-        Me.mnu_LineTopRight.Visibility = Windows.Visibility.Visible
+        Me.mnu_LineTopRight.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_LineBottomLeft
         '
@@ -139,7 +139,7 @@ Public Class fMenus
         Me.mnu_LineBottomLeft.Header = "_Bottom"
         Me.mnu_LineBottomLeft.IsChecked = False
         Me.mnu_LineBottomLeft.IsEnabled = True
-        Me.mnu_LineBottomLeft.Visibility = Windows.Visibility.Visible
+        Me.mnu_LineBottomLeft.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_DeleteLine
         '
@@ -147,7 +147,7 @@ Public Class fMenus
         Me.mnu_DeleteLine.Header = "_Delete tube line"
         Me.mnu_DeleteLine.IsChecked = False
         Me.mnu_DeleteLine.IsEnabled = True
-        Me.mnu_DeleteLine.Visibility = Windows.Visibility.Visible
+        Me.mnu_DeleteLine.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddTube
         '
@@ -155,7 +155,7 @@ Public Class fMenus
         Me.mnu_AddTube.Header = "Add _Tube to line"
         Me.mnu_AddTube.IsChecked = False
         Me.mnu_AddTube.IsEnabled = True
-        Me.mnu_AddTube.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddTube.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddTubeTopRight
         '
@@ -163,7 +163,7 @@ Public Class fMenus
         Me.mnu_AddTubeTopRight.Header = "Right"
         Me.mnu_AddTubeTopRight.IsChecked = False
         Me.mnu_AddTubeTopRight.IsEnabled = True
-        Me.mnu_AddTubeTopRight.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddTubeTopRight.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddTubeBottomLeft
         '
@@ -171,7 +171,7 @@ Public Class fMenus
         Me.mnu_AddTubeBottomLeft.Header = "Left"
         Me.mnu_AddTubeBottomLeft.IsChecked = False
         Me.mnu_AddTubeBottomLeft.IsEnabled = True
-        Me.mnu_AddTubeBottomLeft.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddTubeBottomLeft.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_DeleteTube
         '
@@ -179,7 +179,7 @@ Public Class fMenus
         Me.mnu_DeleteTube.Header = "_Delete selected tube"
         Me.mnu_DeleteTube.IsChecked = False
         Me.mnu_DeleteTube.IsEnabled = True
-        Me.mnu_DeleteTube.Visibility = Windows.Visibility.Visible
+        Me.mnu_DeleteTube.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_ConvertTube
         '
@@ -187,7 +187,7 @@ Public Class fMenus
         Me.mnu_ConvertTube.Header = "_Convert tube to tierod"
         Me.mnu_ConvertTube.IsChecked = False
         Me.mnu_ConvertTube.IsEnabled = True
-        Me.mnu_ConvertTube.Visibility = Windows.Visibility.Visible
+        Me.mnu_ConvertTube.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddTieRod
         '
@@ -195,7 +195,7 @@ Public Class fMenus
         Me.mnu_AddTieRod.Header = "Add Tie _Rod"
         Me.mnu_AddTieRod.IsChecked = False
         Me.mnu_AddTieRod.IsEnabled = True
-        Me.mnu_AddTieRod.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddTieRod.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddTieRodTopRight
         '
@@ -203,7 +203,7 @@ Public Class fMenus
         Me.mnu_AddTieRodTopRight.Header = "_Top/Right"
         Me.mnu_AddTieRodTopRight.IsChecked = False
         Me.mnu_AddTieRodTopRight.IsEnabled = True
-        Me.mnu_AddTieRodTopRight.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddTieRodTopRight.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_AddTieRodBottomLeft
         '
@@ -211,7 +211,7 @@ Public Class fMenus
         Me.mnu_AddTieRodBottomLeft.Header = "_Bottom/Left"
         Me.mnu_AddTieRodBottomLeft.IsChecked = False
         Me.mnu_AddTieRodBottomLeft.IsEnabled = True
-        Me.mnu_AddTieRodBottomLeft.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddTieRodBottomLeft.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_CancelTubeLine
         '
@@ -219,13 +219,13 @@ Public Class fMenus
         Me.mnu_CancelTubeLine.Header = "_Cancel"
         Me.mnu_CancelTubeLine.IsChecked = False
         Me.mnu_CancelTubeLine.IsEnabled = True
-        Me.mnu_CancelTubeLine.Visibility = Windows.Visibility.Visible
+        Me.mnu_CancelTubeLine.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_TieRods
         '
         Me.mnu_TieRods.Name = "mnu_TieRods"
         Me.mnu_TieRods.IsEnabled = True
-        Me.mnu_TieRods.Visibility = Windows.Visibility.Visible
+        Me.mnu_TieRods.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_ViewTieRodData
         '
@@ -233,7 +233,7 @@ Public Class fMenus
         Me.mnu_ViewTieRodData.Header = "_View tierod data"
         Me.mnu_ViewTieRodData.IsChecked = False
         Me.mnu_ViewTieRodData.IsEnabled = True
-        Me.mnu_ViewTieRodData.Visibility = Windows.Visibility.Visible
+        Me.mnu_ViewTieRodData.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_DeleteTieRod
         '
@@ -241,7 +241,7 @@ Public Class fMenus
         Me.mnu_DeleteTieRod.Header = "Delete Tie Rod"
         Me.mnu_DeleteTieRod.IsChecked = False
         Me.mnu_DeleteTieRod.IsEnabled = True
-        Me.mnu_DeleteTieRod.Visibility = Windows.Visibility.Visible
+        Me.mnu_DeleteTieRod.Visibility = System.Windows.Visibility.Visible
         '
         'mnu_TierodCancel
         '
@@ -249,7 +249,7 @@ Public Class fMenus
         Me.mnu_TierodCancel.Header = "_Cancel"
         Me.mnu_TierodCancel.IsChecked = False
         Me.mnu_TierodCancel.IsEnabled = True
-        Me.mnu_TierodCancel.Visibility = Windows.Visibility.Visible
+        Me.mnu_TierodCancel.Visibility = System.Windows.Visibility.Visible
         '
         'ContextMenus binding
         '
@@ -264,37 +264,37 @@ Public Class fMenus
         AddMenuItems(Me.mnu_TieRods, Me.mnu_ViewTieRodData, Me.mnu_DeleteTieRod)
         Me.mnu_ImpRodLine.Name = "mnuImpRodLine"
         Me.mnu_ImpRodLine.IsEnabled = True
-        Me.mnu_ImpRodLine.Visibility = Windows.Visibility.Visible
+        Me.mnu_ImpRodLine.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_AddImpRods.Name = "mnuAddImpRods"
         Me.mnu_AddImpRods.Header = "_Add Rod to line"
         Me.mnu_AddImpRods.IsChecked = False
         Me.mnu_AddImpRods.IsEnabled = True
-        Me.mnu_AddImpRods.Visibility = Windows.Visibility.Visible
+        Me.mnu_AddImpRods.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_DelImpRods.Name = "mnuAddImpRods"
         Me.mnu_DelImpRods.Header = "_Delete Rod from line"
         Me.mnu_DelImpRods.IsChecked = False
         Me.mnu_DelImpRods.IsEnabled = True
-        Me.mnu_DelImpRods.Visibility = Windows.Visibility.Visible
+        Me.mnu_DelImpRods.Visibility = System.Windows.Visibility.Visible
         Me.mnu_CancelImpRod.Name = "mnu_CancelImpRod"
         Me.mnu_CancelImpRod.Header = "_Cancel"
         Me.mnu_CancelImpRod.IsChecked = False
         Me.mnu_CancelImpRod.IsEnabled = True
-        Me.mnu_CancelImpRod.Visibility = Windows.Visibility.Visible
+        Me.mnu_CancelImpRod.Visibility = System.Windows.Visibility.Visible
 
         AddMenuItems(Me.mnu_ImpRodLine, Me.mnu_AddImpRods, Me.mnu_DelImpRods, Me.mnu_CancelImpRod)
         Me.mnu_DelImpRodBot.Name = "mnu_DelImpRodBot"
         Me.mnu_DelImpRodBot.Header = "_Bottom/Left"
         Me.mnu_DelImpRodBot.IsChecked = False
         Me.mnu_DelImpRodBot.IsEnabled = True
-        Me.mnu_DelImpRodBot.Visibility = Windows.Visibility.Visible
+        Me.mnu_DelImpRodBot.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_DelImpRodTop.Name = "mnu_DelImpRodTop"
         Me.mnu_DelImpRodTop.Header = "_Top/Right"
         Me.mnu_DelImpRodTop.IsChecked = False
         Me.mnu_DelImpRodTop.IsEnabled = True
-        Me.mnu_DelImpRodTop.Visibility = Windows.Visibility.Visible
+        Me.mnu_DelImpRodTop.Visibility = System.Windows.Visibility.Visible
 
         AddMenuItems(Me.mnu_DelImpRods, Me.mnu_DelImpRodTop, Me.mnu_DelImpRodBot)
 
@@ -302,13 +302,13 @@ Public Class fMenus
         Me.mnu_ImpRodAddBot.Header = "_Bottom/Left"
         Me.mnu_ImpRodAddBot.IsChecked = False
         Me.mnu_ImpRodAddBot.IsEnabled = True
-        Me.mnu_ImpRodAddBot.Visibility = Windows.Visibility.Visible
+        Me.mnu_ImpRodAddBot.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_ImpRodAddTop.Name = "mnu_ImpRodAddTop"
         Me.mnu_ImpRodAddTop.Header = "_Top/Right"
         Me.mnu_ImpRodAddTop.IsChecked = False
         Me.mnu_ImpRodAddTop.IsEnabled = True
-        Me.mnu_ImpRodAddTop.Visibility = Windows.Visibility.Visible
+        Me.mnu_ImpRodAddTop.Visibility = System.Windows.Visibility.Visible
 
         AddMenuItems(Me.mnu_AddImpRods, Me.mnu_ImpRodAddTop, Me.mnu_ImpRodAddBot)
         '---------------------------------
@@ -316,19 +316,19 @@ Public Class fMenus
         Me.mnu_Plugged.Header = "_Plugged Tubes"
         Me.mnu_Plugged.IsChecked = False
         Me.mnu_Plugged.IsEnabled = True
-        Me.mnu_Plugged.Visibility = Windows.Visibility.Visible
+        Me.mnu_Plugged.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_PluggedMark.Name = "mnu_PluggedMark"
         Me.mnu_PluggedMark.Header = "_Mark"
         Me.mnu_PluggedMark.IsChecked = False
         Me.mnu_PluggedMark.IsEnabled = True
-        Me.mnu_PluggedMark.Visibility = Windows.Visibility.Visible
+        Me.mnu_PluggedMark.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_PluggedUnmark.Name = "mnu_PluggedUnmark"
         Me.mnu_PluggedUnmark.Header = "_Unmark"
         Me.mnu_PluggedUnmark.IsChecked = False
         Me.mnu_PluggedUnmark.IsEnabled = True
-        Me.mnu_PluggedUnmark.Visibility = Windows.Visibility.Visible
+        Me.mnu_PluggedUnmark.Visibility = System.Windows.Visibility.Visible
 
         AddMenuItems(Me.mnu_Plugged, Me.mnu_PluggedMark, Me.mnu_PluggedUnmark)
 
@@ -338,19 +338,19 @@ Public Class fMenus
         Me.mnu_Vibration.Header = "_Vibration Tubes"
         Me.mnu_Vibration.IsChecked = False
         Me.mnu_Vibration.IsEnabled = True
-        Me.mnu_Vibration.Visibility = Windows.Visibility.Visible
+        Me.mnu_Vibration.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_VibrationMark.Name = "mnu_VibrationMark"
         Me.mnu_VibrationMark.Header = "_Mark"
         Me.mnu_VibrationMark.IsChecked = False
         Me.mnu_VibrationMark.IsEnabled = True
-        Me.mnu_VibrationMark.Visibility = Windows.Visibility.Visible
+        Me.mnu_VibrationMark.Visibility = System.Windows.Visibility.Visible
 
         Me.mnu_VibrationUnmark.Name = "mnu_VibrationUnmark"
         Me.mnu_VibrationUnmark.Header = "_Unmark"
         Me.mnu_VibrationUnmark.IsChecked = False
         Me.mnu_VibrationUnmark.IsEnabled = True
-        Me.mnu_VibrationUnmark.Visibility = Windows.Visibility.Visible
+        Me.mnu_VibrationUnmark.Visibility = System.Windows.Visibility.Visible
 
         AddMenuItems(Me.mnu_Vibration, Me.mnu_VibrationMark, Me.mnu_VibrationUnmark)
 
@@ -362,8 +362,8 @@ Public Class fMenus
     End Sub
 
     ' Helper functions for menu initialization:
-    Private Shared Sub AddMenuItems(ByRef parent As Windows.Controls.MenuItem,
-                                    ParamArray items() As Windows.Controls.MenuItem)
+    Private Shared Sub AddMenuItems(ByRef parent As System.Windows.Controls.MenuItem,
+                                    ParamArray items() As System.Windows.Controls.MenuItem)
         ' WPF allows an element only one logical parent, so each item may be passed here once.
         ' Items are appended in call order, which is the order the menu shows. Plugged, Vibration
         ' and Cancel are added last.
@@ -372,8 +372,8 @@ Public Class fMenus
         Next
     End Sub
 
-    Private Shared Sub AddMenuItems(ByRef parent As Windows.Controls.ContextMenu,
-                                    ParamArray items() As Windows.Controls.MenuItem)
+    Private Shared Sub AddMenuItems(ByRef parent As System.Windows.Controls.ContextMenu,
+                                    ParamArray items() As System.Windows.Controls.MenuItem)
         For Each item In items
             parent.Items.Add(item)
         Next
@@ -381,11 +381,11 @@ Public Class fMenus
 
 #Region "Properties"
 #Region "UserControl Property"
-    Public Property UserControl() As Windows.Controls.UserControl
+    Public Property UserControl() As System.Windows.Controls.UserControl
         Get
             Return m_UserControl
         End Get
-        Set(ByVal value As Windows.Controls.UserControl)
+        Set(ByVal value As System.Windows.Controls.UserControl)
             ' DirectCast throws InvalidCastException unless the value is an STDrawings or Nothing.
             ' The getter hands it back typed as a plain UserControl.
             m_UserControl = DirectCast(value, STDrawings)
@@ -438,14 +438,14 @@ Public Class fMenus
         End Get
     End Property
 
-    Public WriteOnly Property SetplanPicture() As AspenTech.EDR.Drawing.DrawingBox
-        Set(ByVal Value As AspenTech.EDR.Drawing.DrawingBox)
+    Public WriteOnly Property SetplanPicture() As BelneLia.EDR.Drawing.DrawingBox
+        Set(ByVal Value As BelneLia.EDR.Drawing.DrawingBox)
             m_Picture = Value
         End Set
     End Property
 
-    Public WriteOnly Property SetplanParent As Windows.Controls.UserControl
-        Set(value As Windows.Controls.UserControl)
+    Public WriteOnly Property SetplanParent As System.Windows.Controls.UserControl
+        Set(value As System.Windows.Controls.UserControl)
             m_Parent = value
         End Set
     End Property
@@ -479,64 +479,64 @@ Public Class fMenus
 #End Region
 
 #Region "Methods"
-    Public Sub mnu_AddTieRodBottomLeft_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_AddTieRodBottomLeft.Click
+    Public Sub mnu_AddTieRodBottomLeft_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_AddTieRodBottomLeft.Click
         TieRodEditing.AddTieRodBottomLeft(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_AddTieRodTopRight_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_AddTieRodTopRight.Click
+    Public Sub mnu_AddTieRodTopRight_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_AddTieRodTopRight.Click
         TieRodEditing.AddTieRodTopRight(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_AddTubeBottomLeft_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_AddTubeBottomLeft.Click
+    Public Sub mnu_AddTubeBottomLeft_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_AddTubeBottomLeft.Click
         TubeLineEditing.AddTubeBottomLeft(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_AddTubeTopRight_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_AddTubeTopRight.Click
+    Public Sub mnu_AddTubeTopRight_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_AddTubeTopRight.Click
         TubeLineEditing.AddTubeTopRight(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
     ''' <summary>
     ''' Cancel only redraws the graphical layout view and changes no layout data.
     ''' </summary>
-    Public Sub mnu_CancelTubeLine_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_CancelTubeLine.Click
+    Public Sub mnu_CancelTubeLine_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_CancelTubeLine.Click
         m_UserControl.Display(mEnums.Views.GraphicalLayout)
     End Sub
 
-    Public Sub mnu_ConvertTube_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_ConvertTube.Click
+    Public Sub mnu_ConvertTube_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_ConvertTube.Click
         TubeLineEditing.ConvertTubeToTieRod(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_DeleteLine_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_DeleteLine.Click
+    Public Sub mnu_DeleteLine_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_DeleteLine.Click
         TubeLineEditing.DeleteLine(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_DeleteTieRod_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_DeleteTieRod.Click
+    Public Sub mnu_DeleteTieRod_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_DeleteTieRod.Click
         TieRodEditing.DeleteTieRod(m_UserControl, m_Identification)
     End Sub
 
 
-    Public Sub mnu_DeleteTube_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_DeleteTube.Click
+    Public Sub mnu_DeleteTube_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_DeleteTube.Click
         Dim workX, workY As Single
         Call TubeLineEditing.DeleteTube(m_X, m_Y, m_UserControl, m_TubeLine, workX, workY)
     End Sub
 
-    Public Sub mnu_LineBottomLeft_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_LineBottomLeft.Click
+    Public Sub mnu_LineBottomLeft_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_LineBottomLeft.Click
         TubeLineEditing.AddLineBottomLeft(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_LineTopRight_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_LineTopRight.Click
+    Public Sub mnu_LineTopRight_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_LineTopRight.Click
         TubeLineEditing.AddLineTopRight(m_X, m_Y, m_UserControl, m_TubeLine)
     End Sub
 
-    Public Sub mnu_TierodCancel_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_TierodCancel.Click
+    Public Sub mnu_TierodCancel_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_TierodCancel.Click
         m_UserControl.Display(mEnums.Views.GraphicalLayout)
     End Sub
 
-    Public Sub mnu_ViewTieRodData_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_ViewTieRodData.Click
+    Public Sub mnu_ViewTieRodData_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_ViewTieRodData.Click
         TieRodEditing.ViewTieRodData(m_UserControl, m_TieRod, m_Picture, m_Parent, m_X, m_Y)
     End Sub
 
-    Public Sub mnu_ViewTubeLineData_Click(ByVal sender As Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_ViewTubeLineData.Click
+    Public Sub mnu_ViewTubeLineData_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_ViewTubeLineData.Click
         TubeLineEditing.ViewTubeLineData(m_UserControl, m_TubeLine, m_Picture, m_Parent, m_X, m_Y)
     End Sub
 
@@ -544,11 +544,11 @@ Public Class fMenus
     ''' Both the tube line and tie rod menus report closing through the single Closed event, with
     ''' this object as sender.
     ''' </summary>
-    Private Sub mnu_TubeLines_Closed(ByVal sender As System.Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_TubeLines.Closed
+    Private Sub mnu_TubeLines_Closed(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_TubeLines.Closed
         RaiseEvent Closed(Me, New System.EventArgs)
     End Sub
 
-    Private Sub mnu_TieRods_Closed(ByVal sender As System.Object, ByVal e As Windows.RoutedEventArgs) Handles mnu_TieRods.Closed
+    Private Sub mnu_TieRods_Closed(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_TieRods.Closed
         RaiseEvent Closed(Me, New System.EventArgs)
     End Sub
 
@@ -606,15 +606,16 @@ Public Class fMenus
 
     ''' <summary>
     ''' Extends the rod line by one pitch at X2 (rows) or Y1 (columns), but only while the new end
-    ''' stays strictly inside plus or minus OuterTubeLimit. Example: pitch 25, limit 500 and X2 450
-    ''' give 475, which is accepted. From 475 the next end would be 500, which is refused.
+    ''' stays strictly inside plus or minus half the OuterTubeLimit, which is a diameter. Example:
+    ''' pitch 25, limit 1000 and X2 450 give 475, which is accepted. From 475 the next end would be
+    ''' 500, which is refused.
     ''' </summary>
     Public Sub mnuImpRodAddBot_Click(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles mnu_ImpRodAddBot.Click
         Dim worky As Single
 
         If m_TubeLine.ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow Then
             worky = m_TubeLine.X2 + m_TubeLine.ExchTubes.TubePitch
-            If worky < m_TubeLine.ExchTubes.OuterTubeLimit Then
+            If worky < 0.5 * m_TubeLine.ExchTubes.OuterTubeLimit Then
                 m_TubeLine.X2 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -622,7 +623,7 @@ Public Class fMenus
             End If
         Else
             worky = m_TubeLine.Y1 - m_TubeLine.ExchTubes.TubePitch
-            If worky > (-1 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
+            If worky > (-0.5 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
                 m_TubeLine.Y1 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -639,7 +640,7 @@ Public Class fMenus
 
         If m_TubeLine.ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow Then
             worky = m_TubeLine.X1 - m_TubeLine.ExchTubes.TubePitch
-            If worky > (-1 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
+            If worky > (-0.5 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
                 m_TubeLine.X1 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -647,7 +648,7 @@ Public Class fMenus
             End If
         Else
             worky = m_TubeLine.Y2 + m_TubeLine.ExchTubes.TubePitch
-            If worky < m_TubeLine.ExchTubes.OuterTubeLimit Then
+            If worky < 0.5 * m_TubeLine.ExchTubes.OuterTubeLimit Then
                 m_TubeLine.Y2 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -666,7 +667,7 @@ Public Class fMenus
         ' Only an exact count of 500 stops the mark. The check runs before any record is created
         ' or added.
         If m_TubeLine.ExchTubes.NumberOfPluggedTubes = 500 Then
-            MsgBox(Localization.LorreVio.txt_PluggedTubesMaximumMessage,
+            MsgBox(BelneLia.EDR.Localization.LorreVio.txt_PluggedTubesMaximumMessage,
                    MsgBoxStyle.Exclamation)
             Exit Sub
         End If

@@ -17,6 +17,7 @@ Friend Module mEnums
         nNeckOnly
         nFlangeOnly
         nOpening
+        nSTypeOversize
     End Enum
 
     Public Enum ePassType
@@ -106,6 +107,17 @@ Friend Module mEnums
         bDoubleSeg
         bUnbaffled
         bRodBaffles
+        bDblSeg
+        bGrooved
+        bDis
+        bGroovedDis
+        bGrooves
+        bDiss
+        bGrooveDiss
+        bGroovesDiss
+        bLong
+        bImpingement
+        bLongitudinal
     End Enum
 
     Public Enum eSupportType
@@ -191,6 +203,64 @@ Friend Module mEnums
         gTongue
         gGrooved
         gRingType
+        gRTJ
     End Enum
 
+    ''' <summary>
+    ''' Start modes of STDrawings.Display; GraphicalLayout is the plain redraw (0).
+    ''' </summary>
+    Public Enum Views
+        GraphicalLayout = 0
+    End Enum
+
+    ''' <summary>
+    ''' Unit system of Details.Units, as SPDataset.ExchangerUnits gives it: 1 SI, 2 US (English,
+    ''' lengths in inches), 3 Metric.
+    ''' </summary>
+    Public Enum eUnits
+        English = 2
+        Inch = 2
+        eM = 3
+    End Enum
+
+    ''' <summary>
+    ''' Head type of a nozzle dome, as SPNozzleDome.DomeType holds it; 0 is no dome.
+    ''' </summary>
+    Public Enum DomeTypes
+        None = 0
+        dtTorispherical
+        dtEllipsoidal
+        dtHemispherical
+        dtBarrel
+        dtCircular
+        dtConical
+        dtEdisonWeld
+    End Enum
+
+    ''' <summary>
+    ''' Pipe schedule of a nozzle wall, as SPNozzle.WallThickness holds it; 0 is a wall given by
+    ''' its thickness.
+    ''' </summary>
+    Public Enum eNozzleWallThickness
+        nSC5S = 1
+        nSC10S
+        nSC10
+        nSC20
+        nSC30
+        nSCSTD
+        nSC40
+        nSC60
+        nSCXS
+        nSC80
+        nSC100
+        nSC120
+        nSC140
+        nSC160
+        nSCXXS
+    End Enum
+
+End Module
+
+Module mSTDrawingConstants
+    Public Const mm_Per_Inch As Single = 25.4
 End Module
