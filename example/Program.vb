@@ -39,9 +39,10 @@ Module Program
         For i = 0 To 1
             Dim nozzle As _ISPData = ds("S" & (i + 1), "Nozzle", ShellNozzle)
             nozzle.ComponentName = "S" & (i + 1)
-            nozzle.Diameter = 0.15 : nozzle.Thickness = 0.007 : nozzle.Standout = 0.3
-            nozzle.Location = 0.3 + 2.2 * i : nozzle.Angle = 180 * i
-            nozzle.NozzleProperties.NozzleFunction = nozzleFunction(i)
+            With nozzle.NozzleProperties
+                .NozzleFunction = nozzleFunction(i) : .OutsideDiameter = 0.15 : .Thickness = 0.007
+                .Standout = 0.3 : .Location = 0.3 + 2.2 * i : .AxisAngle = 180 * i
+            End With
         Next
         With ds("Tube Bundle:Tubes").TubeProperties
             .NumberOfTubes = 120 : .TubeDiameter = 0.019 : .TubeWallThickness = 0.002 : .TubeLength = 3
@@ -51,7 +52,7 @@ Module Program
         End With
         For Each support In {"Shell:Saddle Support:Shell Fixed", "Shell:Saddle Support:Shell Sliding"}
             With ds(support)
-                .ComponentName = support : .Height = 0.4
+                .ComponentName = support
                 .Location = If(support.EndsWith("Fixed"), 0.5, 2.3)
             End With
         Next
