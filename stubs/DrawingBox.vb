@@ -510,14 +510,6 @@ Namespace BelneLia.EDR.Drawing
             RaiseEvent ZoomChangedEvent(oldZoomFactor, newZoomFactor)
         End Sub
 
-        Protected Overrides Sub OnPreviewMouseWheel(e As MouseWheelEventArgs)
-            MyBase.OnPreviewMouseWheel(e)
-            If (Keyboard.Modifiers And ModifierKeys.Control) = 0 Then Return
-            m_Box.PreviousZoomFactor = m_Box.CurrentZoomFactor
-            m_Box.Zoom(m_Box.CurrentZoomFactor * If(e.Delta > 0, 1.25, 0.8), e.GetPosition(m_Box))
-            e.Handled = True
-        End Sub
-
     End Class
 
 End Namespace
