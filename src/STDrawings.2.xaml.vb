@@ -145,8 +145,7 @@ Partial Public Class STDrawings
                     End If
                 End If
 
-                Dim iDrawResult As Integer
-                iDrawResult = ThermosyphonDrawRoutines.DrawThermosyphon(Drawing,
+                hmfTemp = ThermosyphonDrawRoutines.DrawThermosyphon(Drawing,
                                                              gsMetaFileName,
                                                              Flags,
                                                              Pens,

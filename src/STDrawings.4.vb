@@ -324,9 +324,9 @@ Partial Public Class STDrawings
 				Create_SettingPlan = 0
 				Exit Function
 			Finally
-				' j is nonzero only if the end-views pass ran; otherwise ghmf is reset to 0.
+				' ghmf keeps the picture just drawn (0 when the draw failed).
 				If m_DrawingType = eDrawingType.dtMetaFile Then
-					ghmf = j
+					ghmf = DrawResult
 				End If
 
 				VInlet = Nothing

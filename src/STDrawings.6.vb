@@ -14,7 +14,6 @@ Partial Public Class STDrawings
     Friend Function Create_BaffleLayout() As Integer
 
         Dim Readerrcode As Integer
-        Dim MetaFileHandle As Integer
 
         Dim DrawErrMsgID As String
 
@@ -323,7 +322,7 @@ Partial Public Class STDrawings
                 Finally
 
                     If m_DrawingType = eDrawingType.dtMetaFile Then
-                        ghmf = MetaFileHandle
+                        ghmf = Readerrcode
                     End If
 
                 End Try
@@ -444,7 +443,6 @@ Partial Public Class STDrawings
     End Function
     Friend Function Create_TubeLayout() As Integer
         Dim Readerrcode As Integer
-        Dim MetaFileHandle As Integer
 
         Try
 
@@ -490,7 +488,7 @@ Partial Public Class STDrawings
         Finally
 
             If m_DrawingType = eDrawingType.dtMetaFile Then
-                ghmf = MetaFileHandle
+                ghmf = Readerrcode
             End If
             ' The changed flag is cleared even when drawing fails or is skipped.
             m_TubeLayoutDataChanged = False
@@ -503,7 +501,6 @@ exitFunction:
     Private Function Create_SettingPlanSketch() As Integer
 
         Dim Readerrcode As Integer
-        Dim MetaFileHandle As Integer
         colEnv.Clear()
         colFillDetails.Clear()
 
@@ -525,13 +522,12 @@ exitFunction:
 
         Create_SettingPlanSketch = -1
         If m_DrawingType = eDrawingType.dtMetaFile Then
-            ghmf = MetaFileHandle
+            ghmf = Readerrcode
         End If
     End Function
 
     Private Function Create_SettingPlanSketchAssemblies() As Integer
         Dim Readerrcode As Integer
-        Dim MetaFileHandle As Integer
 
         colEnv.Clear()
         colFillDetails.Clear()
@@ -552,7 +548,7 @@ exitFunction:
         Readerrcode = SketchDrawRoutines.DrawSketch(m_DataSource, gsMetaFileName, giDXF, gsLeft, gsTop, gsXSize, gsYSize, True, 1, 0, 0, Flags, Pens, Drawing, colEnv, m_DXFLayer, colFillDetails)
 
         If m_DrawingType = eDrawingType.dtMetaFile Then
-            ghmf = MetaFileHandle
+            ghmf = Readerrcode
         End If
         Return -1
     End Function

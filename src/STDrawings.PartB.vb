@@ -131,7 +131,7 @@ Partial Public Class STDrawings
 
             End If
 
-            Return DrawInletAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, colEnv, DXF, colFonts, NozzleHeight, m_DXFLayer, gsLeft, gsTop, gsXSize, gsYSize, colFillDetails)
+            Create_InletAssembly = DrawInletAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, colEnv, DXF, colFonts, NozzleHeight, m_DXFLayer, gsLeft, gsTop, gsXSize, gsYSize, colFillDetails)
         Catch ex As Exception
             ' The cursor is reset and fonts are tidied before the error is rethrown to the caller.
             Application.Current.MainWindow.Cursor = System.Windows.Input.Cursors.Arrow
@@ -141,9 +141,8 @@ Partial Public Class STDrawings
             Throw
         Finally
             If m_DrawingType = eDrawingType.dtMetaFile Then
-                ' Make sure the metafile handle is not deleted. We need it for display after this point
-                '  Prevent Void Return on Exit
-                ghmf = 0
+                ' Keep the handle of the picture just drawn (0 when the draw failed). We need it for display after this point
+                ghmf = Create_InletAssembly
             End If
 
         End Try
@@ -191,7 +190,7 @@ Partial Public Class STDrawings
 
             End If
 
-            Return DrawOutletAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, t_DataSource.Exchanger, colEnv, t_DataSource.ExchangerUnits,
+            Create_OutletAssembly = DrawOutletAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, t_DataSource.Exchanger, colEnv, t_DataSource.ExchangerUnits,
                                         DXF, t_DataSource.StationaryHeadCylinder, t_DataSource.RearHeadCylinder, t_DataSource.OutletChannelDishedHead, t_DataSource.VTypeOutlet,
                                                  t_DataSource.colStatHeadNozzles, t_DataSource.colShellNozzles, t_DataSource.colRearHeadNozzles, t_DataSource.OutletCoverPlate,
                                                  t_DataSource.colFlanges, t_DataSource.ExchDim, colFonts, t_DataSource.ExchTubes, t_DataSource.ExchBaffles, t_DataSource.OutletTubesheet,
@@ -207,9 +206,8 @@ Partial Public Class STDrawings
 
         Finally
             If m_DrawingType = eDrawingType.dtMetaFile Then
-                ' Make sure the metafile handle is not deleted. We need it for display after this point
-                '  Prevent Void Return on Exit
-                ghmf = 0
+                ' Keep the handle of the picture just drawn (0 when the draw failed). We need it for display after this point
+                ghmf = Create_OutletAssembly
             End If
 
         End Try
@@ -269,9 +267,7 @@ Partial Public Class STDrawings
 
             End If
 
-            ' The result of the shell drawing is discarded. This function returns 0 whether or not
-            ' drawing succeeds.
-            Dim dummy As Short = DrawShellAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, t_DataSource.Exchanger, colEnv, t_DataSource.ExchangerUnits,
+            Create_ShellAssembly = DrawShellAssembly(Drawing, gsMetaFileName, Flags, Pens, m_DataSource, t_DataSource.Exchanger, colEnv, t_DataSource.ExchangerUnits,
                         DXF, NoOfLiquidInlet, t_DataSource.colShellNozzles, t_DataSource.colFlanges, t_DataSource.ExchDim, colFonts, t_DataSource.StationaryHeadCylinder,
                           t_DataSource.ExchTubes, t_DataSource.ExchBaffles, t_DataSource.ShellCylinder, t_DataSource.RearHeadCylinder, NozzleHeight, t_DataSource.InletTubeSheet,
                            t_DataSource.OutletTubesheet, t_DataSource.colSupports, NoOfShellInletNozzles, t_DataSource.ShellInletCone, t_DataSource.ShellOutletCone, t_DataSource.ShellInletCylinder,
@@ -287,9 +283,8 @@ Partial Public Class STDrawings
             Call TidyAfterDrawError(ghmf, colFonts)
         Finally
             If m_DrawingType = eDrawingType.dtMetaFile Then
-                ' Make sure the metafile handle is not deleted. We need it for display after this point
-                '  Prevent Void Return on Exit
-                ghmf = 0
+                ' Keep the handle of the picture just drawn (0 when the draw failed). We need it for display after this point
+                ghmf = Create_ShellAssembly
             End If
 
         End Try
