@@ -613,10 +613,15 @@ Partial Module DrawSubroutines
 
         '--- If we have plotted the Metafile in a different form so close it ---
 
+        'Close the weights and measures file (if open)
+        If theDrawingDetails.WeightsFile >= 0 Then
+            FileClose(theDrawingDetails.WeightsFile)
+            theDrawingDetails.WeightsFile = -1
+        End If
+
         If theDrawingDetails.DXF Then
-            ' For DXF output only the file is closed. Closing the weights file, restoring the
-            ' inlet side, restoring the mapping and rescaling the envelopes are all in the Else
-            ' branch and are not run.
+            ' For DXF output only the file is closed. Restoring the inlet side, restoring the
+            ' mapping and rescaling the envelopes are all in the Else branch and are not run.
             hMeta = theDrawingDetails.Drawing.CloseFile
             System.Windows.Application.Current.MainWindow.Cursor = System.Windows.Input.Cursors.Arrow
         Else
@@ -626,12 +631,6 @@ Partial Module DrawSubroutines
             Else
                 ' For HDC output the returned handle is the device context itself.
                 hMeta = hdcMeta
-            End If
-
-            'Close the weights and measures file (if open)
-            If theDrawingDetails.WeightsFile >= 0 Then
-                FileClose(theDrawingDetails.WeightsFile)
-                theDrawingDetails.WeightsFile = -1
             End If
 
             'Reset the inlet on left to original state if necessary

@@ -949,7 +949,7 @@ Public Class SPDataset
     ''' Dimensions are stored multiplied by 1000 and read back divided by 1000; setting 1.25 stores
     ''' 1250. Codes 0 to 27 select the field. Any other code reads 0 and is ignored on set.
     ''' </summary>
-    Friend Property ExchangerDimensions(iCode As Short) As Single
+    Public Property ExchangerDimensions(iCode As Short) As Single
         Get
             If iCode = 0 Then
                 ExchangerDimensions = m_ExchDim.D0 / 1000

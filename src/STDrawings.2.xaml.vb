@@ -546,9 +546,10 @@ Partial Public Class STDrawings
         End If
         ' The old picture is cleared before redisplaying at the new size.
         Diagram.Cls()
-        ' ReDraw is requested only when RunSource is 0.
+        ' ReDraw is requested only when RunSource is 0, and only for this redisplay.
         If RunSource = 0 Then ReDraw = True
         Display(0)
+        ReDraw = False
         Diagram.PreferredAspectRatio = PreferredAspectRatio
     End Sub
 

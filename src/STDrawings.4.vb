@@ -201,13 +201,13 @@ Partial Public Class STDrawings
 				End If
 			End If
 
+			Exch.Exchanger.Horizontal = Exch.ExchProcess.ExchangerOrientation
+
 			If giMechx = True Then
 				Exch.ExchBaffles.UseSpaces = False
 				' Cleared so that the check after drawing reports only messages raised by this
 				' run.
 				ExchErrors.NumberOfMessages = 0
-
-				Exch.Exchanger.Horizontal = Exch.ExchProcess.ExchangerOrientation
 
 				If Exch.Exchanger.FrontType = "V" Then
 					' The outside diameter is the inside diameter plus both walls, e.g. 1000 + 2 *

@@ -475,6 +475,8 @@ Partial Public Class STDrawings
         Else
             Flags.DrawInletOnLeft = giInletLeft
         End If
+        ' The drawing API takes the control's DXF flag for every drawing, as the component drawing does.
+        Drawing.DXF = giDXF
         Flags.Mechanical = giMechx
         Flags.DiagnosticFile = iDiagnosticFile
         Flags.TascTemaSheet = giTemaSheet

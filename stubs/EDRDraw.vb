@@ -438,10 +438,10 @@ Namespace ATVDrawUtils
             If m_Current IsNot Nothing Then m_Current.FullWindow = m_Mapping
         End Sub
 
-        ''' <summary>Opens a new picture (a file when a name is given) and returns its handle.</summary>
+        ''' <summary>Opens a new picture (a file when a name is given) and returns its handle. Its window is the first Define_Mapping it is given.</summary>
         Public Function CreateFile(Optional fileName As String = Nothing) As Integer
             m_NextHandle += 1
-            m_Current = New Picture With {.Handle = m_NextHandle, .FileName = fileName, .FullWindow = m_Mapping}
+            m_Current = New Picture With {.Handle = m_NextHandle, .FileName = fileName}
             m_Pictures(m_Current.Handle) = m_Current
             m_Entities = m_Current.Entities
             If Draw IsNot Nothing AndAlso DrawsOnBox() Then DrawingBoxBridge.Show(Draw, m_Entities, 0, 0, 0, 0)
