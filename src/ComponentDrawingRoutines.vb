@@ -20,6 +20,8 @@ Friend Module ComponentDrawingRoutines
         Dim rc As Single, d As Single, L As Single
         Dim xmin As Single, xmax As Single, ymin As Single, ymax As Single
         Dim Defaults As Boolean
+        'Set up component drawing properties (the sizes below read the drawing flags)
+        Details.Control.SetupComponentDrawingDetails()
         With objComponent
             d = .XSize
             L = .YSize
@@ -48,8 +50,6 @@ Friend Module ComponentDrawingRoutines
                 ymin = -0.7 * rc
                 ymax = 0.7 * rc
                 'Create metafile
-                'Set up component drawing properties
-                .Control.SetupComponentDrawingDetails()
                 ' A DXF drawing goes into the control's DXF file.
                 hdcMeta = .Drawing.CreateFile(IIf(.DXF, .Control.DXFFilename, Nothing))
                 'Force weights to be calculated

@@ -431,7 +431,6 @@ Public Class SPDataset
                                 sKeyName = Mid(sComponentName, 1, Len(sComponentName) - 12) & sCompExt
                             Case "Nozzle Dome"
                                 sKeyName = Mid(sComponentName, 1, Len(sComponentName) - 12) & sCompExt
-                                sKeyName = sComponentName & sCompExt
                         End Select
 
                         ' A nozzle matches when the key equals the name of the nozzle or of any of

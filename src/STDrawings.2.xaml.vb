@@ -513,10 +513,16 @@ Partial Public Class STDrawings
         m_bIgnoreShellZoom = False
     End Sub
 
+    Private Sub drawingBox_MouseRightButtonDown(sender As Object, e As MouseButtonEventArgs)
+        ' This is reached from a right-button press, so 1 is sent only when the left button is
+        ' also down; otherwise 2.
+        RaiseEvent MouseClick(Me, New MouseClickEventArgs(CShort(IIf(e.LeftButton = MouseButtonState.Pressed, 1S, 2S))))
+    End Sub
+
     Private Sub OnMouseRightButtonDown(sender As Object, e As MouseButtonEventArgs) Handles ZDiagram.MouseRightButtonDown
         ' Right clicks are ignored while printing.
         If m_bPrinting Then Return
-        ' MouseClickHandler raises MouseClick itself when the click goes to the host.
+        drawingBox_MouseRightButtonDown(sender, e)
         MouseClickHandler(sender, e)
     End Sub
 

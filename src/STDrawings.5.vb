@@ -54,8 +54,8 @@ Partial Public Class STDrawings
                 End If
             Next
 
-            ' With no envelope hit, or with editing turned off, the click goes to the host as a
-            ' plain MouseClick event.
+            ' With no envelope hit, or with editing turned off, the click goes to the host only as
+            ' the MouseClick event that every right click raises.
             If (IsNothing(foundEnv) = False) And m_Editable Then
                 Select Case m_DisplayType
                     Case eSPDisplayType.spdtSettingPlanSketch
@@ -174,9 +174,6 @@ Partial Public Class STDrawings
 
                         End If
                     Case eSPDisplayType.spdtTubeLayoutOutput
-                        ' Any state other than the left button pressed is reported as the right
-                        ' button.
-                        RaiseEvent MouseClick(Me, New MouseClickEventArgs(CType(IIf(e.LeftButton = MouseButtonState.Pressed, UpgradeSupport.vbLeftButton, UpgradeSupport.vbRightButton), Short)))
 
                     Case eSPDisplayType.spdtInletAssembly
 
@@ -201,15 +198,12 @@ Partial Public Class STDrawings
                         End If
 
                 End Select
-            Else
-
-                RaiseEvent MouseClick(Me, New MouseClickEventArgs(CType(IIf(e.LeftButton = MouseButtonState.Pressed, UpgradeSupport.vbLeftButton, UpgradeSupport.vbRightButton), Short)))
             End If
 
         End If
 
         ' In mechanical drawings, the assembly views also open the dimension editor, and tube
-        ' layout clicks always go to the host as MouseClick events.
+        ' layout clicks go to the host only as the MouseClick event of every right click.
         If giMechx And Not iSkip Then
             ' mechanical drawing
             Dim iInletLeft As Short = giInletLeft
@@ -243,25 +237,20 @@ Partial Public Class STDrawings
                         index = Utils.GetMouseIndex(foundEnv.Key)
                         If index Then
                             Mouse_Change_Dimensions(seleml, index, Me, Diagram, FindParent(), mouseX, mouseY, gsDecimalPoint, gsThousandSep, m_DataSource.colStatHeadNozzles, m_DataSource.colShellNozzles, m_DataSource.colRearHeadNozzles, m_DataSource.colSupports, oMechEventHandler, oMechLabelledValue, foundEnv, m_DataSource, aMouseChDimen)
+                        Else
+                            afComponentDimensions = New fComponentDimensions
+                            Component_Dimensions(index, mouseX, mouseY, Diagram, FindParent(), foundEnv, afComponentDimensions)
                         End If
 
                     Case eSPDisplayType.spdtTubeLayout
 
-                        RaiseEvent MouseClick(Me, New MouseClickEventArgs(CType(IIf(e.LeftButton = MouseButtonState.Pressed, UpgradeSupport.vbLeftButton, UpgradeSupport.vbRightButton), Short)))
-
                     Case eSPDisplayType.spdtTubeLayoutOutput
-
-                        RaiseEvent MouseClick(Me, New MouseClickEventArgs(CType(IIf(e.LeftButton = MouseButtonState.Pressed, UpgradeSupport.vbLeftButton, UpgradeSupport.vbRightButton), Short)))
 
 
                     Case eSPDisplayType.spdtBaffleLayout
                     Case eSPDisplayType.spdtThermosyphon
 
                 End Select
-            Else
-                ' Reached when nothing is hit or editing is off. It is also reached when seleml is
-                ' 0, which happens when the only match is the first envelope in the collection.
-                RaiseEvent MouseClick(Me, New MouseClickEventArgs(CType(IIf(e.LeftButton = MouseButtonState.Pressed, UpgradeSupport.vbLeftButton, UpgradeSupport.vbRightButton), Short)))
             End If
         End If
     End Sub

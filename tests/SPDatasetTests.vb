@@ -41,6 +41,7 @@ Public Class SPDatasetTests
         Assert.Same(created.BoltedCover, ds("S1 Bolted Cover", "Bolted Cover", mEnums.eNozzlePosition.pShellStationary))
         Assert.Same(created, ds("S1 Nozzle Pad", "Nozzle Pad", mEnums.eNozzlePosition.pShellStationary))
         Assert.NotNull(created.NozzlePad)
+        Assert.Same(created.Dome, ds("S1 Nozzle Dome", "Nozzle Dome", mEnums.eNozzlePosition.pShellStationary))
         Assert.Single(ds.colShellNozzles)
 
         ' A head nozzle goes into its own list.
