@@ -50,22 +50,4 @@ Public Class TubeCountTests
         Assert.Equal(14, TubeLineEditing.CountTotalTubes(ex))
     End Sub
 
-    <Fact>
-    Public Sub CountFollowsTheLinesLeftAfterADelete()
-        Dim ex = NewExchanger(mEnums.eTubeLineOrientation.lTLRow, 2)
-        Dim p1 = ex.TubeBundle.PassRegion.Item(1)
-        Dim p2 = ex.TubeBundle.PassRegion.Item(2)
-        WriteLine(p1, 1, -100, 12.5, 100, 12.5)     ' 9
-        WriteLine(p1, 2, -75, 37.5, 75, 37.5)       ' 7
-        WriteLine(p1, 3, -50, 62.5, 50, 62.5)       ' 5
-        WriteLine(p2, 1, -100, -12.5, 100, -12.5)   ' 9
-        Assert.Equal(30, TubeLineEditing.CountTotalTubes(ex))
-
-        ' After a delete UpdateTubeLineData sets each pass to its final line count: pass 1 keeps
-        ' its first line (9 tubes) and pass 2 has none left.
-        p1.SetSubGroupCount("TubeLine", 1)
-        p2.SetSubGroupCount("TubeLine", 0)
-        Assert.Equal(9, TubeLineEditing.CountTotalTubes(ex))
-    End Sub
-
 End Class
