@@ -270,16 +270,16 @@ Module SketchDrawRoutines
 
                     'Flanges at shell covers and so on
                     For i = 1 To 9
-                        .colFlanges(CStr(i)).InsideDiameter = 1000
-                        .colFlanges(CStr(i)).Diameter = 1250
-                        .colFlanges(CStr(i)).Width = 100
+                        .colFlanges(sNozzleLocAlign(i)).InsideDiameter = 1000
+                        .colFlanges(sNozzleLocAlign(i)).Diameter = 1250
+                        .colFlanges(sNozzleLocAlign(i)).Width = 100
                         ' For D and M shells the hub width is not assigned, so those flanges keep
                         ' the hub width they already have.
-                        If .Exchanger.ShellType <> "D" And .Exchanger.ShellType <> "M" Then .colFlanges(CStr(i)).HubWidth = 40
-                        .colFlanges(CStr(i)).Thickness1 = 0
-                        .colFlanges(CStr(i)).Thickness2 = 13
+                        If .Exchanger.ShellType <> "D" And .Exchanger.ShellType <> "M" Then .colFlanges(sNozzleLocAlign(i)).HubWidth = 40
+                        .colFlanges(sNozzleLocAlign(i)).Thickness1 = 0
+                        .colFlanges(sNozzleLocAlign(i)).Thickness2 = 13
                         'Changing the colour
-                        With CType(.colFlanges(CStr(i)), _ISPDrawSpecial)
+                        With CType(.colFlanges(sNozzleLocAlign(i)), _ISPDrawSpecial)
                             .Filled = iOrig
                             'Flanges at tubesheet and cover are painted with other fluid side color
                             If i = 3 Or i = 4 Or i = 6 Then
@@ -610,19 +610,19 @@ Module SketchDrawRoutines
                                     ' The first stationary head nozzle is written without a count
                                     ' check, so the collection must hold it. The second is set
                                     ' only when Count is above 1.
-                                    .colStatHeadNozzles(1).Location = 550
-                                    If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 550
+                                    .colStatHeadNozzles(0).Location = 550
+                                    If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 550
 
                                     'Code to check for the previous head option and to change the flat head thickness
                                     If .InletChannelDishedHead.FlatHead Then .InletChannelDishedHead.FlatHeadWidth = .InletCoverPlate.Width
                                 Else
                                     'Front head will be mechanical
                                     If DrawSubroutines.Details.DrawingFlags.Mechanical Then
-                                        .colStatHeadNozzles(1).Location = 245
-                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 245
+                                        .colStatHeadNozzles(0).Location = 245
+                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 245
                                     Else
-                                        .colStatHeadNozzles(1).Location = 490
-                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 490
+                                        .colStatHeadNozzles(0).Location = 490
+                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 490
                                     End If
 
                                 End If
@@ -633,11 +633,11 @@ Module SketchDrawRoutines
                                 ' locations just assigned.
                                 If .Exchanger.FrontType = "V" Then
                                     DrawSubroutines.Details.DrawingFlags.Mechanical = True
-                                    .colStatHeadNozzles(1).WeldsTo = "dished head"
-                                    .colStatHeadNozzles(1).FlangeDiameter = 900
-                                    .colStatHeadNozzles(1).FlangeHeightT = 40
-                                    .colStatHeadNozzles(1).FlangeHeightL = 100
-                                    .colStatHeadNozzles(1).HubDiameter = 750
+                                    .colStatHeadNozzles(0).WeldsTo = "dished head"
+                                    .colStatHeadNozzles(0).FlangeDiameter = 900
+                                    .colStatHeadNozzles(0).FlangeHeightT = 40
+                                    .colStatHeadNozzles(0).FlangeHeightL = 100
+                                    .colStatHeadNozzles(0).HubDiameter = 750
                                 End If
                             End If
                         End With
@@ -688,7 +688,7 @@ Module SketchDrawRoutines
                                 ' then returns to 325. Both adjustments read Mechanical and the
                                 ' diameter afresh, so a change to either in between would leave
                                 ' the standouts altered.
-                                For i = 1 To .colStatHeadNozzles.Count
+                                For i = 0 To .colStatHeadNozzles.Count - 1
                                     .colStatHeadNozzles(i).Standout += .StationaryHeadCylinder.Diameter / 2
                                 Next i
                             End If
@@ -696,7 +696,7 @@ Module SketchDrawRoutines
                             ' passed on to DrawShell and DrawRear below.
                             DrawSubroutines.DrawFront(j, m_DataSource, 0, FrontLoc, FrontDimn, iFirst, MaxRadius, Cylinder, DumRr, iStdHead, DimnsTo, False)
                             If DrawSubroutines.Details.DrawingFlags.Mechanical Then
-                                For i = 1 To .colStatHeadNozzles.Count
+                                For i = 0 To .colStatHeadNozzles.Count - 1
                                     .colStatHeadNozzles(i).Standout -= .StationaryHeadCylinder.Diameter / 2
                                 Next i
                             End If
@@ -741,7 +741,7 @@ Module SketchDrawRoutines
                             If .Exchanger.ShellType = "D" Or .Exchanger.ShellType = "M" Then Dimns = 3500
 
                             If DrawSubroutines.Details.DrawingFlags.Mechanical Then
-                                For i = 1 To .colShellNozzles.Count
+                                For i = 0 To .colShellNozzles.Count - 1
                                     .colShellNozzles(i).Standout += .ShellCylinder.Diameter / 2
                                 Next i
                             End If
@@ -754,7 +754,7 @@ Module SketchDrawRoutines
                             'Code to take care of the rear head type = V and nozzles not being drawn for it
                             If .Exchanger.RearType = "V" Then
                                 DrawSubroutines.Details.DrawingFlags.Mechanical = True
-                                .colRearHeadNozzles(1).WeldsTo = "dished head"
+                                .colRearHeadNozzles(0).WeldsTo = "dished head"
                             Else
                                 DrawSubroutines.Details.DrawingFlags.Mechanical = False
 
@@ -765,7 +765,7 @@ Module SketchDrawRoutines
                             If .colRearHeadNozzles.Count > 0 Then
                                 ' This is set before the rear-type branches so that any branch
                                 ' below can override it.
-                                .colRearHeadNozzles(1).Location = 490
+                                .colRearHeadNozzles(0).Location = 490
                             End If
                             If .Exchanger.RearType = "S" Then
                                 ' The S rear gets a larger outlet head and rear head cylinder.
@@ -789,9 +789,9 @@ Module SketchDrawRoutines
                                 .colFlanges("SHELL_COVER_AT_SHELL").Diameter = 1400
                                 DrawSubroutines.Details.DrawingFlags.Mechanical = True
                                 If .colRearHeadNozzles.Count > 0 Then
-                                    .colRearHeadNozzles(1).Standout = 100
+                                    .colRearHeadNozzles(0).Standout = 100
                                     .RearHeadCylinder.Length = 550
-                                    If Not .OutletChannelDishedHead.FlatHead Then .colRearHeadNozzles(1).WeldsTo = "dished head"
+                                    If Not .OutletChannelDishedHead.FlatHead Then .colRearHeadNozzles(0).WeldsTo = "dished head"
                                 End If
                                 'Flat head thickness was not displaying
                                 If .OutletChannelDishedHead.FlatHead Then .OutletChannelDishedHead.FlatHeadWidth = .OutletCoverPlate.Width
@@ -833,8 +833,8 @@ Module SketchDrawRoutines
                                 End If
                                 DrawSubroutines.Details.DrawingFlags.Mechanical = True
                                 If .colRearHeadNozzles.Count > 0 Then
-                                    .colRearHeadNozzles(1).Standout = 100
-                                    If Not .OutletChannelDishedHead.FlatHead Then .colRearHeadNozzles(1).WeldsTo = "dished head"
+                                    .colRearHeadNozzles(0).Standout = 100
+                                    If Not .OutletChannelDishedHead.FlatHead Then .colRearHeadNozzles(0).WeldsTo = "dished head"
                                 End If
                                 'Flat head thickness was not displaying
                                 If .OutletChannelDishedHead.FlatHead Then .OutletChannelDishedHead.FlatHeadWidth = .OutletCoverPlate.Width
@@ -844,15 +844,15 @@ Module SketchDrawRoutines
                                 'If the rear is V type with cone then make the rear head nozzle's weld to as dished head
                                 ' It is understood that any other nozzle on the rear head will not be allowed when the rear is
                                 'V type with a cone as support
-                                .colRearHeadNozzles(1).WeldsTo = "dished head"
-                                .colRearHeadNozzles(1).FlangeDiameter = 900
-                                .colRearHeadNozzles(1).FlangeHeightT = 40
-                                .colRearHeadNozzles(1).FlangeHeightL = 100
-                                .colRearHeadNozzles(1).HubDiameter = 750
+                                .colRearHeadNozzles(0).WeldsTo = "dished head"
+                                .colRearHeadNozzles(0).FlangeDiameter = 900
+                                .colRearHeadNozzles(0).FlangeHeightT = 40
+                                .colRearHeadNozzles(0).FlangeHeightL = 100
+                                .colRearHeadNozzles(0).HubDiameter = 750
                             ElseIf .Exchanger.RearType = "W" And Not .OutletChannelDishedHead.FlatHead Then
                                 If .colRearHeadNozzles.Count > 0 Then
                                     'Value was set to 325, so there was overlap with support plate
-                                    .colRearHeadNozzles(1).Location = 550
+                                    .colRearHeadNozzles(0).Location = 550
                                 End If
 
                             ElseIf .Exchanger.RearType = "W" And .OutletChannelDishedHead.FlatHead Then
@@ -864,7 +864,7 @@ Module SketchDrawRoutines
                             ElseIf .Exchanger.RearType = "M" Then
 
                                 If .colRearHeadNozzles.Count > 0 Then
-                                    .colRearHeadNozzles(1).Location = 550
+                                    .colRearHeadNozzles(0).Location = 550
                                 Else
                                     .RearHeadCylinder.Length = 200
                                 End If
@@ -872,14 +872,14 @@ Module SketchDrawRoutines
                                 If .OutletChannelDishedHead.FlatHead Then .OutletChannelDishedHead.FlatHeadWidth = .OutletCoverPlate.Width
                             ElseIf .Exchanger.RearType = "P" Then
                                 If .colRearHeadNozzles.Count > 0 Then
-                                    .colStatHeadNozzles(1).Standout = 325
+                                    .colStatHeadNozzles(0).Standout = 325
                                 End If
 
                             ElseIf .Exchanger.RearType <> "D" And .Exchanger.RearType <> "P" Then
                                 If .colRearHeadNozzles.Count = 0 Then
                                     .RearHeadCylinder.Length = 200
                                 End If
-                                .colStatHeadNozzles(1).WeldsTo = "dished head"
+                                .colStatHeadNozzles(0).WeldsTo = "dished head"
                             End If
                             ' This block runs after the rear-type branches above. For a
                             ' floating-head K shell it overrides the location and standout those
@@ -888,19 +888,19 @@ Module SketchDrawRoutines
                                 If .Exchanger.RearType = "U" Then
                                     ' A U rear places the nozzle at 745; every other floating rear
                                     ' type places it at 4600.
-                                    .colRearHeadNozzles(1).Location = 745
+                                    .colRearHeadNozzles(0).Location = 745
                                 Else
-                                    .colRearHeadNozzles(1).Location = 4600
+                                    .colRearHeadNozzles(0).Location = 4600
                                 End If
-                                .colRearHeadNozzles(1).Standout = 325
+                                .colRearHeadNozzles(0).Standout = 325
                                 'Change the nozzle function to weir in case of fixed dished head type
-                                If Not DrawSubroutines.Details.DrawingFlags.Mechanical Then .colRearHeadNozzles(1).NozzleFunction = "weir"
+                                If Not DrawSubroutines.Details.DrawingFlags.Mechanical Then .colRearHeadNozzles(0).NozzleFunction = "weir"
                                 ' With Mechanical set, the rear head nozzle standout becomes 325
                                 ' plus half the shell diameter plus the first stationary head
                                 ' nozzle's FlangeHeightL. For a K shell the diameter is 1250 by
                                 ' now, so a FlangeHeightL of 75 gives 325 + 625 + 75 = 1025. After
                                 ' a V front head the flange height is 100 and the result is 1050.
-                                If DrawSubroutines.Details.DrawingFlags.Mechanical Then .colRearHeadNozzles(1).Standout = .colRearHeadNozzles(1).Standout + 0.5 * .ShellCylinder.Diameter + .colStatHeadNozzles(1).FlangeHeightL
+                                If DrawSubroutines.Details.DrawingFlags.Mechanical Then .colRearHeadNozzles(0).Standout = .colRearHeadNozzles(0).Standout + 0.5 * .ShellCylinder.Diameter + .colStatHeadNozzles(0).FlangeHeightL
                             End If
 
                             DrawSubroutines.DrawRear(j, LoopPosition, m_DataSource, FrontLoc, FrontDimn, 0, iFirst, 0, 0, 0, 0, Cylinder, DumRr, iStdHead, False)
@@ -936,8 +936,8 @@ Module SketchDrawRoutines
 
                         With m_DataSource
                             'Front head nozzles on channel
-                            .colStatHeadNozzles(1).Location = 490
-                            If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 490
+                            .colStatHeadNozzles(0).Location = 490
+                            If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 490
                             .Exchanger.FloatingHead = False
 
 
@@ -949,29 +949,29 @@ Module SketchDrawRoutines
                             End If
 
                             If .Exchanger.FrontType = "B" Then
-                                .colStatHeadNozzles(1).Location = 550
-                                If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 550
+                                .colStatHeadNozzles(0).Location = 550
+                                If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 550
                                 'Code to check for the previous head option and to change the flat head thickness
                                 If .InletChannelDishedHead.FlatHead Then .InletChannelDishedHead.FlatHeadWidth = .InletCoverPlate.Width
                             Else
                                 'Then the front head will be drawn mechanically
                                 If DrawSubroutines.Details.DrawingFlags.Mechanical Then
-                                    .colStatHeadNozzles(1).Location = 245
-                                    If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 245
+                                    .colStatHeadNozzles(0).Location = 245
+                                    If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 245
                                 Else
                                     'The front head will be drawn by using reference to tubesheet face
-                                    .colStatHeadNozzles(1).Location = 490
-                                    If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 490
+                                    .colStatHeadNozzles(0).Location = 490
+                                    If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 490
                                 End If
                             End If
 
                             If .Exchanger.FrontType = "V" Then
                                 DrawSubroutines.Details.DrawingFlags.Mechanical = True
-                                .colStatHeadNozzles(1).WeldsTo = "dished head"
-                                .colStatHeadNozzles(1).FlangeDiameter = 900
-                                .colStatHeadNozzles(1).FlangeHeightT = 40
-                                .colStatHeadNozzles(1).FlangeHeightL = 100
-                                .colStatHeadNozzles(1).HubDiameter = 750
+                                .colStatHeadNozzles(0).WeldsTo = "dished head"
+                                .colStatHeadNozzles(0).FlangeDiameter = 900
+                                .colStatHeadNozzles(0).FlangeHeightT = 40
+                                .colStatHeadNozzles(0).FlangeHeightL = 100
+                                .colStatHeadNozzles(0).HubDiameter = 750
                             End If
 
                             ' Shell and rear types are saved before the front head is drawn and
@@ -988,14 +988,14 @@ Module SketchDrawRoutines
                                     'Then the channel is not a flat head
                                     If Not .InletChannelDishedHead.FlatHead Then
 
-                                        .colStatHeadNozzles(1).Location = 550
-                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 550
+                                        .colStatHeadNozzles(0).Location = 550
+                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 550
                                         DrawSubroutines.DrawFront(j, m_DataSource, 0, FrontLoc, FrontDimn, iFirst, 0, Cylinder, DumRr, iStdHead, DimnsTo, False)
 
                                     Else
                                         'The channel is a flat head
-                                        .colStatHeadNozzles(1).Location = 550
-                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(2).Location = 550
+                                        .colStatHeadNozzles(0).Location = 550
+                                        If .colStatHeadNozzles.Count > 1 Then .colStatHeadNozzles(1).Location = 550
                                         'Rather than manually setting the flat head thickness we will simply set the width to the component width
                                         .InletChannelDishedHead.FlatHeadWidth = .InletCoverPlate.Width
                                         DrawSubroutines.DrawFront(j, m_DataSource, 0, FrontLoc, FrontDimn, iFirst, 0, Cylinder, DumRr, iStdHead, DimnsTo, False)
@@ -1137,7 +1137,7 @@ Module SketchDrawRoutines
                             .Exchanger.FloatingHead = False
                             .Exchanger.Horizontal = False
                             If .colRearHeadNozzles.Count > 0 Then
-                                .colRearHeadNozzles(1).Location = 490
+                                .colRearHeadNozzles(0).Location = 490
                             End If
                             ' On this path Dimns is 4200 after an F shell and 0 for every other
                             ' shell type.
@@ -1203,7 +1203,7 @@ Module SketchDrawRoutines
                                         DrawSubroutines.Details.DrawingFlags.Mechanical = True
                                         'Start of code for dished end nozzle issue
                                         If .colRearHeadNozzles.Count > 0 Then
-                                            .colRearHeadNozzles(1).WeldsTo = "dished head"
+                                            .colRearHeadNozzles(0).WeldsTo = "dished head"
                                         End If
                                         'End of code for dished end nozzle issue
                                         DrawSubroutines.DrawRear(j, LoopPosition, m_DataSource, FrontLoc, FrontDimn, 0, iFirst, 0, 0, 0, 0, Cylinder, DumRr, iStdHead, False)
@@ -1230,8 +1230,8 @@ Module SketchDrawRoutines
                                         DrawSubroutines.Details.DrawingFlags.Mechanical = True
                                         'Start of code to fix the dished end nozzle issue
                                         If .colRearHeadNozzles.Count > 0 Then
-                                            .colRearHeadNozzles(1).Location = 310
-                                            .colRearHeadNozzles(1).Angle = 180
+                                            .colRearHeadNozzles(0).Location = 310
+                                            .colRearHeadNozzles(0).Angle = 180
                                         End If
                                         'End of code to fix the dished end nozzle issue
                                         DrawSubroutines.DrawRear(j, LoopPosition, m_DataSource, FrontLoc, FrontDimn, 0, iFirst, 0, 0, 0, 0, Cylinder, DumRr, iStdHead, False)
@@ -1263,7 +1263,7 @@ Module SketchDrawRoutines
                                         .colFlanges("SHELL_COVER_AT_SHELL").Diameter = 1400
                                         DrawSubroutines.Details.DrawingFlags.Mechanical = True
                                         If .colRearHeadNozzles.Count > 0 Then
-                                            .colRearHeadNozzles(1).WeldsTo = "dished head"
+                                            .colRearHeadNozzles(0).WeldsTo = "dished head"
                                         End If
 
                                         DrawSubroutines.DrawRear(j, LoopPosition, m_DataSource, FrontLoc, FrontDimn, 0, iFirst, 0, 0, 0, 0, Cylinder, DumRr, iStdHead, False)
@@ -1290,8 +1290,8 @@ Module SketchDrawRoutines
                                         .colFlanges("SHELL_COVER_AT_SHELL").Diameter = 1400
                                         DrawSubroutines.Details.DrawingFlags.Mechanical = True
                                         If .colRearHeadNozzles.Count > 0 Then
-                                            .colRearHeadNozzles(1).Location = 250
-                                            .colRearHeadNozzles(1).Angle = 180
+                                            .colRearHeadNozzles(0).Location = 250
+                                            .colRearHeadNozzles(0).Angle = 180
                                         End If
 
                                         DrawSubroutines.DrawRear(j, LoopPosition, m_DataSource, FrontLoc, FrontDimn, 0, iFirst, 0, 0, 0, 0, Cylinder, DumRr, iStdHead, False)
@@ -1330,13 +1330,13 @@ Module SketchDrawRoutines
                                 Case "V"
                                     'When a V type rear head with cone support is drawn the nozzle flags itself as
                                     'a dished head nozzle instead of a plane head nozzle.
-                                    .colRearHeadNozzles(1).WeldsTo = "dished head"
+                                    .colRearHeadNozzles(0).WeldsTo = "dished head"
                                     ' The first rear head nozzle is written without a count check,
                                     ' so a V rear needs at least one rear head nozzle.
-                                    .colRearHeadNozzles(1).FlangeDiameter = 900
-                                    .colRearHeadNozzles(1).FlangeHeightT = 40
-                                    .colRearHeadNozzles(1).FlangeHeightL = 100
-                                    .colRearHeadNozzles(1).HubDiameter = 750
+                                    .colRearHeadNozzles(0).FlangeDiameter = 900
+                                    .colRearHeadNozzles(0).FlangeHeightT = 40
+                                    .colRearHeadNozzles(0).FlangeHeightL = 100
+                                    .colRearHeadNozzles(0).HubDiameter = 750
 
                                     'Start of code to draw a V type head with a cone nozzle support
                                     If Not .VTypeOutlet.ChannelCone.Concentric Then 'V type head with cone support
@@ -1567,42 +1567,42 @@ Module SketchDrawRoutines
                 'Start of code to draw the shell nozzles for the step by step drawing
                 If Exch.CounterCurrentFlow Then
                     'Shell no 1 is the outlet nozzle and flanges of nozzles are drawn towards inlet hence count starting from outlet
-                    If colNozzles.Count > 0 Then colNozzles(1).Location = 3700
+                    If colNozzles.Count > 0 Then colNozzles(0).Location = 3700
                     ' Counter-current flow swaps the first two locations, 3700 and 300, compared
                     ' with co-current flow.
-                    If colNozzles.Count > 1 Then colNozzles(2).Location = 300
+                    If colNozzles.Count > 1 Then colNozzles(1).Location = 300
                 Else
-                    If colNozzles.Count > 0 Then colNozzles(1).Location = 300
-                    If colNozzles.Count > 1 Then colNozzles(2).Location = 3700
+                    If colNozzles.Count > 0 Then colNozzles(0).Location = 300
+                    If colNozzles.Count > 1 Then colNozzles(1).Location = 3700
                 End If
 
             Case "F"
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 300
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 300
                 'Changing the shell nozzle location to be at the upper edge of the fixed dished head
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 300
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 300
             Case "G"
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 2000
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 2000
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 2000
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 2000
             Case "H"
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 1000
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 3000
-                If colNozzles.Count > 2 Then colNozzles(3).Location = 1000
-                If colNozzles.Count > 3 Then colNozzles(4).Location = 3000
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 1000
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 3000
+                If colNozzles.Count > 2 Then colNozzles(2).Location = 1000
+                If colNozzles.Count > 3 Then colNozzles(3).Location = 3000
             Case "I"
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 300
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 3700
-                If colNozzles.Count > 2 Then colNozzles(3).Location = 2000
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 300
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 3700
+                If colNozzles.Count > 2 Then colNozzles(2).Location = 2000
             Case "J"
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 2000
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 300
-                If colNozzles.Count > 2 Then colNozzles(3).Location = 3700
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 2000
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 300
+                If colNozzles.Count > 2 Then colNozzles(2).Location = 3700
             Case "K"
                 If FloatingHead = "Y" Then
-                    If colNozzles.Count > 0 Then colNozzles(1).Location = 745
-                    If colNozzles.Count > 1 Then colNozzles(2).Location = 2545
+                    If colNozzles.Count > 0 Then colNozzles(0).Location = 745
+                    If colNozzles.Count > 1 Then colNozzles(1).Location = 2545
                 Else
-                    If colNozzles.Count > 0 Then colNozzles(1).Location = 2000
-                    If colNozzles.Count > 1 Then colNozzles(2).Location = 2000
+                    If colNozzles.Count > 0 Then colNozzles(0).Location = 2000
+                    If colNozzles.Count > 1 Then colNozzles(1).Location = 2000
                 End If
                 ' For K shells any cone-welded nozzle is moved to 215 after the positions above,
                 ' overriding them.
@@ -1612,13 +1612,13 @@ Module SketchDrawRoutines
                     End If
                 Next
             Case "X"
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 2000
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 2000
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 2000
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 2000
             Case "D", "M"
                 ' D and M put the first two nozzles at 3500, the same value used as their shell
                 ' length in the assembly drawing.
-                If colNozzles.Count > 0 Then colNozzles(1).Location = 3500
-                If colNozzles.Count > 1 Then colNozzles(2).Location = 3500
+                If colNozzles.Count > 0 Then colNozzles(0).Location = 3500
+                If colNozzles.Count > 1 Then colNozzles(1).Location = 3500
         End Select
     End Sub
 
