@@ -74,6 +74,7 @@ Module AssemblyDrawingRoutines
             .colEnv = colEnv
             .colFillDetails = colFillDetails
             .DXF = iDXF
+            .WeightsFile = -1
             .Units = m_DataSource.ExchangerUnits
             .DiagnosticFile = Flags.DiagnosticFile
             ' Every layer from dxfDimensions to dxfHoldProcessDimensions is copied, so iDXFLayers
@@ -204,25 +205,25 @@ Module AssemblyDrawingRoutines
                 End With
             Else
                 If DrawSubroutines.IsAxialNozzle(m_DataSource.colStatHeadNozzles) Then
-                    A = A - m_DataSource.colStatHeadNozzles(1).FlangeHeightL - 200
+                    A = A - m_DataSource.colStatHeadNozzles(0).FlangeHeightL - 200
                     AxialNozzle = True
                 End If
             End If
 
             ' Single and double cone heads extend the left limit by a nozzle flange height.
             If DrawSubroutines.IsSingleCone(m_DataSource.colStatHeadNozzles) Or DrawSubroutines.IsDoubleCone(m_DataSource.colStatHeadNozzles) Then
-                A -= m_DataSource.colStatHeadNozzles(1).FlangeHeightL
+                A -= m_DataSource.colStatHeadNozzles(0).FlangeHeightL
             End If
 
             'The extra 5 dims are the width of the pass partition bar and the 2 shells
             'plus a small amount the diff for the heads
             B = Length + 6 * Gap
             If DrawSubroutines.IsAxialNozzle(m_DataSource.colStatHeadNozzles) Then
-                B = B - m_DataSource.colStatHeadNozzles(1).FlangeHeightL - 200
+                B = B - m_DataSource.colStatHeadNozzles(0).FlangeHeightL - 200
             End If
             'Extend to fit entrance nozzle - probably a V type
             If .DrawingFlags.Mechanical And m_DataSource.Exchanger.FrontType = "V" Then
-                B = B + m_DataSource.colStatHeadNozzles(1).FlangeHeightL + 200
+                B = B + m_DataSource.colStatHeadNozzles(0).FlangeHeightL + 200
             End If
 
             If .DrawingFlags.Mechanical Then
@@ -482,6 +483,7 @@ Module AssemblyDrawingRoutines
             .colEnv = colEnv
             .colFillDetails = colFillDetails
             .DXF = iDXF
+            .WeightsFile = -1
             .Units = iUnits
             .DiagnosticFile = Flags.DiagnosticFile
             For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
@@ -589,7 +591,7 @@ Module AssemblyDrawingRoutines
             ' Rear-head nozzles sit at the right end, so cones and axial nozzles extend B rather
             ' than A.
             If DrawSubroutines.IsSingleCone(colRearHeadNozzles) Then
-                B += colRearHeadNozzles(1).FlangeHeightL
+                B += colRearHeadNozzles(0).FlangeHeightL
             End If
             'Extend for axial nozzles
             If .DrawingFlags.Mechanical Then
@@ -863,7 +865,7 @@ Module AssemblyDrawingRoutines
                     ' A nozzle at 180 degrees has its centre line carried from below the head up
                     ' to row A; other nozzles start a quarter diameter above the axis. PenR is
                     ' selected for this line only.
-                    If Math.Abs(colRearHeadNozzles(1).Angle - 180) < 0.0001 Then
+                    If Math.Abs(colRearHeadNozzles(0).Angle - 180) < 0.0001 Then
                         Utils.DrawLine(Dim1(33), -VertDim - DimOffset, Dim1(33), A + DimOffset)
                     Else
                         Utils.DrawLine(Dim1(33), 0.25 * RearHead.Diameter, Dim1(33), A + DimOffset)
@@ -884,7 +886,7 @@ Module AssemblyDrawingRoutines
 
             If Math.Abs(Dim2(34) - Dim1(34)) > 0.0001 Then
                 If AxialNozzle Then
-                    Annotate(Dim1(34), Dim2(34), VertDim, Math.Abs(Dim2(34) - Dim1(34)), "", "Axial_nozzle_standout_outlet", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv, Nothing, RearHead, colRearHeadNozzles(1))
+                    Annotate(Dim1(34), Dim2(34), VertDim, Math.Abs(Dim2(34) - Dim1(34)), "", "Axial_nozzle_standout_outlet", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv, Nothing, RearHead, colRearHeadNozzles(0))
                 Else
                     Annotate(Dim1(34), Dim2(34), VertDim, Math.Abs(Dim2(34) - Dim1(34)), "", "", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv)
                 End If
@@ -1007,6 +1009,7 @@ Module AssemblyDrawingRoutines
             .colEnv = colEnv
             .colFillDetails = colFillDetails
             .DXF = iDXF
+            .WeightsFile = -1
             .Units = iUnits
             .DiagnosticFile = Flags.DiagnosticFile
             For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
@@ -1676,9 +1679,9 @@ Module AssemblyDrawingRoutines
                     TempLeft = TempLeft + PlaceHolder
                 End If
                 If AxialNozzle Then
-                    Annotate(Dim1(32), Dim2(32), VertDim, Math.Abs(Dim2(32) - Dim1(32)), "", "Axial_nozzle_standout", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv, Nothing, StatHead, colStatHeadNozzles(1))
+                    Annotate(Dim1(32), Dim2(32), VertDim, Math.Abs(Dim2(32) - Dim1(32)), "", "Axial_nozzle_standout", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv, Nothing, StatHead, colStatHeadNozzles(0))
                 Else
-                    Annotate(Dim1(32), Dim2(32), VertDim, Math.Abs(Dim2(32) - Dim1(32)), "", "", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv, Nothing, StatHead, colStatHeadNozzles(1))
+                    Annotate(Dim1(32), Dim2(32), VertDim, Math.Abs(Dim2(32) - Dim1(32)), "", "", "", False, .DrawingFlags.DrawInletOnLeft, True, 0, scale, FontSize, PlaceHolder, colEnv, Nothing, StatHead, colStatHeadNozzles(0))
                 End If
                 TempLeft = TempLeft + PlaceHolder
 
@@ -1699,7 +1702,7 @@ Module AssemblyDrawingRoutines
             If Math.Abs(Dim2(34) - Dim1(34)) > 0.0001 Then
                 If (Exch.FrontType <> "V") Then
                     .Drawing.ObjectSelect(PenR)
-                    If Math.Abs(colStatHeadNozzles(1).Angle - 180) < 0.0001 Then
+                    If Math.Abs(colStatHeadNozzles(0).Angle - 180) < 0.0001 Then
                         Utils.DrawLine(Dim1(34), -VertDim - DimOffset, Dim1(34), A + DimOffset)
                     Else
                         Utils.DrawLine(Dim1(34), 0.25 * StatHead.Diameter, Dim1(34), A + 0.5 * DimOffset)
