@@ -210,8 +210,8 @@ Partial Public Class STDrawings
                 MaxY = .ExchBaffles.Diameter / 2
 
                 For Each TRod In m_TLDataSource.colTierods
-                    If TRod.XPosition > MinY Then
-                        MinY = TRod.XPosition
+                    If TRod.YPosition > MinY Then
+                        MinY = TRod.YPosition
                     End If
                     If TRod.YPosition < MaxY Then
                         MaxY = TRod.YPosition
