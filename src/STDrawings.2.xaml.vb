@@ -287,28 +287,30 @@ Partial Public Class STDrawings
                         m_ISPDrawSpecial.Highlight = False
                     End If
                 Next
-            ' Only nozzles that are highlighted, have impingement and have function "Inlet"
-            ' are cleared. Other highlighted nozzles stay highlighted.
+            ' Only the plates of nozzles that have impingement and have function "Inlet", the
+            ' plates that are drawn, are cleared. The nozzles' own highlights stay.
             Case TubeLayoutCategory.tlImpingementPlate
                 For Each MyNozzle In m_DataSource.colShellNozzles
 
-                    m_ISPDrawSpecial = MyNozzle
+                    m_ISPDrawSpecial = MyNozzle.ImpingementPlate
 
                     If (m_ISPDrawSpecial.Highlight And MyNozzle.Impingement And MyNozzle.NozzleFunction = "Inlet") Then
                         bFoundSelectedItem = True
                         m_ISPDrawSpecial.Highlight = False
                     End If
                 Next
-            ' Uses the same nozzle test as tlImpingementPlate.
+            ' The rod lines of every shell nozzle are cleared.
             Case TubeLayoutCategory.tlImpingementRodLines
                 For Each MyNozzle In m_DataSource.colShellNozzles
+                    For Each TubeLine In MyNozzle.ImpingementRodLines
 
-                    m_ISPDrawSpecial = MyNozzle
+                        m_ISPDrawSpecial = TubeLine
 
-                    If (m_ISPDrawSpecial.Highlight And MyNozzle.Impingement And MyNozzle.NozzleFunction = "Inlet") Then
-                        bFoundSelectedItem = True
-                        m_ISPDrawSpecial.Highlight = False
-                    End If
+                        If (m_ISPDrawSpecial.Highlight) Then
+                            bFoundSelectedItem = True
+                            m_ISPDrawSpecial.Highlight = False
+                        End If
+                    Next
                 Next
             Case TubeLayoutCategory.tlBundleRunners
                 For Each MyBundleRunner In m_DataSource.colBundleRunners

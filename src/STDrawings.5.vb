@@ -166,9 +166,6 @@ Partial Public Class STDrawings
                             afMenus.X = Xx
                             afMenus.Y = YY
                             PopupMenu(afMenus.mnu_ImpRodLine)
-                            ' Redraw after the menu call. Highlight is already false, so this
-                            ' paints the line without it.
-                            Display(0)
                         Else
 
 
@@ -595,6 +592,7 @@ Partial Public Class STDrawings
                     DataSource.colTubeLines(tligc).UnmarkAllPluggedTube()
 
                 Next tligc
+                DataSource.colPluggedTubes.Clear()
 
                 TubeLayoutDataChanged = True
 
@@ -615,6 +613,7 @@ Partial Public Class STDrawings
                     DataSource.colTubeLines(tligc).UnmarkAllVibrationTube()
 
                 Next tligc
+                DataSource.colVibrationTubes.Clear()
 
                 TubeLayoutDataChanged = True
 

@@ -268,7 +268,7 @@ Module TLDrawRoutines
             ' to Short. A height of 1200 gives 20, and any height of 30 or less gives 0.
             Z = System.Math.Abs((stTop - sBottom) / 60.0#)
 
-            If Not .DrawingFlags.DrawExchangerOnly And .DrawingFlags.DrawDimensions Then
+            If Not .DrawingFlags.DrawExchangerOnly And .DrawingFlags.DrawTubeLayoutDimensions Then
                 .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfDimensions)
 
                 ' These return +100000 and -100000 when colTubeLines is empty, and the square
@@ -312,6 +312,8 @@ Module TLDrawRoutines
                 End If
 
                 sExtraText = SpUserControl.DataSource.Exchanger.FrontType + SpUserControl.DataSource.Exchanger.ShellType + SpUserControl.DataSource.Exchanger.RearType + ": " + SpUserControl.TubeCount.ToString + TubeHoleText
+                .Drawing.WriteTextAlign(0, 8, sLeft + Z, stTop - 2 * Z, sLeft + Z, stTop - 2 * Z, sExtraText)
+                .Drawing.WriteTextAlign(0, 8, sLeft + Z, stTop - 3.5 * Z, sLeft + Z, stTop - 3.5 * Z, sTSTitle)
                 If Not .DXF Then
                     .Drawing.ObjectSelect(.Pens.AnyFont)
                     .Drawing.ObjectDelete(iBrush)
@@ -332,8 +334,8 @@ Module TLDrawRoutines
                     Y2 = sBottom * 1.46 - stTop * 0.38
                     X2 = sRight * 1.46 - sLeft * 0.38
                     Y1 = stTop * 1.06
-                    DrawDesignSpecBlock(X1, X2, Y1, Y2, m_DataSource)
-                    DrawGeometryTable(X1, X2, Y1, Y2, m_DataSource)
+                    If .DrawingFlags.DisplayDesignSpecBlock Then DrawDesignSpecBlock(X1, X2, Y1, Y2, m_DataSource)
+                    If .DrawingFlags.DisplayGeometryTable Then DrawGeometryTable(X1, X2, Y1, Y2, m_DataSource)
                     DrawInsetDiagrams(X1, X2, Y1, Y2, SpUserControl)
                 Else
                     ' On screen the title block, geometry table and insets are drawn on a fixed
@@ -346,8 +348,8 @@ Module TLDrawRoutines
                     Y1 = 860.0#
                     .Drawing.Define_Mapping(X1, Y2, X2, Y1)
 
-                    DrawDesignSpecBlock(X1, X2, Y1, Y2, m_DataSource)
-                    DrawGeometryTable(X1, X2, Y1, Y2, m_DataSource)
+                    If .DrawingFlags.DisplayDesignSpecBlock Then DrawDesignSpecBlock(X1, X2, Y1, Y2, m_DataSource)
+                    If .DrawingFlags.DisplayGeometryTable Then DrawGeometryTable(X1, X2, Y1, Y2, m_DataSource)
                     DrawInsetDiagrams(X1, X2, Y1, Y2, SpUserControl)
                 End If
             End If

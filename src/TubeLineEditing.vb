@@ -887,7 +887,7 @@ Tubelineexit:
         End With
         ' onlyOneLine is False when a partner was searched for and either not found or found
         ' without room. The first line then goes back to its saved end, XOrig/YOrig.
-        If Not onlyOneLine Then
+        If CheckAdd And Not onlyOneLine Then
             Call UpdateTubeLineAndPassRegion(SpUserControl, TubeLine, M, True, XOrig, YOrig)
         End If
         If CheckAdd And onlyOneLine Then '- OK there is space
@@ -945,10 +945,10 @@ Tubelineexit:
             With TubeLine
                 iPass = .TubePass
                 Select Case M
-                    Case Is = -1 : XOrig = .X1
-                        YOrig = .Y1
-                    Case Is = 1 : XOrig = .X2
+                    Case Is = -1 : XOrig = .X2
                         YOrig = .Y2
+                    Case Is = 1 : XOrig = .X1
+                        YOrig = .Y1
                 End Select
             End With
             UpdateTubeLineAndPassRegion(SpUserControl, TubeLine, M, False, XMin, yMin)
@@ -976,7 +976,7 @@ Tubelineexit:
                 End If
             End If
         End With
-        If Not onlyOneLine Then
+        If CheckAdd And Not onlyOneLine Then
             Call UpdateTubeLineAndPassRegion(SpUserControl, TubeLine, M, False, XOrig, YOrig)
         End If
         If CheckAdd And onlyOneLine Then '- OK there is space

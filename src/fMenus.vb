@@ -541,14 +541,18 @@ Public Class fMenus
     End Sub
 
     ''' <summary>
-    ''' Both the tube line and tie rod menus report closing through the single Closed event, with
-    ''' this object as sender.
+    ''' The tube line, tie rod and impingement rod menus report closing through the single Closed
+    ''' event, with this object as sender.
     ''' </summary>
     Private Sub mnu_TubeLines_Closed(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_TubeLines.Closed
         RaiseEvent Closed(Me, New System.EventArgs)
     End Sub
 
     Private Sub mnu_TieRods_Closed(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_TieRods.Closed
+        RaiseEvent Closed(Me, New System.EventArgs)
+    End Sub
+
+    Private Sub mnu_ImpRodLine_Closed(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnu_ImpRodLine.Closed
         RaiseEvent Closed(Me, New System.EventArgs)
     End Sub
 
@@ -606,16 +610,15 @@ Public Class fMenus
 
     ''' <summary>
     ''' Extends the rod line by one pitch at X2 (rows) or Y1 (columns), but only while the new end
-    ''' stays strictly inside plus or minus half the OuterTubeLimit, which is a diameter. Example:
-    ''' pitch 25, limit 1000 and X2 450 give 475, which is accepted. From 475 the next end would be
-    ''' 500, which is refused.
+    ''' stays strictly inside plus or minus OuterTubeLimit. Example: pitch 25, limit 500 and X2 450
+    ''' give 475, which is accepted. From 475 the next end would be 500, which is refused.
     ''' </summary>
     Public Sub mnuImpRodAddBot_Click(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles mnu_ImpRodAddBot.Click
         Dim worky As Single
 
         If m_TubeLine.ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow Then
             worky = m_TubeLine.X2 + m_TubeLine.ExchTubes.TubePitch
-            If worky < 0.5 * m_TubeLine.ExchTubes.OuterTubeLimit Then
+            If worky < m_TubeLine.ExchTubes.OuterTubeLimit Then
                 m_TubeLine.X2 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -623,7 +626,7 @@ Public Class fMenus
             End If
         Else
             worky = m_TubeLine.Y1 - m_TubeLine.ExchTubes.TubePitch
-            If worky > (-0.5 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
+            If worky > (-1 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
                 m_TubeLine.Y1 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -640,7 +643,7 @@ Public Class fMenus
 
         If m_TubeLine.ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow Then
             worky = m_TubeLine.X1 - m_TubeLine.ExchTubes.TubePitch
-            If worky > (-0.5 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
+            If worky > (-1 * m_TubeLine.ExchTubes.OuterTubeLimit) Then
                 m_TubeLine.X1 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)
@@ -648,7 +651,7 @@ Public Class fMenus
             End If
         Else
             worky = m_TubeLine.Y2 + m_TubeLine.ExchTubes.TubePitch
-            If worky < 0.5 * m_TubeLine.ExchTubes.OuterTubeLimit Then
+            If worky < m_TubeLine.ExchTubes.OuterTubeLimit Then
                 m_TubeLine.Y2 = worky
                 TubeLineEditing.ModifyImpRodXY(m_UserControl, CInt(m_TubeLine.X1), CInt(m_TubeLine.X2),
                                CInt(m_TubeLine.Y1), CInt(m_TubeLine.Y2), m_Identification, m_NozNum)

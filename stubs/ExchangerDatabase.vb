@@ -264,7 +264,7 @@ Namespace ATVDB2Exchanger
         Public Enum TubeLineType
             pTLTubeSheetTube = 1
             pTLBaffleWindowTube = 2
-            eNozzleImpingementRodTube = 3
+            eNozzleImpingementRodTube = 12
         End Enum
 
         Public Enum NozzleUseType
