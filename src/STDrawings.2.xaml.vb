@@ -451,9 +451,7 @@ Partial Public Class STDrawings
                 End If
 
                 giDXF = True
-                Drawing.DXF = -1
             Else
-                Drawing.DXF = 0
                 If gsMetaFileName = "" Then
                     If ghmf Then Drawing.DeleteFile(ghmf)
                 End If

@@ -461,7 +461,7 @@ Partial Public Class STDrawings
         Else
             Flags.DrawInletOnLeft = giInletLeft
         End If
-        ' The drawing API takes the control's DXF flag for every drawing, as the component drawing does.
+        ' The drawing API takes the control's DXF flag (-1 or 0) for every drawing, component drawings included.
         Drawing.DXF = giDXF
         Flags.Mechanical = giMechx
         Flags.DiagnosticFile = iDiagnosticFile
