@@ -27,6 +27,7 @@ Module Program
         ds("Data Review").ExchangerOrientation = "Horizontal"
         ' The overall length that a drawing in the default, non-mechanical mode keeps.
         ds.ExchangerDimensions(0) = 4.0
+        ds.NumberOfTubePasses = 1
         With ds("Shell:Cylinder:Shell")
             .Diameter = 0.5 : .Thickness = 0.008 : .Length = 2.8 : .VisibleLength = 2.8
         End With
@@ -63,7 +64,7 @@ Module Program
         For Each support In {"Shell:Saddle Support:Shell Fixed", "Shell:Saddle Support:Shell Sliding"}
             With ds(support)
                 .ComponentName = support
-                .Location = If(support.EndsWith("Fixed"), 0.5, 2.3)
+                .SaddleSupportProperties.SupportPosition = If(support.EndsWith("Fixed"), 0.5, 2.3)
             End With
         Next
         Return ds
