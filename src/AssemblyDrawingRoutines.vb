@@ -1189,7 +1189,7 @@ Module AssemblyDrawingRoutines
 
             If .DrawingFlags.DrawBorder Then
                 X(0) = C1
-                Y(0) = 0.5 * (XSize - Difference) * RatioXY + Difference
+                Y(0) = 0.5 * ((XSize * RatioXY) - Difference) + Difference
                 X(1) = C1 + XSize
                 Y(1) = Y(0)
                 X(2) = X(1)
