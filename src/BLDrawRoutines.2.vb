@@ -291,7 +291,7 @@ TestLength:
                 details.Drawing.DrawLine((-1.25 * BaffRadius), -1 * BaffRadius, (1 * xAdd), -1 * BaffRadius)
                 details.Drawing.DrawLine((-1.25 * BaffRadius), 1 * BaffRadius, (1 * xAdd), 1 * BaffRadius)
                 details.Drawing.WriteTextAlign(6, 8, xAdd, (-1.5 * BaffRadius), xAdd, (-1.5 * BaffRadius), Title)
-                WriteAValue1(BaffleThickness * fpaCon(6, details.Units), " Thick", xAdd, (-1.75 * BaffRadius), False, False,
+                WriteAValue1(BaffleThickness, " Thick", xAdd, (-1.75 * BaffRadius), False, False,
                              6, 8, 0, "", 0, True)
                 ' The centre lines are dashed: a long stroke, a gap, a short dash at the centre, a
                 ' gap and a long stroke, reaching 1.1 times the radius.
