@@ -220,10 +220,10 @@ Partial Module BLDrawRoutines
                     .Drawing.DrawBox(xDir - BaffleT / 2.0!, yDir, xDir + BaffleT / 2.0!, yDir + BaffleD)
                 Else
                     ' Inside a split span the baffle becomes two boxes with a gap of
-                    ' LongBaffleThickness centred at BaffleD / 2. These gap edges are not offset
-                    ' by yDir. Example: BaffleD 500 and thickness 10 leave a gap from 245 to 255.
-                    .Drawing.DrawBox(xDir - BaffleT / 2.0!, yDir, xDir + BaffleT / 2.0!, (BaffleD - dTemp) / 2.0!)
-                    .Drawing.DrawBox(xDir - BaffleT / 2.0!, (BaffleD + dTemp) / 2.0!, xDir + BaffleT / 2.0!, yDir + BaffleD)
+                    ' LongBaffleThickness centred at yDir + BaffleD / 2. These gap edges are offset
+                    ' by yDir. Example: BaffleD 500 and thickness 10 leave a gap from yDir + 245 to yDir + 255.
+                    .Drawing.DrawBox(xDir - BaffleT / 2.0!, yDir, xDir + BaffleT / 2.0!, yDir + (BaffleD - dTemp) / 2.0!)
+                    .Drawing.DrawBox(xDir - BaffleT / 2.0!, yDir + (BaffleD + dTemp) / 2.0!, xDir + BaffleT / 2.0!, yDir + BaffleD)
                 End If
             Else
                 .Drawing.DrawBox(xDir - BaffleT / 2.0!, yDir, xDir + BaffleT / 2.0!, yDir + BaffleD)
