@@ -176,6 +176,11 @@ Partial Module BLDrawRoutines
         Dim sngXRef_Renamed, sngYRef, RxY, sngINS, sngXINS, sngYINS As Single
 
         TieRodRad = Rad
+        If TieRodD < 0.006 * XSize Then
+            sngINS = 0.003 * XSize
+        Else
+            sngINS = 0.5 * TieRodD
+        End If
         sngYRef = TieRodRad
         'Find the Inmost to annotate it,YPosition = True Yposition
 
@@ -196,6 +201,7 @@ Partial Module BLDrawRoutines
             End If
         Next
 
+        sngXRef_Renamed = xAdd + sngXRef_Renamed
         sngXINS = sngXRef_Renamed
         sngYINS = sngYRef
 
