@@ -173,7 +173,7 @@ Partial Module BLDrawRoutines
                 x(3) = xAdd - xc
                 y(3) = -BaffRadius
 
-                Utils.DrawPolygon(4, x, y)
+                If Not Details.DXF Then Utils.DrawPolygon(4, x, y)
 
                 ' The pen is restored before annotation so labels do not inherit the white pen.
                 Details.Drawing.ObjectSelect(Details.Pens.NewPen)
