@@ -362,7 +362,7 @@ Partial Module BLDrawRoutines
 
                     DrawBaffle(Exch, YieldY, BoundaryY, 0.0, BaffleWidth, ICAList, IDAList, LongBaffleThickness, Drg(STDrawings.eDXFLayer.dxfSupportPlate))
 
-                    If (NumSupportsInlet = 0) And (counter2 = 1) Then
+                    If (NumSupportsInlet = 0) And (counter = 1) And (counter2 = 1) Then
                         Key += 1
 
                         Drg.Drawing.DXFLayer = Drg(STDrawings.eDXFLayer.dxfDimensions)
@@ -401,7 +401,7 @@ Partial Module BLDrawRoutines
                         End If
                     ElseIf Exch.ShellType = "H" And (((counter = (Num \ 4)) Or (counter - 1 = (Num \ 4))) Or (((counter - 1) = 3 * (Num \ 4)) Or ((counter - 2) = 3 * (Num \ 4)))) Then
                         YieldY += 0.5 * ExchTubes.CentralEntryExitLength
-                    ElseIf (Exch.ShellType = "I" Or Exch.ShellType = "J") And ((counter = (Num \ 2)) Or (counter - 1 = (Num \ 2))) Then
+                    ElseIf (Exch.ShellType = "I" Or Exch.ShellType = "J" Or Exch.ShellType = "G") And ((counter = (Num \ 2)) Or (counter - 1 = (Num \ 2))) Then
                         YieldY += 0.5 * ExchTubes.CentralEntryExitLength
                     Else
                         YieldY += YPitch
