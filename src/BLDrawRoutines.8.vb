@@ -90,9 +90,9 @@ Partial Module BLDrawRoutines
                 Else
 					' Whole-number digit count, used only for spacing; 0 means no whole number is
 					' written, so 12.7 mm shows as the fraction alone.
-					If Int(Number / 25.4) > 100 Then
+					If Int(Number / 25.4) >= 100 Then
 						gdigits = 3
-					ElseIf Int(Number / 25.4) > 10 Then
+					ElseIf Int(Number / 25.4) >= 10 Then
 						gdigits = 2
 					ElseIf Int(Number / 25.4) = 0 Then
 						gdigits = 0
@@ -184,15 +184,15 @@ Partial Module BLDrawRoutines
 					If Fract <> "" Then
 						' Overwrites sNumDen, sDen and iChanged from the first value; nothing
 						' after this reads the first value's fraction.
-						NumberToFraction(Num2, sNumDen, sDen, iChanged)
+						NumberToFraction(CSng(Num2 / 25.4), sNumDen, sDen, iChanged)
 						If sNumDen = "Decimal" Then
                             WriteTextAlign(0, yAlign, lCount, YV, lCount, YV, String.Format("{0:F1}", (Num2 / 25.4)))
                         Else
-							If Int(Num2) > 100 Then
+							If Int(Num2 / 25.4) >= 100 Then
 								gdigits = 3
-							ElseIf Int(Num2) > 10 Then
+							ElseIf Int(Num2 / 25.4) >= 10 Then
 								gdigits = 2
-							ElseIf Int(Num2) = 0 Then
+							ElseIf Int(Num2 / 25.4) = 0 Then
 								gdigits = 0
 							Else
 								gdigits = 1
