@@ -84,9 +84,9 @@ Partial Module DrawSubroutines
                     ' steps of XSize/120. For example, 300 mm is 11.81 in, so Int gives 11 and K
                     ' is 2.
                     Select Case Int(Number / 25.4)
-                        Case Is > 100
+                        Case Is >= 100
                             K = 3
-                        Case Is > 10
+                        Case Is >= 10
                             K = 2
                         Case Else
                             K = 1
@@ -192,16 +192,16 @@ Partial Module DrawSubroutines
                     XLetter = XV + (Len(Str2) * XSize / 320.0F) + ((K + J) + Len(sSpace) + Len(sUnits)) * XSize / 120.0F
                     'allows number to be written to the right of number larger than 1"
                     If Not tmpTxt = "" Then
-                        Utils.NumberToFraction(Num2, sNum, sDen, iChanged)
+                        Utils.NumberToFraction(Num2 / 25.4, sNum, sDen, iChanged)
                         If sNum = "Decimal" Then
                             Utils.WriteTextAlign(0, yAlign, XLetter, YV, XLetter, YV, (Num2 / 25.4).ToString("###0.0###") + sSpace + sUnits)
                         Else
-                            ' When Int(Num2) is 0, K stays 0. The whole part is then not written,
+                            ' When Int(Num2 / 25.4) is 0, K stays 0. The whole part is then not written,
                             ' and the fraction starts at XLetter.
-                            Select Case Int(Num2)
-                                Case Is > 100
+                            Select Case Int(Num2 / 25.4)
+                                Case Is >= 100
                                     K = 3
-                                Case Is > 10
+                                Case Is >= 10
                                     K = 2
                                 Case Is = 0
                                     K = 0
