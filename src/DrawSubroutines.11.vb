@@ -253,7 +253,7 @@ Partial Module DrawSubroutines
             If Noz.NozzleType = mEnums.eNozzleType.nSType Then Utils.WriteTextAlign(6, Textsize, 160, Yc, 160, Yc + 3, "S Type")
 
             sRating = GetRatingFromEnumeration(Noz)
-            Utils.WriteTextAlign(6, Textsize, 220, Yc, 220, Yc, sRating & " #")
+            Utils.WriteTextAlign(6, Textsize, 220, Yc, 220, Yc + 3, sRating & " #")
 
             ' These nozzle types take the facing from the nozzle itself, not from NozzleFlange.
             Select Case Noz.GasketFacingType
@@ -322,6 +322,14 @@ Partial Module DrawSubroutines
             AnnotateNozzleCollection(colStatHeadNozzles, XScale, YScale, Horizontal)
             AnnotateNozzleCollection(colShellNozzles, XScale, YScale, Horizontal)
             AnnotateNozzleCollection(colRearHeadNozzles, XScale, YScale, Horizontal)
+        End If
+
+        If (Horizontal = False And Details.DrawingFlags.DrawVertical = True) Then
+            Details.Drawing.TextRotation = 0
+            If Not Details.DXF Then
+                Details.Drawing.ObjectSelect(Font0.hFont)
+                Details.Drawing.ObjectDelete(TextHeight)
+            End If
         End If
 
     End Sub
