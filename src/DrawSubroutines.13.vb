@@ -376,6 +376,7 @@ Partial Module DrawSubroutines
                         End If
                         mNext = m_Nozzle
                         m = App
+                        j = 0
                     ElseIf Abs(Abs(m_Nozzle.ActualLocation - LastX) - D1) < 0.0001 Then
                         ' The nozzle is at the same location, just a different angle.
                         If m_Nozzle.Angle >= 90 And m_Nozzle.Angle <= 270 Then
