@@ -21,6 +21,7 @@ Partial Module DrawSubroutines
         Dim MinLocation As Single
         Dim FontAngle As Integer
         Dim TextSize As Single
+        Dim PrevFont As Integer
         With Details
             'Save Current Font and Size 
             If .DrawingFlags.DrawInletOnLeft Then i = Utils.CreateAndSelectFontSize(FontSize, 90, Nothing) Else i = Utils.CreateAndSelectFontSize(FontSize, 270, Nothing) 'Style is to the left of the line but Down the line for horizontal exchangers
@@ -73,12 +74,12 @@ Partial Module DrawSubroutines
                 'Position the dimension next to the inlet or outlet nozzle
                 If .Exchanger.ShellType = "E" And Not .DrawingFlags.DrawInternals And DrawBellows Then 'Biase Inlet/Outlet side to not overlap the bellows
                     If .DrawingFlags.DrawInletOnLeft Then
-                        ' With MinLocation 600 and FirstWeldSeam 2400, this gives 1000 for inlet
-                        ' on the left and 2000 for the other side, against 1500 for the midpoint
+                        ' With MinLocation 600 and FirstWeldSeam 2400, this gives 1200 for inlet
+                        ' on the left and 1800 for the other side, against 1500 for the midpoint
                         ' used below.
-                        InletLocation = (MinLocation + FirstWeldSeam) / 3 'This is the click point for the dimension
+                        InletLocation = MinLocation + (FirstWeldSeam - MinLocation) / 3 'This is the click point for the dimension
                     Else
-                        InletLocation = 2 * (MinLocation + FirstWeldSeam) / 3 'This is the click point for the dimension
+                        InletLocation = MinLocation + 2 * (FirstWeldSeam - MinLocation) / 3 'This is the click point for the dimension
                     End If
                 Else
                     InletLocation = (MinLocation + FirstWeldSeam) / 2 'This is the click point for the dimension
@@ -88,8 +89,14 @@ Partial Module DrawSubroutines
             'Vertical Case
             If Not Details.Exchanger.Horizontal Then
                 FontAngle = .Drawing.TextRotation
+                PrevFont = i
                 i = Utils.CreateAndSelectFontSize(FontSize, 270, Nothing) 'Style is to the left of the line
-                If Not Details.DrawingFlags.DrawVertical Then i = Utils.CreateAndSelectFontSize(FontSize, 90, Nothing) 'Style is to the right of the line
+                If Not .DXF Then .Drawing.ObjectDelete(PrevFont)
+                If Not Details.DrawingFlags.DrawVertical Then
+                    PrevFont = i
+                    i = Utils.CreateAndSelectFontSize(FontSize, 90, Nothing) 'Style is to the right of the line
+                    If Not .DXF Then .Drawing.ObjectDelete(PrevFont)
+                End If
             End If
 
             Utils.VerticalLine(.Exchanger.ShellType, InletLocation, -0.5 * Shell.Diameter, 0.5 * Shell.Diameter, 0.25 * .Scale10, 0.5 * .Scale10, Shell.Diameter, -1, 0, False, " I/D", False, "")
@@ -99,7 +106,11 @@ Partial Module DrawSubroutines
             ' thickness.
             Utils.VerticalLineWithTwoArrows(InletLocation - .Scale10, InletLocation + .Scale10, 0.5 * Shell.Diameter + Shell.Thickness, 0.5 * Shell.Diameter + Shell.Thickness, Shell.Thickness, "", "", .DrawingFlags.DrawInletOnLeft, False, True, fScale, True, "")
 
-            If Not Details.Exchanger.Horizontal Then i = Utils.CreateAndSelectFontSize(FontSize, FontAngle, Nothing)
+            If Not Details.Exchanger.Horizontal Then
+                PrevFont = i
+                i = Utils.CreateAndSelectFontSize(FontSize, FontAngle, Nothing)
+                If Not .DXF Then .Drawing.ObjectDelete(PrevFont)
+            End If
 
             ' Only the font handle held in i is deleted, and DXF output skips the deletion.
             If Not .DXF Then
