@@ -279,7 +279,7 @@ Partial Module DrawSubroutines
                         xMax = xMax + 3 * .Scale10
                     End If
                     If m_DataSource.Exchanger.RearType = "V" Then
-                        XMinLength = XMinLength - 3 * .Scale10
+                        xMax = xMax + 3 * .Scale10
                     End If
                 Next
             Else
@@ -415,7 +415,7 @@ Partial Module DrawSubroutines
             End If
             ' Mapping coordinates must fit in a 16-bit integer unless the output is DXF. A width
             ' of 50000 is halved to 25000.
-            If Not .DXF And sRight - sLeft > 32767 Then .ScaleD = 0.5 Else .ScaleD = 1 ' too large for integer 
+            If Not .DXF And Math.Abs(sRight - sLeft) > 32767 Then .ScaleD = 0.5 Else .ScaleD = 1 ' too large for integer 
 
             Left = sLeft * .ScaleD : Bottom = sBottom * .ScaleD : Right = sRight * .ScaleD : Top = stTop * .ScaleD
 
