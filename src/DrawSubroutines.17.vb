@@ -65,6 +65,7 @@ Partial Module DrawSubroutines
         With Details
             i_gap = iGap
             i_gapSpace = iGapSpace
+            OldScale10 = CShort(.Scale10)
             ' -1 is the same value written back after the pen is deleted at the end, so it marks
             ' that no bold pen exists.
             .Pens.BoldPen = -1
@@ -439,7 +440,7 @@ Partial Module DrawSubroutines
                                     Utils.DrawLine(-CutX / 2, CutY / 2, CutX / 2, CutY / 2)
                                 End If
                             Else
-                                Utils.DrawLine(-CutY / 2, -CutX / 2, CutY / 2, -CutX / 2)
+                                Utils.DrawLine(-CutX / 2, -CutY / 2, CutX / 2, -CutY / 2)
                             End If
                         End If
                     End If
