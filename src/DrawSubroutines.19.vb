@@ -256,7 +256,7 @@ Partial Friend Module DrawSubroutines
                 XS = Noz.Dome.OutsideDiameter / Factor
                 XE = Noz.Dome.ConeSmallDiameter / Factor
                 YS = Db2 + Noz.Dome.CylinderLength / 2
-                YE = CSng(YS + Math.Abs(XE - XS) / Math.Tan(Noz.Dome.ConeAngle * 180 / Pi))
+                YE = CSng(YS + Math.Abs(XE - XS) / Math.Tan(Noz.Dome.ConeAngle * Pi / 180))
                 DrawRotatedLine(XS, YS, XE, YE, Cth, Sth, XTrans, YTrans)
 
                 XS = -Noz.Dome.OutsideDiameter / Factor
@@ -396,7 +396,7 @@ Partial Friend Module DrawSubroutines
                     Next nozzleLoop
 
                     If Not bOK Then Exit Do
-                    ExpJoint = CheckForExpansionJoint(Location, Xbeg + BeltLoc, m_DataSource)
+                    ExpJoint = CheckForExpansionJoint(Location - Xbeg, BeltLoc, m_DataSource)
                     ' Location is passed ByRef and comes back as the far end of the joint, so
                     ' the shell lines below start after the joint instead of running through
                     ' it.
@@ -452,7 +452,7 @@ Partial Friend Module DrawSubroutines
                 Loop
                 ' The last segment, from the final belt to the shell end, is checked for a
                 ' joint in the same way as the segments before each belt.
-                ExpJoint = CheckForExpansionJoint(Location, Xbeg + .ShellCylinder.Length, m_DataSource)
+                ExpJoint = CheckForExpansionJoint(Location - Xbeg, .ShellCylinder.Length, m_DataSource)
                 If ExpJoint IsNot Nothing Then DrawExpansionJoint(m_DataSource, ExpJoint, Xbeg, Location)
                 Utils.DrawLine(Location, -0.5 * .ShellCylinder.Diameter - .ShellCylinder.Thickness, _
                                Xbeg + .ShellCylinder.Length, -0.5 * .ShellCylinder.Diameter - .ShellCylinder.Thickness)
