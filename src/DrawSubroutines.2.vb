@@ -225,6 +225,8 @@ Partial Module DrawSubroutines
                 Y(14) = YPX * Cos1 + DWPL * Sin1 + DOffset
                 .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfPhysicalUnit)
                 Utils.DrawPolyLine(15, X, Y)
+                X(16) = X(13)
+                Y(16) = Y(13)
             Else
 
                 ' The outline goes up the right wall, out round the flange and back. Points 12 and
