@@ -354,6 +354,9 @@ Partial Module DrawSubroutines
                                 Details.DrawingFlags.DrawInletOnLeft = tempBool
                                 '--
                             End If
+                            If Not .DXF Then
+                                .Drawing.ObjectDelete(FontNumber)
+                            End If
                         Else
                             ' ContactAngle is in degrees, so Pi*angle/360 is half of it in
                             ' radians. For example, 120 with Radius 500 and wrapper 10 puts the
@@ -398,9 +401,8 @@ Partial Module DrawSubroutines
 
                             End If
                             If Not .DXF Then
-                                ' This assigns NewPen to ThickPen in .Pens, so the change outlasts
-                                ' this call.
-                                .Pens.ThickPen = .Pens.NewPen
+                                ' NewPen is selected for the dimensions that follow.
+                                .Drawing.ObjectSelect(.Pens.NewPen)
                             End If
 
                             SupportHeight = -1 * Sup1.Standout
