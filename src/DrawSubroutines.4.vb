@@ -990,7 +990,7 @@ Partial Module DrawSubroutines
                         'Mechanical problem 101-temporary fix
                         ' check on calculated Nozzle designation
                         ' increment NozzleCount if colinding nozzle designation
-                        If tmpNozz.Identification = tmp & CStr(NozzleCount) Then
+                        If tmpNozz.Identification = "T" & CStr(NozzleCount) Then
                             NozzleCount = NozzleCount + 1
                         End If
 
