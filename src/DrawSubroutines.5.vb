@@ -440,8 +440,8 @@ Partial Module DrawSubroutines
             'Refine some Dimensions...
             LowestLocation = XShell + m_DataSource.ShellCylinder.Length - CutLength
             HighestLocation = 0
-            iLowestLocation = 1
-            iHighestLocation = 1
+            iLowestLocation = 0
+            iHighestLocation = 0
 
             For ipt = 0 To m_DataSource.colShellNozzles.Count - 1
                 ShellNozzle = m_DataSource.colShellNozzles(ipt)
