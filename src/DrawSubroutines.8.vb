@@ -119,7 +119,7 @@ Partial Module DrawSubroutines
                 ' at 200 give " N1 N2", and N2 is not drawn separately.
                 For Each NoZ10 As SPNozzle In colNozzles
                     If NoZ10.Angle > 90 And NoZ10.Angle < 270 Then
-                        If InStr(LCase(Noz1.WeldsTo), "dished head") = 0 Then
+                        If InStr(LCase(NoZ10.WeldsTo), "dished head") = 0 Then
                             If bDone = False Then
                                 AnnotateCrossSectionNozzle(NoZ10, R, -(R + 1.75 * .Scale10), ShellType, FontSize, 0.25 * .Scale10, 0.5 * .Scale10, colEnv, sRr1, 1)
 
@@ -145,7 +145,7 @@ Partial Module DrawSubroutines
                     ' Angles of exactly 90 and 270 count as right side. This matches the left-side
                     ' test above, so every nozzle falls in exactly one loop.
                     If NoZ10.Angle <= 90 Or NoZ10.Angle >= 270 Then
-                        If InStr(LCase(Noz1.WeldsTo), "dished head") = 0 Then
+                        If InStr(LCase(NoZ10.WeldsTo), "dished head") = 0 Then
                             If bDone = False Then
 
                                 AnnotateCrossSectionNozzle(NoZ10, R, R + 1.75 * .Scale10, ShellType, FontSize, 0.25 * .Scale10, 0.5 * .Scale10, colEnv, sRr2, 1)
@@ -266,8 +266,8 @@ Partial Module DrawSubroutines
                                 ' 270 degrees points straight down, so the arc covers WrapperAngle
                                 ' centred under the shell, at the wrapper's outer radius.
                                 .Drawing.DrawArc(0, R + Sup1.WrapperThickness, 270 - (Sup1.WrapperAngle / 2), 270 + (Sup1.WrapperAngle / 2), 0, 0, False)
-                                If Not .DXF Then .Pens.ThickPen = .Pens.NewPen
                             End If
+                            If Not .DXF Then .Drawing.ObjectSelect(.Pens.NewPen)
                         End If
                     Else
                         'legs
