@@ -300,9 +300,9 @@ Partial Module DrawSubroutines
         ' XS falls back to Xbeg.
         If Abs(B) > 0.000001 And Abs(R - B) > 0.000001 Then
             RP = R / B
-            ' For example, R = 50 and B = 100 give R/B = 0.5 and RP = 0.25 / 0.75 = 0.333. Then
-            ' atan is 0.322 and cos is 0.949, so with A = 10 the offset is 9.49.
-            RP = RP ^ 2 / (1.0 - RP ^ 2)
+            ' For example, R = 50 and B = 100 give R/B = 0.5 and RP = 0.5 / sqrt(0.75) = 0.577. Then
+            ' atan is 0.524 and cos is 0.866, so with A = 10 the offset is 8.66.
+            RP = RP / Sqrt(1.0 - RP ^ 2)
             If M = 1 Then XS = A * Cos(Atan(RP)) + Xbeg
             ' Adding Pi flips the sign of the cosine, so the offset is subtracted from Xbeg.
             If M = -1 Then XS = A * Cos(Atan(RP) + Pi) + Xbeg

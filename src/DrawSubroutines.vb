@@ -329,9 +329,9 @@ Partial Module DrawSubroutines
                 If Abs(DD - B) > 0.000001 Then
                     AngleP = DD / B
                     ' The branch above skips this step when DD equals B, where 1 - AngleP^2 would
-                    ' be zero. For example, DD 100 and B 200 give 0.25 / 0.75 = 0.333, and with A
-                    ' 400 XOrigin = 400 * cos(atan(0.333)) + Xbeg = 379.5 + Xbeg.
-                    AngleP = (AngleP ^ 2 / (1 - AngleP ^ 2))
+                    ' be zero. For example, DD 100 and B 200 give 0.5 / sqrt(0.75) = 0.577, and with A
+                    ' 400 XOrigin = 400 * cos(atan(0.577)) + Xbeg = 346.4 + Xbeg.
+                    AngleP = (AngleP / Sqrt(1 - AngleP ^ 2))
                     If M = 1 Then
                         XOrigin = A * Cos(Atan(AngleP)) + Xbeg
                     End If
