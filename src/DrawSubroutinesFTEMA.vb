@@ -250,7 +250,7 @@ Partial Module DrawSubroutines
                     If Not .Exchanger.Horizontal And Flags.DrawVertical Then
                         yLowDim = yDim + 3 * Details.Scale10
                     End If
-                    Utils.DrawLine(x1, yLowDim - 0.5 * Details.Scale10, x1, yLowDim + 0.5 * Details.Scale10)
+                    Utils.DrawLine(x1, yTubesheet + 0.5 * Details.Scale10, x1, yLowDim + 0.5 * Details.Scale10)
                     Utils.DrawLine(x2, yTubesheet + 0.5 * Details.Scale10, x2, yLowDim + 0.5 * Details.Scale10)
                     Annotate(x1, x2, yLowDim, TubeLengthBetween, Units, "", "", Cut, Flags.DrawInletOnLeft, True, CutLength, fScale, FontSize, sngDummy, colEnv, Nothing, Nothing, Nothing, Nothing, "", False)
                 End If
