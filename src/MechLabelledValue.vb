@@ -13,7 +13,7 @@ Public Class MechLabelledValue
         Set(ByVal Value As Object)
             ' Raises the event when the type changes even if the values compare equal, so 1 and
             ' "1" count as different.
-            If Value <> m_vValue Or VarType(Value) <> VarType(m_vValue) Then
+            If VarType(Value) <> VarType(m_vValue) OrElse Value <> m_vValue Then
                 m_vValue = Value
                 RaiseEvent ValueChanged(m_vValue)
             End If
