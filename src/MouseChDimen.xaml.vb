@@ -237,8 +237,8 @@ Partial Public Class MouseChDimen
 								nOverall = cStatHeadNozzles.Item(0).TrueLocation
 								' Each nozzle keeps its own offset between TrueLocation and
 								' Location. nGapTFtoTS is overwritten here, and nLength keeps
-								' the last TrueLocation computed, which is the value the
-								' location notifications below send.
+								' the last TrueLocation computed; the location notifications
+								' below send each nozzle's own TrueLocation.
 								nGapTFtoTS = nOverall - newval2
 								nLength = newval + nGapTFtoTS
 								cStatHeadNozzles.Item(0).Location = newval
@@ -290,7 +290,7 @@ Partial Public Class MouseChDimen
 											cStatHeadNozzles.Item(0).WeldsTo & _
 											":" & _
 											cStatHeadNozzles.Item(0).NozzleDesignation, _
-											nLength / 1000, _
+											cStatHeadNozzles.Item(0).TrueLocation / 1000, _
 											cStatHeadNozzles.Item(0).Location / 1000)
 							End If
 
@@ -423,9 +423,9 @@ Partial Public Class MouseChDimen
 									' values, since both nozzles were set from the same
 									' expressions above.
 									NotifyMechx(sPart & "|633,7,1|1", _
-												sPart & ":Location:" & m_Nozzle.WeldsTo & ":" & m_Nozzle.NozzleDesignation, _
-												m_Nozzle.TrueLocation / 1000, _
-												m_Nozzle.Location / 1000)
+												sPart & ":Location:" & m_RelatedNozzle.WeldsTo & ":" & m_RelatedNozzle.NozzleDesignation, _
+												m_RelatedNozzle.TrueLocation / 1000, _
+												m_RelatedNozzle.Location / 1000)
 									If bChange And Math.Abs(m_RelatedNozzle.MinLocation - nMinLoc) < 0.0001 Then
 										NotifyMechx(sPart & "|634,2|1", _
 													sPart & ":Location:" & m_RelatedNozzle.WeldsTo & ":" & m_RelatedNozzle.NozzleDesignation, _
@@ -434,9 +434,9 @@ Partial Public Class MouseChDimen
 									End If
 								Else
 									NotifyMechx(sPart & "|633,7," & sIndex & "|1", _
-												sPart & ":" & sIndex & ":Location:" & m_Nozzle.WeldsTo & ":" & m_Nozzle.NozzleDesignation, _
-												m_Nozzle.TrueLocation / 1000, _
-												m_Nozzle.Location / 1000)
+												sPart & ":" & sIndex & ":Location:" & m_RelatedNozzle.WeldsTo & ":" & m_RelatedNozzle.NozzleDesignation, _
+												m_RelatedNozzle.TrueLocation / 1000, _
+												m_RelatedNozzle.Location / 1000)
 									If bChange And Math.Abs(m_RelatedNozzle.MinLocation - nMinLoc) < 0.0001 Then
 										NotifyMechx(sPart & "|634,2," & sIndex & "|1", _
 													sPart & ":" & sIndex & ":Location:" & m_RelatedNozzle.WeldsTo & ":" & m_RelatedNozzle.NozzleDesignation, _
