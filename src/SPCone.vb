@@ -757,7 +757,7 @@ Friend Class SPCone
 					DrawLine(xmax, Y - 0.5 * m_LargeDiam - m_Thick, xmax, Y + 0.5 * m_LargeDiam + m_Thick)
 
 					'draw horizontal lengths
-					HorizontalDimension(xmin, xmax, Y + 0.5 * m_LargeDiam + m_Thick + 4 * .Scale10, ymax - ymin, Pen, True, ConeLength, False, 0)
+					HorizontalDimension(xmin, xmax, Y + 0.5 * m_LargeDiam + m_Thick + 4 * .Scale10, xmax - xmin, Pen, True, ConeLength, False, 0)
 					' The extension lines start one Scale10 beyond the outer wall and run past the
 					' dimension line.
 					DrawLine(xmin, Y + 0.5 * m_Diam + m_Thick + .Scale10 - Temp, xmin, Y + 0.5 * m_LargeDiam + m_Thick + 5 * .Scale10)
@@ -855,7 +855,7 @@ Friend Class SPCone
 						If (m_Density < 0.0001) Then AddToWeightMessage(.Exchanger, m_Identification)
 
 						'Add details to envelope
-						AddDetailsToEnvelope(.colEnv, xmin, xmax, Y + 0.5 * m_Diam + m_Thick, Y - 0.5 * m_Diam - m_Thick, m_Identification, m_Diam + 2 * m_Thick, m_Length, m_Volume, m_Weight, "", m_ComponentName)
+						AddDetailsToEnvelope(.colEnv, X - m_Length, X, Y + 0.5 * m_Diam + m_Thick, Y - 0.5 * m_Diam - m_Thick, m_Identification, m_Diam + 2 * m_Thick, m_Length, m_Volume, m_Weight, "", m_ComponentName)
 					End If
 				End With
 		End Select
