@@ -278,6 +278,9 @@ Public Class SPDataset
                             vReturn = m_colFlanges.Values(i)
                         End If
                     Next i
+                    If vReturn Is Nothing AndAlso m_colFlanges.ContainsKey("SHELL_AT_OUTLET") Then
+                        vReturn = m_colFlanges("SHELL_AT_OUTLET")
+                    End If
                     If vReturn Is Nothing Then
                         oFlange = New SPFlange
                         oFlange.Cylinder = m_Shell
