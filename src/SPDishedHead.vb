@@ -1424,8 +1424,8 @@ Friend Class SPDishedHead
 						CrownDistanceFromCentreX = CylinderX + Details.xAdd
 						E = Details.yAdd
 						DrawEllipse(AngleTypeToUse, C, B, KnuckleRadDegrees, KnuckleDistanceFromCentreX, CrownDistanceFromCentreX, E)
-						m_CrownCentreX = TangentPhiX
-						m_CrownCentreY = TangentPhiDegrees
+						m_CrownCentreX = CylinderX
+						m_CrownCentreY = 0
 					End If
 				End If
 			End If
@@ -1607,7 +1607,7 @@ Friend Class SPDishedHead
 							B = m_CrownRadius + m_Thick
 							ThirdY = 270 + AngleWithVertical + 90
 							FourthY = 270 - AngleWithVertical + 90
-							KnuckleRadius = m_Height - KnuckleDistanceFromCentreX - CrownDistanceFromCentreX + m_CrownRadius
+							KnuckleRadius = m_Height - KnuckleDistanceFromCentreX - CrownDistanceFromCentreX + m_CrownRadius + X
 							C = 0
 
 							DrawEllipse(AngleTypeToUse, KnuckleRad, B, ThirdY, FourthY, KnuckleRadius, C)
@@ -1681,7 +1681,7 @@ Friend Class SPDishedHead
 						B = 270
 						KnuckleRad = 0
 						DrawEllipse(AngleTypeToUse, FourthY, ThirdY, KnuckleRadDegrees, B, YStart, KnuckleRad)
-						m_CrownCentreX = DishEnd
+						m_CrownCentreX = YStart
 						m_CrownCentreY = KnuckleRadius
 					End If
 				End If
@@ -1879,6 +1879,7 @@ Friend Class SPDishedHead
 							End If
 
 							RequiredCircleCentreY = 0.5 * m_Diam - m_KnuckleRadius
+							If Y < 0 Then RequiredCircleCentreY = -RequiredCircleCentreY
 						Else
 							RequiredCircleMinorRadius = m_CrownRadius + m_Thick
 							RequiredCircleMajorRadius = m_CrownRadius + m_Thick
