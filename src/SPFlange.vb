@@ -1627,6 +1627,10 @@ Friend Class SPFlange
                             XPT(18) = X
                             YPT(18) = Y + FlangeDiameter * 0.5
                             i = 19
+                        Case Else
+                            XPT(5) = XPT(4)
+                            YPT(5) = Y + FlangeDiameter * 0.5
+                            i = 6
                     End Select
                 Else
                     If m_DrawFacing Then
