@@ -2284,21 +2284,10 @@ Friend Class SPNozzle
     If Not m_NozzleFlange Is Nothing Then
       ' Weld neck flange will not be present for UG-44 calculations.
       m_Rr.RelatedType = m_NozzleFlange.FlangeTypeIdentifier
-      ' Flange volume and weight are read through the component interface and added to the
-      ' process-side and dry-weight totals.
+      ' Flange volume and weight are read through the component interface into m_Rr. Both are
+      ' already part of m_Volume and m_Weight.
       m_Rr.RelatedVolume = obj.InternalVolume
       m_Rr.RelatedWeight = obj.ComponentWeight
-
-      If m_Side = STDrawings.eSPProcessSide.pTubeSide Then
-        DrawSubroutines.Details.Exchanger.Weights.TubesideVolume =
-          DrawSubroutines.Details.Exchanger.Weights.TubesideVolume + m_Rr.RelatedVolume
-      ElseIf m_Side = STDrawings.eSPProcessSide.pShellside Then
-        DrawSubroutines.Details.Exchanger.Weights.ShellsideVolume =
-          DrawSubroutines.Details.Exchanger.Weights.ShellsideVolume + m_Rr.RelatedVolume
-      End If
-
-      DrawSubroutines.Details.Exchanger.Weights.DryWeight =
-        DrawSubroutines.Details.Exchanger.Weights.DryWeight + m_Rr.RelatedWeight
 
       Select Case m_NozzleFlange.FlangeType
         Case mEnums.eFlangeType.f1Loose
@@ -2433,7 +2422,7 @@ Friend Class SPNozzle
     If Dome.DomeType <> 0 Then
       ' If a dome is used then there can be no reinforcing pad
       NozzleAtConeCylIntersection = False
-      DomeHeight = Dome.FindYCoordinateFromX(DiaNozzle / 2)
+      DomeHeight = Dome.FindYCoordinateFromX(Me.Diameter / 2)
     Else
       DomeHeight = 0
     End If
@@ -2965,7 +2954,7 @@ Friend Class SPNozzle
     DrawSubroutines.Details.Exchanger.Weights.DryWeight =
       DrawSubroutines.Details.Exchanger.Weights.DryWeight + m_Weight
 
-    m_Rr.Left = xpoints(17) + DrawSubroutines.Details.xAdd
+    m_Rr.Left = xpoints(Index) + DrawSubroutines.Details.xAdd
     m_Rr.Right = xpoints(0) + DrawSubroutines.Details.xAdd
 
     If ypoints(0) < ypoints(7) Then
@@ -2990,21 +2979,13 @@ Friend Class SPNozzle
     m_Rr.Weight = m_Weight
     m_Rr.Units = DrawSubroutines.Details.Units
     m_Rr.MinNozzleLocation = m_MinLocation
-    ' With a flange, its volume goes into the process-side total here. Its weight is left to the
-    ' caller.
+    ' With a flange, its volume and weight are read into m_Rr. Both are already part of m_Volume
+    ' and m_Weight.
     If Not m_NozzleFlange Is Nothing Then
       ' Weld neck flange not present when UG-44 calculations performed.
       m_Rr.RelatedType = m_NozzleFlange.FlangeTypeIdentifier
       m_Rr.RelatedVolume = obj.InternalVolume()
       m_Rr.RelatedWeight = obj.ComponentWeight()
-
-      If m_Side = STDrawings.eSPProcessSide.pTubeSide Then
-        DrawSubroutines.Details.Exchanger.Weights.TubesideVolume =
-          DrawSubroutines.Details.Exchanger.Weights.TubesideVolume + m_Rr.RelatedVolume
-      ElseIf m_Side = STDrawings.eSPProcessSide.pShellside Then
-        DrawSubroutines.Details.Exchanger.Weights.ShellsideVolume =
-          DrawSubroutines.Details.Exchanger.Weights.ShellsideVolume + m_Rr.RelatedVolume
-      End If
 
       Select Case m_NozzleFlange.FlangeType
         Case mEnums.eFlangeType.f1Loose
