@@ -40,7 +40,7 @@ Public Class SPNozzleDome
           If System.Math.Abs(X) > 0.5 * OutsideDiameter - KnuckleRadius Then
             RadiusX = KnuckleRadius
             RadiusY = KnuckleRadius
-            ' Offset is the knuckle centre's distance from the axis, so X - Offset is measured
+            ' Offset is the knuckle centre's distance from the axis, so |X| - Offset is measured
             ' from that centre. For example, OD 1000, knuckle 100 and X 450 give Offset 400, Ratio
             ' 0.5 and SemiHeight 86.6.
             Offset = 0.5 * OutsideDiameter - KnuckleRadius
@@ -61,7 +61,7 @@ Public Class SPNozzleDome
         If (System.Math.Abs(RadiusX) > 0.000001) And (System.Math.Abs(RadiusY) > 0.000001) Then
           ' At exactly Offset + RadiusX the point is the end of the arc, so the height is zero.
           If System.Math.Abs(X - Offset - RadiusX) > 0.000001 Then
-            Ratio = (X - Offset) / RadiusX
+            Ratio = (System.Math.Abs(X) - Offset) / RadiusX
             ' Points beyond the arc's reach get zero height rather than the square root of a
             ' negative number.
             If Ratio ^ 2 > 1 Then
@@ -213,7 +213,7 @@ Public Class SPNozzleDome
 
   ''' <summary>
   ''' The total height from the nozzle base to the top of the dome. The torispherical branch adds
-  ''' the full DishRadius and the half-ellipse branch adds OD/4. For example, cylinder 100, skirt 0
+  ''' the crown height of the dish profile and the half-ellipse branch adds OD/4. For example, cylinder 100, skirt 0
   ''' and OD 200 give 150. Any DomeType matching no Case returns 0.
   ''' </summary>
   Public ReadOnly Property DomeHeight() As Single
@@ -221,15 +221,15 @@ Public Class SPNozzleDome
       Select Case DomeType
         Case DomeTypes.dtTorispherical, DomeTypes.dtEllipsoidal, DomeTypes.dtHemispherical, DomeTypes.dtBarrel, DomeTypes.dtCircular
           If (System.Math.Abs(OutsideDiameter / 2.0F - DishRadius) > 0.000001) And (System.Math.Abs(DishRadius - KnuckleRadius) > 0.000001) Then
-            DomeHeight = CylinderLength + SkirtLength + DishRadius
+            DomeHeight = CylinderLength + SkirtLength + DishRadius - System.Math.Sqrt(System.Math.Pow(DishRadius - KnuckleRadius, 2) - System.Math.Pow(OutsideDiameter / 2.0F - KnuckleRadius, 2))
           Else
             DomeHeight = CylinderLength + SkirtLength + 0.25 * OutsideDiameter
           End If
         Case DomeTypes.dtConical
-          ' The cone rise is the absolute half-diameter difference divided by Tan(ConeAngle * 180
-          ' / Pi). This is the same expression Draw uses, so the height matches the drawn apex.
+          ' The cone rise is the absolute half-diameter difference divided by Tan(ConeAngle * Pi
+          ' / 180). This is the same expression Draw uses, so the height matches the drawn apex.
           ' SkirtLength is not added here.
-          DomeHeight = CylinderLength + System.Math.Abs(0.5 * OutsideDiameter - 0.5 * ConeSmallDiameter) / System.Math.Tan(ConeAngle * 180 / Pi)
+          DomeHeight = CylinderLength + System.Math.Abs(0.5 * OutsideDiameter - 0.5 * ConeSmallDiameter) / System.Math.Tan(ConeAngle * Pi / 180)
       End Select
     End Get
   End Property
@@ -418,10 +418,10 @@ Public Class SPNozzleDome
           Y1 = Y + CylinderLength
           ' The cone starts at the cylinder top without the skirt, and the rise is the same one
           ' DomeHeight uses.
-          Y2 = Y1 + System.Math.Abs(VertCoord - HorzCoord) / System.Math.Tan(ConeAngle * 180 / Pi)
+          Y2 = Y1 + System.Math.Abs(VertCoord - HorzCoord) / System.Math.Tan(ConeAngle * Pi / 180)
         Else
           Y1 = Y - CylinderLength
-          Y2 = Y1 - System.Math.Abs(VertCoord - HorzCoord) / System.Math.Tan(ConeAngle * 180 / Pi)
+          Y2 = Y1 - System.Math.Abs(VertCoord - HorzCoord) / System.Math.Tan(ConeAngle * Pi / 180)
         End If
         Utils.DrawLine(HorzCoord, Y1, VertCoord, Y2)
         ' The left side is mirrored about X and reuses Y1 and Y2.
