@@ -818,7 +818,7 @@ Friend Class SPPlate : Implements _ISPComponent
     ''' Draws the part as outline boxes starting at X and centred vertically on Y. X is ByRef and
     ''' leaves at the right edge of the last box, so the next component starts there. Y is
     ''' unchanged. The order is any leading hub box, then the plate box, then any trailing hub box.
-    ''' In mechanical mode the envelope runs from X minus the width and both hub widths up to the
+    ''' In mechanical mode the envelope runs from the starting X up to the
     ''' final X, and spans Y plus or minus half the diameter. Example: starting at X 100 with width
     ''' 50 and hubs 20 and 30, X ends at 200 and the envelope runs from 100 to 200.
     ''' </summary>
@@ -826,6 +826,7 @@ Friend Class SPPlate : Implements _ISPComponent
         Dim Xpts(4) As Single
         Dim Ypts(4) As Single
 
+        Dim StartX As Single = X
         'need to add for internal width in the flow direction - an issue when drawing inlet nozzles on channel cylinders
         Dim InletWidth As Single = 0.0#
         Dim OutletWidth As Single = 0.0#
@@ -935,7 +936,7 @@ Friend Class SPPlate : Implements _ISPComponent
             End If
 
             'Add detail to envelope
-            Utils.AddDetailsToEnvelope(DrawSubroutines.Details.colEnv, X - m_Width - InletWidth - OutletWidth, X, Y + (0.5 * m_Diam), Y - (0.5 * m_Diam), m_Identification, m_Diam, m_Width, m_Volume, m_Weight, "", m_ComponentName)
+            Utils.AddDetailsToEnvelope(DrawSubroutines.Details.colEnv, StartX, X, Y + (0.5 * m_Diam), Y - (0.5 * m_Diam), m_Identification, m_Diam, m_Width, m_Volume, m_Weight, "", m_ComponentName)
         End If
 
     End Function
