@@ -47,10 +47,10 @@ Friend Class SPSupport
 
         Dim vtemp As Short
         Dim vtemp3 As Single
-        ' The rounding step depends on Details.Units. Metric units round up to half-inch steps of
-        ' 12.7 mm; anything else rounds up to multiples of 10.
-        If Details.Units = eUnits.eM Then
-            'Metric conversion
+        ' The rounding step depends on Details.Units. US units round up to half-inch steps of
+        ' 12.7 mm; SI and metric units round up to multiples of 10.
+        If Details.Units = eUnits.English Then
+            'Imperial conversion
             vtemp3 = vValue * 2.0 / 25.4
             ' CShort rounds to the nearest integer, so the test below raises the count when it
             ' rounded down. Example: 105 is 8.27 half-inches, which rounds to 8 and is raised to
@@ -62,7 +62,7 @@ Friend Class SPSupport
             End If
             RoundUpSupport = 25.4 * vtemp / 2.0
         Else
-            'Imperial Conversion
+            'Metric Conversion
             RoundUpSupport = CShort(vValue)
             If vValue > RoundUpSupport Then
                 RoundUpSupport = RoundUpSupport + 1
@@ -1228,7 +1228,7 @@ Friend Class SPSupport
                         PlateLength = BaseplateLength
                     Else
                         ' Example: OD 1020 with ContactAngle 120 gives 0.866 * 1020 + 50 ≈ 933.4.
-                        ' That rounds up to 939.8 in metric units and to 940 otherwise.
+                        ' That rounds up to 939.8 in US units and to 940 otherwise.
                         PlateLength = RoundUpSupport(Math.Sin(0.5 * ContactAngle * Pi / 180) _
                                                    * (m_Cyl.Diameter + 2 * m_Cyl.Thickness) + 50)
                     End If
@@ -1496,7 +1496,7 @@ Friend Class SPSupport
                                                         Location, _
                                                         -m_Standout - vpSaddlePosition + Scale_Renamed, _
                                                         -m_Standout - vpSaddlePosition, _
-                                                        0.25 * XAScale * BaseplateWidth, _
+                                                        0.25 * BaseplateWidth, _
                                                         "", _
                                                         "", _
                                                         Details.DrawingFlags.DrawInletOnLeft, _
@@ -2197,8 +2197,8 @@ Friend Class SPSupport
 
                     Utils.AnnotateWithTwoArrows(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_WrapperWidth, _
                                                 vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_WrapperWidth, _
-                                                -m_Standout - vpSaddlePosition - vpXaScale * vpBaseplateLength - 2 * vpScale_Renamed, _
-                                                -m_Standout - vpSaddlePosition - vpXaScale * vpBaseplateLength, _
+                                                -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 2 * vpScale_Renamed, _
+                                                -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength, _
                                                 m_WrapperWidth, _
                                                 "", _
                                                 "", _
@@ -2227,6 +2227,12 @@ Friend Class SPSupport
                                        vpSaddlePosition + vpNozzleLength + vpScale_Renamed, (vpWrapperHeight + vpDirection * vpXaScale * 0.5 * _
                                        m_WrapperWidth), (-vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4.25 * vpScale_Renamed))
                     End If
+                End If
+
+                If Details.DXF = False Then
+                    ' **** restore old font
+                    Details.Drawing.ObjectSelect(m_OldFont)
+                    Details.Drawing.ObjectDelete(vpTempFontSize)
                 End If
 
                 'Top baseplate of left support.
@@ -2262,23 +2268,23 @@ Friend Class SPSupport
 
                 'Lower rib plate
                 Utils.DrawLine(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + vpRibThickness, _
-                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - m_BaseplateThickness, -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + vpRibThickness)
+                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - (vpDirection * m_BaseplateThickness), -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + vpRibThickness)
 
                 ' The lower rib occupies the band from BaseplateThickness + vpRibThickness to
                 ' BaseplateThickness + 2 * vpRibThickness above the outline bottom. The upper rib
                 ' mirrors it from the top.
                 Utils.DrawLine(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + 2 * vpRibThickness, _
-                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - m_BaseplateThickness, -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + 2 * vpRibThickness)
+                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - (vpDirection * m_BaseplateThickness), -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + 2 * vpRibThickness)
 
                 Utils.DrawLine(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + vpRibThickness, _
                                vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + 0.5 * vpTempIEnvelope + 2 * vpRibThickness)
 
                 'Upper rib plate
                 Utils.DrawLine(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - vpRibThickness, _
-                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - m_BaseplateThickness, -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - vpRibThickness)
+                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - (vpDirection * m_BaseplateThickness), -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - vpRibThickness)
 
                 Utils.DrawLine(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - 2 * vpRibThickness, _
-                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - m_BaseplateThickness, -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - 2 * vpRibThickness)
+                               vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_RibHeight - (vpDirection * m_BaseplateThickness), -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - 2 * vpRibThickness)
 
                 Utils.DrawLine(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - vpRibThickness, _
                                vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_RibHeight, -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength - 0.5 * vpTempIEnvelope - 2 * vpRibThickness)
