@@ -274,7 +274,7 @@ Friend Class SPTubeLine
                 ' Intermediate tubes stop one pitch short of the end, and fTol keeps a position
                 ' within 0.0001 of that point from being drawn again. Example: X1=0, X2=2, pitch
                 ' 0.5 draws 0.5, 1.0 and 1.5 here, and the tube at 2.0 is drawn after the loop.
-                Do While (XS < (X2 - fTol - m_ExchTubes.TubePitch) And m_ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow) Or (YS < (Y2 - fTol - m_ExchTubes.TubePitch) And m_ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLColumn)
+                Do While (TubeDir * (X2 - XS) > (fTol + m_ExchTubes.TubePitch) And m_ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow) Or (TubeDir * (Y2 - YS) > (fTol + m_ExchTubes.TubePitch) And m_ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLColumn)
                     Select Case m_ExchTubes.TubeLineOrientation
                         Case mEnums.eTubeLineOrientation.lTLRow
                             XS = XS + TubeDir * m_ExchTubes.TubePitch
@@ -351,9 +351,9 @@ Friend Class SPTubeLine
             ' Rounded tube count from end to end. For X1=0, X2=2, pitch 0.5 this gives 5, so after
             ' the loop above (NumTubesToDraw=4) the end tube is drawn at slot 4.
             If ExchTubes.TubeLineOrientation = mEnums.eTubeLineOrientation.lTLRow Then
-                NumTubes = CType(((m_X2 - m_X1) / ExchTubes.TubePitch) + 1.0!, Short)
+                NumTubes = CType((Math.Abs(m_X2 - m_X1) / ExchTubes.TubePitch) + 1.0!, Short)
             Else
-                NumTubes = CType(((m_Y2 - m_Y1) / ExchTubes.TubePitch) + 1.0!, Short)
+                NumTubes = CType((Math.Abs(m_Y2 - m_Y1) / ExchTubes.TubePitch) + 1.0!, Short)
             End If
 
             ' A one-tube line (start equals end) was already drawn as the first tube, so nothing
@@ -382,14 +382,14 @@ Friend Class SPTubeLine
                         .Drawing.DrawEllipse(0, 0.5 * m_ExchTubes.TubeDiameter, 0.5 * m_ExchTubes.TubeDiameter, 0, 360, m_X2, m_Y2)
                     End If
                 End If
+            End If
 
-                If Not (m_Highlight) And (m_TubeType = ATVDB2Exchanger.ExchangerPackage.TubeLineType.pTLTubeSheetTube) Then
-                    .Drawing.FillColour = ""
-                    If .DXF Then
-                    Else
-                        .Drawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
-                        .Drawing.ObjectSelect(DrawSubroutines.Details.Pens.WhiteBrush)
-                    End If
+            If Not (m_Highlight) And (m_TubeType = ATVDB2Exchanger.ExchangerPackage.TubeLineType.pTLTubeSheetTube) Then
+                .Drawing.FillColour = ""
+                If .DXF Then
+                Else
+                    .Drawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
+                    .Drawing.ObjectSelect(DrawSubroutines.Details.Pens.WhiteBrush)
                 End If
             End If
         End With
@@ -531,7 +531,10 @@ Friend Class SPTubeLine
 
         Try
             If Not (ThisPluggedTube Is Nothing) Then
-                ' The exchanger-wide plug count is raised before the dictionaries are updated.
+                ' A tube already plugged on this line is left as it is. The exchanger-wide plug
+                ' count is raised before the dictionaries are updated; its setter throws past 500
+                ' and so keeps the plug out.
+                If m_PluggedTubes.ContainsKey(PREFIX & ThisPluggedTube.TubelineIndex) Then Exit Function
                 NumPlugged = m_ExchTubes.NumberOfPluggedTubes + 1
                 m_ExchTubes.NumberOfPluggedTubes = NumPlugged
                 ' The line's own key is "Key" plus the line index. The shared key adds the line
@@ -578,9 +581,8 @@ Friend Class SPTubeLine
 
         ' A tube index already carrying a vibration mark on this line is left as it is, so marking
         ' twice adds nothing.
-        If (m_VibrationTubes.ContainsKey(PREFIX & ThisVibrationTube.TubelineIndex)) Then Exit Sub
-
         If Not (ThisVibrationTube Is Nothing) Then
+            If (m_VibrationTubes.ContainsKey(PREFIX & ThisVibrationTube.TubelineIndex)) Then Exit Sub
             ' VibrationTubeIndex 0 means unnumbered. The first number not yet used as the lead key
             ' part in VibCol is taken: 10..15 when m_Identifier is 0, or 10..15 then 25..30 when
             ' it is positive (16..24 are never chosen).
@@ -646,8 +648,9 @@ Friend Class SPTubeLine
     Public Sub UnmarkAllVibrationTube()
         Try
             If Not (m_VibrationTubes Is Nothing) Then
+                Dim removedCount As Integer = m_VibrationTubes.Count
                 m_VibrationTubes.Clear()
-                m_ExchTubes.NumberOfVibrationTubes = m_ExchTubes.NumberOfVibrationTubes - m_VibrationTubes.Count
+                m_ExchTubes.NumberOfVibrationTubes = m_ExchTubes.NumberOfVibrationTubes - removedCount
             End If
         Catch ex As Exception
         End Try
