@@ -410,10 +410,9 @@ Partial Public Class STDrawings
             gsTempDir = Value
 
             ' Only one trailing backslash is removed, so "C:\Temp\" becomes "C:\Temp" but
-            ' "C:\Temp\\" becomes "C:\Temp\". An empty or Nothing value has length 0, and Mid with
-            ' a start of 0 raises the runtime's argument error here, outside the Try, instead of
-            ' the str2003 message.
-            If Mid(gsTempDir, Len(gsTempDir), 1) = "\" Then gsTempDir = Left(gsTempDir, Len(gsTempDir) - 1)
+            ' "C:\Temp\\" becomes "C:\Temp\". An empty or Nothing value has no trailing character
+            ' and is left as it is.
+            If Right(gsTempDir, 1) = "\" Then gsTempDir = Left(gsTempDir, Len(gsTempDir) - 1)
 
             Dim OutFile As Short
 
