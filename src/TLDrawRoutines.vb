@@ -591,6 +591,7 @@ Module TLDrawRoutines
                     Else
                         DrawDetails.Drawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
                         DrawDetails.Drawing.ObjectSelect(DrawSubroutines.Details.Pens.BlackBrush)
+                        DrawDetails.Drawing.FillColour = "black"
                     End If
                 End If
                 Call AddDetailsToEnvelope(colEnv, (TR.XPosition - 0.5 * TR.Diameter), (TR.XPosition + 0.5 * TR.Diameter), (TR.YPosition + 0.5 * TR.Diameter), (TR.YPosition - 0.5 * TR.Diameter), "Tierod " & i, TR.Diameter, 0, 0, 0, "", "")
@@ -888,14 +889,14 @@ Module TLDrawRoutines
         Dim N As SPNozzle
         Dim RingRadius As Single
         Dim iIndex As Short
-        Dim T1(3) As Double
-        Dim T2(3) As Double
+        Dim T1(Math.Max(3, colNozzles.Count)) As Double
+        Dim T2(Math.Max(3, colNozzles.Count)) As Double
         Dim Theta As Short
         Dim Radius As Single
         Dim SaveY As Single
         Dim SaveYAdd As Single
-        Dim NfList(3) As Single
-        Dim sNfList(3) As String
+        Dim NfList(Math.Max(3, colNozzles.Count)) As Single
+        Dim sNfList(Math.Max(3, colNozzles.Count)) As String
         Dim i As Short
         Dim NozzleFlow As Boolean
 
@@ -960,8 +961,8 @@ Module TLDrawRoutines
                         ' centre in the rotated frame, so every nozzle has the same reach whatever
                         ' its angle.
                         Call DrawNozzleLine(Cth, Sth, X1, Y1, X1, stTop)
-                        ' T1 and T2 use indices 1..iIndex and have bounds 0..3. Only three
-                        ' distinct nozzle angles fit; a fourth raises IndexOutOfRangeException.
+                        ' T1 and T2 use indices 1..iIndex and are sized from the nozzle count,
+                        ' so every distinct nozzle angle fits.
                         iIndex = iIndex + 1
                         T1(iIndex) = CalculateAngle(Cth, Sth, X1, Y1)
 
@@ -2050,6 +2051,7 @@ Label2:
             ' right edge.
             Call DrawPass(m_DataSource, PassInfoCount, DrawSubroutines.Details.Drawing, 1.5 * yBlockSize, xRight - 2.75 * xBlockSize, yTop - yBlockSize, 2)
             Call DrawTubePatternDiagram(DrawSubroutines.Details.Drawing, m_DataSource.DataSource, 1.1 * yBlockSize, xRight - xBlockSize, yTop - yBlockSize, dFontSize * 3)
+            .ObjectDelete(iFont)
 
         End With
 
@@ -2416,7 +2418,7 @@ Label2:
                         yStart = PrevYEnd
                     End If
                     Drawing.WriteTextAlign(DrawingTextAlign.TA_CENTER, DrawingTextBkMode.TRANSPARENT, XStart + (hstep / 1.7), yStart + ((YEnd - yStart) / 4), XStart + (hstep / 1.7), yStart + ((YEnd - yStart) / 3), str1)
-                    Drawing.WriteTextAlign(DrawingTextAlign.TA_CENTER, DrawingTextBkMode.TRANSPARENT, XStart + (hstep / 1.7), yStart + ((YEnd - yStart) * 3 / 4), XEnd + (hstep / 1.7), yStart - ((YEnd - yStart) / 3), str2)
+                    Drawing.WriteTextAlign(DrawingTextAlign.TA_CENTER, DrawingTextBkMode.TRANSPARENT, XStart + (hstep / 1.7), yStart + ((YEnd - yStart) * 3 / 4), XEnd + (hstep / 1.7), YEnd - ((YEnd - yStart) / 3), str2)
 
                 End If
             End If
