@@ -281,7 +281,7 @@ Module ThermosyphonDrawRoutines
                 ' and if drawn to scale, annotate the exchanger 3/15/07
                 If AnnotateTubeSheet Then
                     AddAnnotation(fHeightOfExchanger, fDrawExchH, fDrawExchH + fTubeSheetWD, X + fStartOfExchanger + fTubeSheetWD, X + fStartOfExchanger + fTubeSheetWD + gXSize / 18, X + fStartOfExchanger + fTubeSheetWD + gXSize / 24, fmw, X, fEnv, colEnv, "Exchanger Height")
-                    AddAnnotation(fDrawReturnH - (fDrawExchH + fHeightOfExchanger), fDrawExchH + fTubeSheetWD, fDrawReturnH, X + fStartOfExchanger + fTubeSheetWD, X + fStartOfExchanger + fTubeSheetWD + gXSize / 18, X + fStartOfExchanger + fTubeSheetWD + gXSize / 24, fmw, X, fEnv, colEnv, "")
+                    AddAnnotation(Thermosyphon.HeightOfVapourReturnToColumn - (Thermosyphon.HeightOfExchangerInlet + fHeightOfExchanger), fDrawExchH + fTubeSheetWD, fDrawReturnH, X + fStartOfExchanger + fTubeSheetWD, X + fStartOfExchanger + fTubeSheetWD + gXSize / 18, X + fStartOfExchanger + fTubeSheetWD + gXSize / 24, fmw, X, fEnv, colEnv, "")
                 End If
             End If
 
@@ -449,8 +449,11 @@ Module ThermosyphonDrawRoutines
             ' The layout unit fWidth is two thirds of the inlet-to-return rise. Inlet 1000 and
             ' return 4000 give fWidth 2000 and XMax 10000, with a window from -2000 to 8000. The
             ' column is 2000 wide at 1000, the exchanger starts at 5000, and pipes are 200 wide.
-            ' Equal inlet and return make fWidth 0 and every x extent 0.
+            ' Equal inlet and return would make fWidth 0 and every x extent 0, so they are rejected.
             VerticalDistance = Math.Abs(.HeightOfVapourReturnToColumn - .HeightOfExchangerInlet)
+            If VerticalDistance = 0 Then
+                Return False
+            End If
 
             'Now draw
             fWidth = (2 * VerticalDistance) / 3
