@@ -293,7 +293,7 @@ Module UNITS
         fpaCon(18, 3) = 1.0F
 
         fpaCon(19, 1) = 1.0F
-        fpaCon(19, 2) = 0.03937F
+        fpaCon(19, 2) = 0.0254F
         fpaCon(19, 3) = 1.0F
 
         fpaCon(20, 1) = 1.0F
