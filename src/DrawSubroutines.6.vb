@@ -321,7 +321,7 @@ Partial Module DrawSubroutines
                         o.Volume = oComp.InternalVolume
                         o.Weight = oComp.ComponentWeight
                         o.Key = o.Identification
-                        sCheckName = Utils.CheckForComponentNameClash((o.Identification), colNoz, i - 1)
+                        sCheckName = Utils.CheckForComponentNameClash((o.Identification), colNoz, i)
                         ' Dictionary.Add throws if the key is already present.
                         colEnv.Add(o.Identification, o)
                         o = Nothing
@@ -354,7 +354,7 @@ Partial Module DrawSubroutines
                     ' is added only when that Identification is non-empty.
                     colNoz(i).Envelope.Key = colNoz(i).Envelope.Identification
                     If colNoz(i).Envelope.Identification <> "" Then
-                        sCheckName = Utils.CheckForComponentNameClash(colNoz(i).Envelope.Identification, colNoz, i - 1)
+                        sCheckName = Utils.CheckForComponentNameClash(colNoz(i).Envelope.Identification, colNoz, i)
                         colEnv.Add(sCheckName, colNoz(i).Envelope)
                     End If
                     colNoz(i).Envelope = Nothing

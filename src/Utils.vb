@@ -1170,9 +1170,9 @@ End Sub
 Public Function CheckForComponentNameClash(ByRef sName As String, ByRef colNoz As List(Of SPNozzle), ByRef iCount As Short) As String
     Dim k As Short, iClash As Short, oComponent As _ISPComponent
     iClash = 0
-    ' Only entries 1 to iCount are checked, so iCount must be less than colNoz.Count. Example: two
+    ' Only the first iCount entries are checked, so iCount must not exceed colNoz.Count. Example: two
     ' matches return sName & "-2".
-    For k = 1 To iCount
+    For k = 0 To iCount - 1
         oComponent = colNoz(k)
         If oComponent.ComponentName = sName Then iClash += 1
     Next
@@ -1433,7 +1433,7 @@ Public Function GetHighestFunctionNumberUsed(ByRef colNozzles As List(Of SPNozzl
     For Each SPNoz In colNozzles
         If SPNoz.DefaultNozzleDesignation <> "" Then
             ' Only the second character is read, so the result is a single digit from 0 to 9.
-            If Val(Mid(SPNoz.DefaultNozzleDesignation, 2, 1)) > iHighest Then iHighest = CShort(Val(Mid(SPNoz.NozzleDesignation, 2, 1)))
+            If Val(Mid(SPNoz.DefaultNozzleDesignation, 2, 1)) > iHighest Then iHighest = CShort(Val(Mid(SPNoz.DefaultNozzleDesignation, 2, 1)))
         End If
     Next
     Return iHighest
