@@ -241,9 +241,9 @@ Public Class fComponentDimensions
             lValue(2).Text = (fVolume * CType(conVelume, Double)).ToString("###0.0##") & s2
 
             lProperty(3).Text = "Weight"
-            ' CShort rounds half to even (12.5 gives 12, 13.5 gives 14). It raises
-            ' OverflowException once the converted weight exceeds 32767.
-            lValue(3).Text = CStr(CShort(fWeight * conWeigh)) & s3
+            ' CInt rounds half to even (12.5 gives 12, 13.5 gives 14). It raises
+            ' OverflowException only beyond the Integer range.
+            lValue(3).Text = CStr(CInt(fWeight * conWeigh)) & s3
 
             ' The height fits the last used row plus a fixed 300 margin, so 85 + 20 + 300 = 405.
             Me.Height = CType(Canvas.GetTop(lProperty(3)), Double) + lProperty(3).Height + 300
@@ -263,7 +263,7 @@ Public Class fComponentDimensions
             lValue(2).Text = (fVolume * CType(conVelume, Double)).ToString("###0.0##") & s2
 
             lProperty(3).Text = "Weight"
-            lValue(3).Text = CStr(CShort(fWeight * conWeigh)) & s3
+            lValue(3).Text = CStr(CInt(fWeight * conWeigh)) & s3
 
             Me.Height = CType(Canvas.GetTop(lProperty(3)), Double) + lProperty(3).Height + 300
 
@@ -283,7 +283,7 @@ Public Class fComponentDimensions
             lValue(2).Text = (fVolume * CType(conVelume, Double)).ToString("###0.0##") & s2
 
             lProperty(3).Text = "Weight"
-            lValue(3).Text = CStr(CShort(fWeight * conWeigh)) & s3
+            lValue(3).Text = CStr(CInt(fWeight * conWeigh)) & s3
 
             Me.Height = CType(Canvas.GetTop(lProperty(3)), Double) + lProperty(3).Height + 300
 
@@ -300,7 +300,7 @@ Public Class fComponentDimensions
 
 
             lProperty(2).Text = "Weight"
-            lValue(2).Text = CStr(CShort(fWeight * conWeigh)) & s3
+            lValue(2).Text = CStr(CInt(fWeight * conWeigh)) & s3
 
             Me.Height = CType(Canvas.GetTop(lProperty(2)), Double) + lProperty(2).Height + 300
 
@@ -322,7 +322,7 @@ Public Class fComponentDimensions
             lValue(3).Text = (fVolume * CType(conVelume, Double)).ToString("###0.0##") & s2
 
             lProperty(4).Text = "Weight"
-            lValue(4).Text = CStr(CShort(fWeight * conWeigh)) & s3
+            lValue(4).Text = CStr(CInt(fWeight * conWeigh)) & s3
 
             lProperty(5).Text = "Min Location"
             lValue(5).Text = CStr(fMinNozzleLocation * conver) & s1
@@ -335,8 +335,7 @@ Public Class fComponentDimensions
             lValue(7).Text = (fRelatedVolume * CType(conVelume, Double)).ToString("###0.0##") & s2
 
             lProperty(8).Text = "Flange Weight"
-            ' Unlike the other weights, this value skips CShort, so it keeps its decimals and has
-            ' no 32767 limit.
+            ' Unlike the other weights, this value skips CInt, so it keeps its decimals.
             lValue(8).Text = CStr(fRelatedWeight * conWeigh) & s3
 
             ' Every row is used for a nozzle, so nothing is collapsed.
@@ -352,7 +351,7 @@ Public Class fComponentDimensions
             lValue(1).Text = (fVolume * CType(conVelume, Double)).ToString("###0.0##") & s2
 
             lProperty(2).Text = "Weight"
-            lValue(2).Text = CStr(CShort(fWeight * conWeigh)) & s3
+            lValue(2).Text = CStr(CInt(fWeight * conWeigh)) & s3
 
             Me.Height = CType(Canvas.GetTop(lProperty(2)), Double) + lProperty(2).Height + 300
 
