@@ -35,6 +35,17 @@ Public Class DimensionEnvelopeTests
     End Sub
 
     <Fact>
+    Public Sub NozzleEnvelopeNamesCountTheSameNameAmongTheEarlierNozzles()
+        Dim ds As New SPDataset
+        For Each name In {"S1", "S2"}
+            Dim nozzle As _ISPData = ds(name, "Nozzle", mEnums.eNozzlePosition.pShellStationary)
+            nozzle.ComponentName = name
+        Next
+        Assert.Equal("S1-1", Utils.CheckForComponentNameClash("S1", ds.colShellNozzles, 1))
+        Assert.Equal("S2-1", Utils.CheckForComponentNameClash("S2", ds.colShellNozzles, 2))
+    End Sub
+
+    <Fact>
     Public Sub ShellNozzlesAreCountedByExactFunctionName()
         Dim ds As New SPDataset
         ds.ExchangerType = "BEM"

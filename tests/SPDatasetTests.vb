@@ -47,6 +47,11 @@ Public Class SPDatasetTests
         ' A head nozzle goes into its own list.
         Assert.NotNull(ds("T1", "Nozzle", mEnums.eNozzlePosition.pTubeStationary))
         Assert.Single(ds.colStatHeadNozzles)
+
+        ' The shell's outlet flange answers to both of its names.
+        Dim outletFlange As _ISPData = ds("Girth Flange:Flange:Shell:Outlet Channel")
+        outletFlange.ComponentName = "Girth Flange:Flange:Shell:Outlet Channel"
+        Assert.Same(outletFlange, ds("Girth Flange:Flange:Outlet Channel"))
     End Sub
 
     <Fact>

@@ -36,6 +36,11 @@ Public Class TubeMarkTests
         line.MarkPluggedTube(plug, ds.colPluggedTubes)
         Assert.Same(plug, ds.colPluggedTubes.Values.Single())
         Assert.Equal(1S, ds.ExchTubes.NumberOfPluggedTubes)
+
+        ' Marking that tube once more keeps the first record and the count.
+        line.MarkPluggedTube(New SPTubePlugged With {.TubelineNumber = 1, .TubelineIndex = 2}, ds.colPluggedTubes)
+        Assert.Same(plug, line.PluggedTubes.Values.Single())
+        Assert.Equal(1S, ds.ExchTubes.NumberOfPluggedTubes)
     End Sub
 
 End Class
