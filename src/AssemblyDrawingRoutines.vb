@@ -62,7 +62,7 @@ Module AssemblyDrawingRoutines
         Dim OldXSize As Single
         Dim ArrowLength As Single
         Dim ArrowWidth As Single
-        Dim Dim_Renamed As STDrawings.eDXFLayer
+        Dim Layer As STDrawings.eDXFLayer
         Dim AxialNozzle As Boolean
         Dim Details As SPDrawingDetails = DrawSubroutines.Details
 
@@ -79,9 +79,9 @@ Module AssemblyDrawingRoutines
             .DiagnosticFile = Flags.DiagnosticFile
             ' Every layer from dxfDimensions to dxfHoldProcessDimensions is copied, so iDXFLayers
             ' must have an entry for each of those enum values.
-            For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
-                .DXFLayer(Dim_Renamed) = iDXFLayers(Dim_Renamed)
-            Next Dim_Renamed
+            For Layer = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
+                .DXFLayer(Layer) = iDXFLayers(Layer)
+            Next Layer
             .xAdd = 0
             .yAdd = 0
 
@@ -471,7 +471,7 @@ Module AssemblyDrawingRoutines
         Dim TextHeight As Single
         Dim ArrowLength As Single
         Dim ArrowWidth As Single
-        Dim Dim_Renamed As STDrawings.eDXFLayer
+        Dim Layer As STDrawings.eDXFLayer
         Dim AxialNozzle As Boolean
         Dim Details As SPDrawingDetails = DrawSubroutines.Details
 
@@ -486,9 +486,9 @@ Module AssemblyDrawingRoutines
             .WeightsFile = -1
             .Units = iUnits
             .DiagnosticFile = Flags.DiagnosticFile
-            For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
-                .DXFLayer(Dim_Renamed) = iDXFLayers(Dim_Renamed)
-            Next Dim_Renamed
+            For Layer = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
+                .DXFLayer(Layer) = iDXFLayers(Layer)
+            Next Layer
             .xAdd = 0
             .yAdd = 0
 
@@ -989,7 +989,7 @@ Module AssemblyDrawingRoutines
         Dim ShellOutNozz As Short
         Dim ArrowLength As Single
         Dim ArrowWidth As Single
-        Dim Dim_Renamed As STDrawings.eDXFLayer
+        Dim Layer As STDrawings.eDXFLayer
         Dim Supports As SPSupport
         Dim Component As _ISPComponent
         Dim Details As SPDrawingDetails
@@ -1012,9 +1012,9 @@ Module AssemblyDrawingRoutines
             .WeightsFile = -1
             .Units = iUnits
             .DiagnosticFile = Flags.DiagnosticFile
-            For Dim_Renamed = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
-                .DXFLayer(Dim_Renamed) = iDXFLayers(Dim_Renamed)
-            Next Dim_Renamed
+            For Layer = STDrawings.eDXFLayer.dxfDimensions To STDrawings.eDXFLayer.dxfHoldProcessDimensions
+                .DXFLayer(Layer) = iDXFLayers(Layer)
+            Next Layer
             .xAdd = 0
             .yAdd = 0
 

@@ -173,7 +173,7 @@ Partial Module BLDrawRoutines
         Dim y() As Single
         x = New Single(3) {}
         y = New Single(3) {}
-        Dim sngXRef_Renamed, sngYRef, RxY, sngINS, sngXINS, sngYINS As Single
+        Dim sngXRef, sngYRef, RxY, sngINS, sngXINS, sngYINS As Single
 
         TieRodRad = Rad
         If TieRodD < 0.006 * XSize Then
@@ -194,15 +194,15 @@ Partial Module BLDrawRoutines
                 If Not Details.DXF Or Details.DXF And Check(objTieRod.XPosition, objTieRod.YPosition, Orientation, Inside, Sing, LowerLimit, UpperLimit) Then
 
                     If objTieRod.YPosition < sngYRef And objTieRod.XPosition >= 0 And objTieRod.YPosition > MinY Then
-                        sngXRef_Renamed = objTieRod.XPosition
+                        sngXRef = objTieRod.XPosition
                         sngYRef = objTieRod.YPosition
                     End If
                 End If
             End If
         Next
 
-        sngXRef_Renamed = xAdd + sngXRef_Renamed
-        sngXINS = sngXRef_Renamed
+        sngXRef = xAdd + sngXRef
+        sngXINS = sngXRef
         sngYINS = sngYRef
 
         ' The label needs at least one tie rod and is drawn only for the last section; the
@@ -212,18 +212,18 @@ Partial Module BLDrawRoutines
             OrigLayer = Drawsubroutines.Details.Drawing.DXFLayer
             Drawsubroutines.Details.Drawing.DXFLayer = Drawsubroutines.Details(STDrawings.eDXFLayer.dxfDimensions)
 
-            If sngXRef_Renamed - xAdd < 0.001 And sngYRef < 0.001 Then
-                Call DrawLine(sngXRef_Renamed + sngINS, sngYRef - sngINS, sngXRef_Renamed + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20)
-                Call WriteTextAlign(0, 0, sngXRef_Renamed + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, sngXRef_Renamed + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, CStr(colTierods.Count) & " Tierod Holes")
+            If sngXRef - xAdd < 0.001 And sngYRef < 0.001 Then
+                Call DrawLine(sngXRef + sngINS, sngYRef - sngINS, sngXRef + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20)
+                Call WriteTextAlign(0, 0, sngXRef + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, sngXRef + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, CStr(colTierods.Count) & " Tierod Holes")
             Else
-                Call DrawLine(sngXRef_Renamed + sngINS, sngYRef - sngINS, sngXRef_Renamed + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20)
-                Call WriteTextAlign(0, 0, sngXRef_Renamed + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, sngXRef_Renamed + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, CStr(colTierods.Count) & " Tierod Holes")
+                Call DrawLine(sngXRef + sngINS, sngYRef - sngINS, sngXRef + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20)
+                Call WriteTextAlign(0, 0, sngXRef + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, sngXRef + sngINS + XSize / 20, sngYRef - sngINS - XSize / 20, CStr(colTierods.Count) & " Tierod Holes")
             End If
-            x(0) = sngXRef_Renamed + sngINS
+            x(0) = sngXRef + sngINS
             y(0) = sngYRef - sngINS
-            x(1) = sngXRef_Renamed + sngINS + 0.0025 * XSize
+            x(1) = sngXRef + sngINS + 0.0025 * XSize
             y(1) = sngYRef - sngINS - 0.005 * XSize
-            x(2) = sngXRef_Renamed + sngINS + 0.005 * XSize
+            x(2) = sngXRef + sngINS + 0.005 * XSize
             y(2) = sngYRef - sngINS - 0.0025 * XSize
             x(3) = x(0)
             y(3) = y(0)
@@ -248,7 +248,7 @@ Partial Module BLDrawRoutines
         Dim objTieRod As SPTieRod
         Dim sngINS, InsFound As Single
         Dim TieRodRad As Single
-        Dim sngXRef_Renamed, sngYRef As Single
+        Dim sngXRef, sngYRef As Single
         Dim x(3) As Single
         Dim y(3) As Single
 
@@ -280,7 +280,7 @@ Partial Module BLDrawRoutines
                 If Not Details.DXF Or Details.DXF And Check(objTieRod.XPosition, objTieRod.YPosition, Orientation, Inside, Sing, LowerLimit, UpperLimit) Then
                     Details.Drawing.DrawEllipse(0, sngINS, sngINS, 0, 360, xAdd + objTieRod.XPosition, objTieRod.YPosition)
                     If objTieRod.YPosition < sngYRef And objTieRod.XPosition >= 0 And objTieRod.YPosition > MinY Then
-                        sngXRef_Renamed = objTieRod.XPosition
+                        sngXRef = objTieRod.XPosition
                         sngYRef = objTieRod.YPosition
                     End If
                 End If

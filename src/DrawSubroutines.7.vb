@@ -42,7 +42,7 @@ Partial Module DrawSubroutines
                                 ByRef m_DrawingType As STDrawings.eDrawingType,
                                 ByRef m_DataSource As SPDataset) As Integer
 
-        Dim IX As Single, IY As Single, Dim_Renamed As Single, yBottom As Single, yTop As Single, ShellDim1 As Single, HeadDim As Single, ShellDim2 As Single
+        Dim IX As Single, IY As Single, Layer As Single, yBottom As Single, yTop As Single, ShellDim1 As Single, HeadDim As Single, ShellDim2 As Single
         Dim SupportStandout As Short, DimLevel As Short, dx As Short, ShellValue As Short, RearValue As Short, DimValue As Short
         Dim DimFlag As Boolean, Dim2 As Single, ShellIndex As Short, Dim3 As Single, dy As Single, SectionValue As Short
         Dim FrontDim As Single, BorderDim As Single, OldDrawInletOnLeft As Boolean, tempFacing As Single
@@ -413,7 +413,7 @@ Partial Module DrawSubroutines
                         item.DrawPlanView = False
                     Next
                 End If
-                DrawShell(IX, m_DataSource, Dim_Renamed, DimLevel, Z, az, m_DataSource.ExchDim.D3, SupportStandout, ShellValue, NozzleHeight, Gap, dx, DimValue, RearValue, HeadDim, DimFlag, Dim2 _
+                DrawShell(IX, m_DataSource, Layer, DimLevel, Z, az, m_DataSource.ExchDim.D3, SupportStandout, ShellValue, NozzleHeight, Gap, dx, DimValue, RearValue, HeadDim, DimFlag, Dim2 _
                     , ShellIndex, LL, colEnv, StartLine, ShellDim1, ShellDim2, CShort(dy * XSize / 50), Font40.hFont, theDrawingDetails.DrawingFlags.DrawExchangerOnly, False, dy)
 
                 If theDrawingDetails.DrawingFlags.DrawExchangerOnly Then
@@ -431,7 +431,7 @@ Partial Module DrawSubroutines
                     colFonts.Remove("Font10")
                 End If
                 IX = IX + LL
-                DrawRear(IX, Dim_Renamed, m_DataSource, Z, az, NozzleHeight, Gap, dx, RearValue, HeadDim, Dim2, LL, colEnv _
+                DrawRear(IX, Layer, m_DataSource, Z, az, NozzleHeight, Gap, dx, RearValue, HeadDim, Dim2, LL, colEnv _
                     , StartLine, False)
 
 
@@ -463,7 +463,7 @@ Partial Module DrawSubroutines
                     ' other fronts add it. For example, with Pulling 5000, an inlet length of 600
                     ' and a cover plate of 50, an A front gives Dim 550 and xel 4950 - 550 = 4400.
                     xel = Pulling
-                    Dim_Renamed = MechanicalGeometry.CalculateInletAssemblyLengthWithFacings(m_DataSource.Exchanger,
+                    Layer = MechanicalGeometry.CalculateInletAssemblyLengthWithFacings(m_DataSource.Exchanger,
                                                                        m_DataSource.StationaryHeadCylinder,
                                                                        m_DataSource.InletChannelDishedHead,
                                                                        m_DataSource.VTypeInlet, m_DataSource.colStatHeadNozzles,
@@ -471,7 +471,7 @@ Partial Module DrawSubroutines
                     ' if head is of type A or C the facing of tubesheet is considered and
                     ' Do not draw in drawing
                     If theDrawingDetails.Exchanger.FrontType = "A" Or theDrawingDetails.Exchanger.FrontType = "C" Or theDrawingDetails.Exchanger.FrontType = "N" Then
-                        Dim_Renamed = Dim_Renamed - m_DataSource.InletCoverPlate.Width
+                        Layer = Layer - m_DataSource.InletCoverPlate.Width
                         xel = xel - m_DataSource.InletCoverPlate.Width
                     End If
 
@@ -479,9 +479,9 @@ Partial Module DrawSubroutines
                             theDrawingDetails.Exchanger.RearType = "N" Or theDrawingDetails.Exchanger.RearType = "V") Then
                     Else
                         If theDrawingDetails.Exchanger.FrontType = "A" Or theDrawingDetails.Exchanger.FrontType = "B" Or theDrawingDetails.Exchanger.FrontType = "V" Then
-                            xel = xel - Dim_Renamed
+                            xel = xel - Layer
                         Else
-                            xel = xel + Dim_Renamed
+                            xel = xel + Layer
                         End If
                     End If
                 Else
@@ -654,7 +654,7 @@ Partial Module DrawSubroutines
             If theDrawingDetails.DrawingFlags.Mechanical Then
                 ' The difference between the metafile and printer scale factures is in the 6th to the
                 ' 12th significant digits. i.e. small but could be very significant if not corrected.
-                Dim_Renamed = sRight - sLeft
+                Layer = sRight - sLeft
                 Dim2 = stTop - sBottom
                 For Each thisEnv In colEnv.Values
                     sKeyMechanical = thisEnv.Key
@@ -669,8 +669,8 @@ Partial Module DrawSubroutines
                         ' turned back into drawing units here. For example, a width of 2000, an
                         ' sLeft of 100 and a SavedLeft of 0.25 give a Left of 600. Only the seven
                         ' keys listed are rescaled.
-                        thisEnv.Left = Dim_Renamed * thisEnv.SavedLeft + sLeft
-                        thisEnv.Right = Dim_Renamed * thisEnv.SavedRight + sLeft
+                        thisEnv.Left = Layer * thisEnv.SavedLeft + sLeft
+                        thisEnv.Right = Layer * thisEnv.SavedRight + sLeft
                         thisEnv.Top = Dim2 * thisEnv.SavedTop + sBottom
                         thisEnv.Bottom = Dim2 * thisEnv.SavedBottom + sBottom
                     End If

@@ -239,20 +239,20 @@ Public Class SPNozzleDome
   ''' Every dimension property reads and writes through m_NozzleDomeProperties, so it must exist
   ''' before any of them is used.
   ''' </summary>
-  Private Sub Class_Initialize_Renamed()
+  Private Sub Class_Initialize()
     m_NozzleDomeProperties = New NozzleDomeProperties
   End Sub
   Public Sub New()
     MyBase.New()
-    Class_Initialize_Renamed()
+    Class_Initialize()
   End Sub
 
-  Private Sub Class_Terminate_Renamed()
+  Private Sub Class_Terminate()
     'destroy objects created by this Class
     m_NozzleDomeProperties = Nothing
   End Sub
   Protected Overrides Sub Finalize()
-    Class_Terminate_Renamed()
+    Class_Terminate()
     MyBase.Finalize()
   End Sub
   ''' <summary>

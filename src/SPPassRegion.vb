@@ -76,10 +76,10 @@ Friend Class SPPassRegion
     ''' <summary>
     ''' Every region starts unhighlighted.
     ''' </summary>
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         m_Highlight = False
     End Sub
     Public Sub New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 End Class

@@ -108,12 +108,12 @@ Friend Class SPShroud
         GetEnumerator = mCol.GetEnumerator()
     End Function
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         'destroy collection when Class is destroyed
         Call Me.Clear()
     End Sub
     Protected Overrides Sub Finalize()
-        Class_Terminate_Renamed()
+        Class_Terminate()
         MyBase.Finalize()
     End Sub
     ''' <summary>

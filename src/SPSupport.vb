@@ -101,8 +101,8 @@ Friend Class SPSupport
                 Dim Y1 As Single = fScale * 20
                 Dim X1 As Single = fScale * 20
                 Dim Start As Single = -90.0!
-                Dim End_Renamed As Single = 90.0!
-                Utils.DrawEllipse(objectID, Y1, X1, Start, End_Renamed, XCentre + Details.xAdd, YCentre + Details.yAdd)
+                Dim EndAngle As Single = 90.0!
+                Utils.DrawEllipse(objectID, Y1, X1, Start, EndAngle, XCentre + Details.xAdd, YCentre + Details.yAdd)
                 ' The thick white line blanks the plate side across the slot mouth, 20 * fScale
                 ' either side of the hole row. BoldPen is then selected and stays selected
                 ' afterwards.
@@ -116,8 +116,8 @@ Friend Class SPSupport
                 Dim Y1 As Single = fScale * 20
                 Dim X1 As Single = fScale * 20
                 Dim Start As Single = 90.0!
-                Dim End_Renamed As Single = 270.0!
-                Utils.DrawEllipse(objectID, Y1, X1, Start, End_Renamed, XCentre + Details.xAdd, YCentre + Details.yAdd)
+                Dim EndAngle As Single = 270.0!
+                Utils.DrawEllipse(objectID, Y1, X1, Start, EndAngle, XCentre + Details.xAdd, YCentre + Details.yAdd)
                 Details.Drawing.ObjectSelect(Details.Pens.ThickWhitePen)
                 Utils.DrawLine(PlatePosition + fScale * 0.5 * PlateWidth, YCentre - fScale * 20.0!, PlatePosition + fScale * 0.5 * PlateWidth, YCentre + fScale * 20.0!)
                 Details.Drawing.ObjectSelect(Details.Pens.BoldPen)
@@ -1142,7 +1142,7 @@ Friend Class SPSupport
         Dim vType As Short
         Dim csBoltInfo As String
         Dim Bolthole As Boolean
-        Dim Scale_Renamed As Single
+        Dim Scale As Single
         Dim vpSaddlePosition As Single
         Dim AlignFont As Short
         Dim ShellDia As Single
@@ -1187,7 +1187,7 @@ Friend Class SPSupport
                 WebThickness = .WebThickness * 1000
                 TempLength = BaseplateThickness
                 FrontOri = .Angle
-                Scale_Renamed = Details.Scale10
+                Scale = Details.Scale10
                 ' FivePcnt is 0.35 * Scale10 and sets how far extension lines overshoot their
                 ' dimension lines. Example: Scale10 20 gives 7.
                 FivePcnt = 0.35 * Details.Scale10
@@ -1428,7 +1428,7 @@ Friend Class SPSupport
                                 'draw plan dimension
                                 Utils.AnnotateWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth, _
                                                             Location + XAScale * 0.5 * BaseplateWidth, _
-                                                            -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed, _
+                                                            -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale, _
                                                             -m_Standout - vpSaddlePosition - XAScale * PlateLength, _
                                                             BaseplateWidth, _
                                                             "", _
@@ -1448,7 +1448,7 @@ Friend Class SPSupport
                                 ' Single division gives Infinity or NaN, not an exception.
                                 DrawSubroutines.Annotate(Location - XAScale * 0.5 * BaseplateWidth, _
                                                Location + XAScale * 0.5 * BaseplateWidth, _
-                                               -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed, _
+                                               -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale, _
                                                BaseplateWidth, "", "", "", False, False, False, 0.0!, XAScale, AlignFont, 0.0!, _
                                                Nothing, Nothing, Nothing, Nothing, Nothing, "", False)
 
@@ -1456,8 +1456,8 @@ Friend Class SPSupport
                                 FontSize = AlignFont
 
                                 If Details.DrawingFlags.DrawDimensions Then
-                                    Utils.DrawLine((Location - XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location - XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed - FivePcnt))
-                                    Utils.DrawLine((Location + XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location + XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed - FivePcnt))
+                                    Utils.DrawLine((Location - XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location - XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale - FivePcnt))
+                                    Utils.DrawLine((Location + XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location + XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale - FivePcnt))
                                 End If
                             End If
 
@@ -1473,7 +1473,7 @@ Friend Class SPSupport
                                 csBoltInfo = Str(NumberOfBolts) & " " & BoltType & " Bolts"
                                 ' Str puts a leading space before a positive number, so four bolts
                                 ' read " 4 " followed by BoltType and " Bolts".
-                                Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale_Renamed - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale_Renamed - FivePcnt, csBoltInfo)
+                                Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale - FivePcnt, csBoltInfo)
 
                                 ' The Fixed or Sliding note goes one font height below the bolt
                                 ' line.
@@ -1481,12 +1481,12 @@ Friend Class SPSupport
                                     HoldAlign = 6
                                     HoldText = 0
                                     csBoltInfo = "Fixed"
-                                    Utils.WriteTextAlign(HoldAlign, HoldText, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, csBoltInfo)
+                                    Utils.WriteTextAlign(HoldAlign, HoldText, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, csBoltInfo)
                                 Else
                                     HoldText = 6
                                     HoldAlign = 0
                                     csBoltInfo = "Sliding"
-                                    Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, csBoltInfo)
+                                    Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, csBoltInfo)
                                 End If
                             End If
 
@@ -1494,7 +1494,7 @@ Friend Class SPSupport
                             ' above the plan top.
                             Utils.AnnotateWithTwoArrows(Location - XAScale * 0.25 * BaseplateWidth, _
                                                         Location, _
-                                                        -m_Standout - vpSaddlePosition + Scale_Renamed, _
+                                                        -m_Standout - vpSaddlePosition + Scale, _
                                                         -m_Standout - vpSaddlePosition, _
                                                         0.25 * BaseplateWidth, _
                                                         "", _
@@ -1531,10 +1531,10 @@ Friend Class SPSupport
 
                                 ' The length dimension is placed beside the scaled plan but
                                 ' labelled with the true PlateLength.
-                                Utils.VerticalDimension(Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed, -m_Standout - vpSaddlePosition - XAScale * PlateLength, -m_Standout - vpSaddlePosition, PlateLength, True, "", False, 0.0!)
+                                Utils.VerticalDimension(Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale, -m_Standout - vpSaddlePosition - XAScale * PlateLength, -m_Standout - vpSaddlePosition, PlateLength, True, "", False, 0.0!)
 
-                                Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * PlateLength)
-                                Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + XAScale * 10, -m_Standout - vpSaddlePosition, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed + FivePcnt, -m_Standout - vpSaddlePosition)
+                                Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * PlateLength)
+                                Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + XAScale * 10, -m_Standout - vpSaddlePosition, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale + FivePcnt, -m_Standout - vpSaddlePosition)
 
                                 ' When the scaled plan length reaches 10% of m_ScaleXSize, the
                                 ' quarter-length distance from the plate centre to the bolt row is
@@ -1543,18 +1543,18 @@ Friend Class SPSupport
                                 If (XAScale * PlateLength / m_ScaleXSize) >= 0.1 Then
 
                                     ' Draw the Exchanger Centre Line
-                                    Utils.VerticalLine(Details.Exchanger.ShellType, Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * Details.Scale10, 0.5 * Details.Scale10, 0.25 * PlateLength, -1, 0, True, "", False, "")
+                                    Utils.VerticalLine(Details.Exchanger.ShellType, Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * Details.Scale10, 0.5 * Details.Scale10, 0.25 * PlateLength, -1, 0, True, "", False, "")
 
-                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength)
+                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength)
                                     ' This extension line ends 10 * XAScale short of the left bolt
                                     ' centre.
-                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, Location - (XAScale * 0.25 * BaseplateWidth + XAScale * 10), -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength)
+                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, Location - (XAScale * 0.25 * BaseplateWidth + XAScale * 10), -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength)
                                 Else
 
                                     If Details.DrawingFlags.DrawInletOnLeft Then
-                                        Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - Scale_Renamed, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
+                                        Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - Scale, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
                                     Else
-                                        Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - 2 * Scale_Renamed, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
+                                        Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - 2 * Scale, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
                                     End If
                                 End If
 
@@ -1698,13 +1698,13 @@ Friend Class SPSupport
                                     'Draw the Baseplate Width Dimension
                                     Utils.AnnotateWithTwoArrows((Location - XAScale * 0.5 * BaseplateWidth), _
                                     (Location + XAScale * 0.5 * BaseplateWidth), _
-                                    (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed), _
+                                    (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale), _
                                     (-m_Standout - vpSaddlePosition - XAScale * PlateLength), BaseplateWidth, "", "", Details.DrawingFlags.DrawInletOnLeft, False, False, False, XAScale, 0.0!)
                                 Else
                                     'Draw the Baseplate Width Dimension
                                     Utils.AnnotateWithTwoArrows((Location - XAScale * 0.5 * BaseplateWidth), _
                                    (Location + XAScale * 0.5 * BaseplateWidth), _
-                                   (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed), _
+                                   (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale), _
                                    (-m_Standout - vpSaddlePosition - XAScale * PlateLength), BaseplateWidth, "", "", Details.DrawingFlags.DrawInletOnLeft, False, True, False, XAScale, 0.0!)
 
                                 End If
@@ -1714,15 +1714,15 @@ Friend Class SPSupport
 
                                 DrawSubroutines.Annotate((Location - XAScale * 0.5 * BaseplateWidth), _
                                            (Location + XAScale * 0.5 * BaseplateWidth), _
-                                           (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed), _
+                                           (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale), _
                                             BaseplateWidth, "", "", "", False, False, False, 0.0!, XAScale, AlignFont, 0.0!, Nothing, Nothing, Nothing, Nothing, Nothing, "", False)
 
                                 'assign the font setting back
                                 FontSize = AlignFont
 
                                 If Details.DrawingFlags.DrawDimensions Then
-                                    Utils.DrawLine((Location - XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location - XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed - FivePcnt))
-                                    Utils.DrawLine((Location + XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location + XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale_Renamed - FivePcnt))
+                                    Utils.DrawLine((Location - XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location - XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale - FivePcnt))
+                                    Utils.DrawLine((Location + XAScale * 0.5 * BaseplateWidth), -m_Standout - vpSaddlePosition - XAScale * PlateLength - XAScale * 10, (Location + XAScale * 0.5 * BaseplateWidth), (-m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * Scale - FivePcnt))
                                 End If
                             End If
 
@@ -1733,25 +1733,25 @@ Friend Class SPSupport
 
                                 'draw bolt information
                                 csBoltInfo = Str(NumberOfBolts) & " " & BoltType & " Bolts"
-                                Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale_Renamed - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale_Renamed - FivePcnt, csBoltInfo)
+                                Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - m_FontSize - Scale - FivePcnt, csBoltInfo)
 
                                 If m_Fixed Then
                                     HoldAlign = 6
                                     HoldText = 0
                                     csBoltInfo = "Fixed"
-                                    Utils.WriteTextAlign(HoldAlign, HoldText, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, csBoltInfo)
+                                    Utils.WriteTextAlign(HoldAlign, HoldText, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, csBoltInfo)
                                 Else
                                     HoldText = 6
                                     HoldAlign = 0
                                     csBoltInfo = "Sliding"
-                                    Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale_Renamed - FivePcnt, csBoltInfo)
+                                    Utils.WriteTextAlign(HoldText, HoldAlign, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, Location, -m_Standout - vpSaddlePosition - XAScale * PlateLength - 2 * m_FontSize - Scale - FivePcnt, csBoltInfo)
                                 End If
                             End If
 
                             ' This dimension runs from the left plate edge to Location.
                             Utils.AnnotateWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth, _
                                                         Location, _
-                                                        -m_Standout - vpSaddlePosition + Scale_Renamed, _
+                                                        -m_Standout - vpSaddlePosition + Scale, _
                                                         -m_Standout - vpSaddlePosition, _
                                                         0.5 * BaseplateWidth, _
                                                         "", _
@@ -1785,43 +1785,43 @@ Friend Class SPSupport
                                 ' right for a fixed support, the left for a sliding one. The
                                 ' centre-line dimension takes the other side.
                                 If m_Fixed Then
-                                    Utils.VerticalDimension(Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed, -m_Standout - vpSaddlePosition - XAScale * PlateLength, -m_Standout - vpSaddlePosition, PlateLength, True, "", False, 0.0!)
+                                    Utils.VerticalDimension(Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale, -m_Standout - vpSaddlePosition - XAScale * PlateLength, -m_Standout - vpSaddlePosition, PlateLength, True, "", False, 0.0!)
 
-                                    Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + 10, -m_Standout - vpSaddlePosition - XAScale * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * PlateLength)
-                                    Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + 10, -m_Standout - vpSaddlePosition, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed + FivePcnt, -m_Standout - vpSaddlePosition)
+                                    Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + 10, -m_Standout - vpSaddlePosition - XAScale * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * PlateLength)
+                                    Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + 10, -m_Standout - vpSaddlePosition, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale + FivePcnt, -m_Standout - vpSaddlePosition)
 
                                     If (XAScale * PlateLength / m_ScaleXSize) >= 0.1 Then
                                         ' Draw the Exchanger Centre Line
-                                        Utils.VerticalLine(Details.Exchanger.ShellType, Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * Details.Scale10, 0.5 * Details.Scale10, 0.25 * PlateLength, -1, 0, True, "", False, "")
+                                        Utils.VerticalLine(Details.Exchanger.ShellType, Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * Details.Scale10, 0.5 * Details.Scale10, 0.25 * PlateLength, -1, 0, True, "", False, "")
 
-                                        Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength)
+                                        Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength)
                                         ' This extension line runs across to 30 * XAScale past the
                                         ' bolt centre at Location.
-                                        Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, Location + XAScale * 30, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength)
+                                        Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, Location + XAScale * 30, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength)
                                     Else
                                         If Details.DrawingFlags.DrawInletOnLeft Then
-                                            Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - Scale_Renamed, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
+                                            Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - Scale, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
                                         Else
-                                            Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - 2 * Scale_Renamed, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
+                                            Utils.VerticalLineWithTwoArrows(Location - XAScale * 0.5 * BaseplateWidth - 2 * Scale, Location - XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
                                         End If
                                     End If
                                 Else
-                                    Utils.VerticalDimension(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed, -m_Standout - vpSaddlePosition - XAScale * PlateLength, -m_Standout - vpSaddlePosition, PlateLength, True, "", False, 0.0!)
+                                    Utils.VerticalDimension(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale, -m_Standout - vpSaddlePosition - XAScale * PlateLength, -m_Standout - vpSaddlePosition, PlateLength, True, "", False, 0.0!)
 
-                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * PlateLength, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * PlateLength)
-                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale_Renamed - FivePcnt, -m_Standout - vpSaddlePosition, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition)
+                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale - FivePcnt, -m_Standout - vpSaddlePosition - XAScale * PlateLength, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * PlateLength)
+                                    Utils.DrawLine(Location - XAScale * 0.5 * BaseplateWidth - LeftOffset * Scale - FivePcnt, -m_Standout - vpSaddlePosition, Location - XAScale * 0.5 * BaseplateWidth - XAScale * 10, -m_Standout - vpSaddlePosition)
 
                                     If (XAScale * PlateLength / m_ScaleXSize) >= 0.1 Then
                                         ' Draw the Exchanger Centre Line
-                                        Utils.VerticalLine(Details.Exchanger.ShellType, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * Details.Scale10, 0.5 * Details.Scale10, 0.25 * PlateLength, -1, 0, True, "", False, "")
+                                        Utils.VerticalLine(Details.Exchanger.ShellType, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * Details.Scale10, 0.5 * Details.Scale10, 0.25 * PlateLength, -1, 0, True, "", False, "")
 
-                                        Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength)
-                                        Utils.DrawLine(Location, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale_Renamed + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength)
+                                        Utils.DrawLine(Location + XAScale * 0.5 * BaseplateWidth + XAScale * 10, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength)
+                                        Utils.DrawLine(Location, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, Location + XAScale * 0.5 * BaseplateWidth + RightOffset * Scale + FivePcnt, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength)
                                     Else
                                         If Details.DrawingFlags.DrawInletOnLeft Then
-                                            Utils.VerticalLineWithTwoArrows(Location + XAScale * 0.5 * BaseplateWidth + 2 * Scale_Renamed, Location + XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
+                                            Utils.VerticalLineWithTwoArrows(Location + XAScale * 0.5 * BaseplateWidth + 2 * Scale, Location + XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
                                         Else
-                                            Utils.VerticalLineWithTwoArrows(Location + XAScale * 0.5 * BaseplateWidth + Scale_Renamed, Location + XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
+                                            Utils.VerticalLineWithTwoArrows(Location + XAScale * 0.5 * BaseplateWidth + Scale, Location + XAScale * 0.5 * BaseplateWidth, -m_Standout - vpSaddlePosition - XAScale * 0.5 * PlateLength, -m_Standout - vpSaddlePosition - XAScale * 0.25 * PlateLength, 0.25 * PlateLength, "", "", True, False, False, XAScale, True, "")
                                         End If
                                     End If
                                 End If
@@ -2035,7 +2035,7 @@ Friend Class SPSupport
         Dim vpNozzleLength As Single
         Dim vpTempIEnvelope As Single
         Dim vpWrapperHeight As Single
-        Dim vpScale_Renamed As Single
+        Dim vpScale As Single
         Dim vpTempSaddleLength As Single
         Dim vpXaScale As Single
         Dim vpYaScale As Single
@@ -2051,7 +2051,7 @@ Friend Class SPSupport
             vpDirection = -1 'holds the back directional value
         End If
 
-        vpScale_Renamed = Details.Scale10
+        vpScale = Details.Scale10
         vpfFivePcnt = 0.35 * Details.Scale10
         ' The baseplate's outer face lands exactly at m_Location, because vpWrapperHeight +
         ' vpDirection * 0.5 * m_RibHeight = m_Location. Example: Location 2000, RibHeight 300 and
@@ -2197,7 +2197,7 @@ Friend Class SPSupport
 
                     Utils.AnnotateWithTwoArrows(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_WrapperWidth, _
                                                 vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_WrapperWidth, _
-                                                -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 2 * vpScale_Renamed, _
+                                                -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 2 * vpScale, _
                                                 -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength, _
                                                 m_WrapperWidth, _
                                                 "", _
@@ -2214,18 +2214,18 @@ Friend Class SPSupport
                     vpTempFontSize = Utils.CreateAndSelectFontSize(FontSize, 90, Nothing)
                     DrawSubroutines.Annotate(vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_WrapperWidth, _
                                    vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_WrapperWidth, _
-                                   -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4 * vpScale_Renamed, _
+                                   -vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4 * vpScale, _
                                    m_WrapperWidth, "", "", "", False, False, False, 0.0!, vpXaScale, FontSize, 0.0!, _
                                    Nothing, Nothing, Nothing, Nothing, Nothing, "", False)
 
                     If Details.DrawingFlags.DrawDimensions Then
                         Utils.DrawLine((vpWrapperHeight - vpDirection * vpXaScale * 0.5 * m_WrapperWidth), -vpTempSaddleLength - _
-                                       vpSaddlePosition + vpNozzleLength + vpScale_Renamed, (vpWrapperHeight - vpDirection * vpXaScale * 0.5 * _
-                                       m_WrapperWidth), (-vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4.25 * vpScale_Renamed))
+                                       vpSaddlePosition + vpNozzleLength + vpScale, (vpWrapperHeight - vpDirection * vpXaScale * 0.5 * _
+                                       m_WrapperWidth), (-vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4.25 * vpScale))
 
                         Utils.DrawLine((vpWrapperHeight + vpDirection * vpXaScale * 0.5 * m_WrapperWidth), -vpTempSaddleLength - _
-                                       vpSaddlePosition + vpNozzleLength + vpScale_Renamed, (vpWrapperHeight + vpDirection * vpXaScale * 0.5 * _
-                                       m_WrapperWidth), (-vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4.25 * vpScale_Renamed))
+                                       vpSaddlePosition + vpNozzleLength + vpScale, (vpWrapperHeight + vpDirection * vpXaScale * 0.5 * _
+                                       m_WrapperWidth), (-vpTempSaddleLength - vpSaddlePosition + vpNozzleLength + 4.25 * vpScale))
                     End If
                 End If
 

@@ -47,11 +47,11 @@ Friend Class SPTieRod
     ''' <summary>
     ''' Every tie-rod starts unhighlighted.
     ''' </summary>
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         m_Highlight = False
     End Sub
     Public Sub New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 
     Private Property ISPDrawSpecial_FillColour() As Integer Implements _ISPDrawSpecial.FillColour
