@@ -50,7 +50,7 @@ Partial Module DrawSubroutines
                     Utils.WriteTextAlign(xAlign, yAlign, XV, YV, XV, YV, CStr(Str2) + CStr(CInt(Number / 25.4)) + sSpace + sUnits + CStr(CInt(Num2 / 25.4)))
                 End If
                 OutputValue = CInt(Number / 25.4)
-            ElseIf .Units = 2 And .DrawingFlags.Mechanical And Not .DrawingFlags.DrawFractionsForBritishUnits Then    ' ER issue #197 changed >Int(Number / 25.4)<< to >>Number / 25.4<<'
+            ElseIf .Units = 2 And .DrawingFlags.Mechanical And Not .DrawingFlags.DrawFractionsForBritishUnits Then
                 If IsNothing(Str2) Or Str2 = "" Then
                     ' The format gives at least one decimal and at most four. For example, 50 mm
                     ' shows as 1.9685.

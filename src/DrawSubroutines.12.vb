@@ -29,7 +29,6 @@ Partial Module DrawSubroutines
     ''' ShortString to the ASME standard. Any other code returns Nothing with ShortString empty.
     ''' </summary>
     Private Function GetFlangeTypeFromEnumeration(ByRef iFlange As Short, ByRef ShortString As String) As String
-        ' TFS 396: Change "welding neck and threaded flanges to ASME B16.5. Add string for ASME B16.47
         ' code in this method uses values returned by the TubeSheetData.FlangeType property
         ' which are defined in the Flange_Enumeration.xls file; column 3 shows the mapping of legacy flange type numbers
 
@@ -316,7 +315,6 @@ Partial Module DrawSubroutines
     ''' Unlisted wall values return "other", so the label is never empty.
     ''' </summary>
     Private Function GetFlangeWallFromEnumeration(ByRef Noz As SPNozzle) As String
-        ' TFS 396: Change from ID to schedule
         Select Case Noz.WallThickness
             Case eNozzleWallThickness.nSC5S
                 GetFlangeWallFromEnumeration = "Sch 5S"

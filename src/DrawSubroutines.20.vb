@@ -82,7 +82,6 @@ Partial Module DrawSubroutines
             If Not .DXF Then
                 .Drawing.ObjectSelect(.Pens.BoldPen)
             End If
-            '++ 01/24/2014 VSTF#112985: In Divided Flow Exchanger channel cover/girth flanges are not being drawn correctly
             If colNozzles IsNot Nothing Then
                 If colNozzles.Count > 0 Then
                     DrawEllipse(0, Radius, Radius, StartAngle, SweepAngle, Width, Height)
@@ -95,7 +94,6 @@ Partial Module DrawSubroutines
                     DrawLine((0 - 0.1 * .Scale10), -Radius, (0 - 0.1 * .Scale10), Radius)
                 End If
             End If
-            '++ 01/24/2014 VSTF#112985
 
             If Not .DXF Then
                 .Drawing.ObjectSelect(.Pens.NewPen)
@@ -112,7 +110,6 @@ Partial Module DrawSubroutines
             End If
 
             .Drawing.DXFLayer = .DXFLayer(eDXFLayer.dxfDimensions)
-            '++ 01/24/2014 VSTF#112985: In Divided Flow Exchanger channel cover/girth flanges are not being drawn correctly
             If colNozzles IsNot Nothing Then
                 If colNozzles.Count > 0 Then
                     ' Centre lines overrun the shell by 2.1*Scale10 on each side. With Radius 500
@@ -121,7 +118,6 @@ Partial Module DrawSubroutines
                     DrawLine(0, -Radius - 2.1 * .Scale10, 0, 2.1 * .Scale10 + Radius)
                 End If
             End If
-            '++ 01/24/2014 VSTF#112985
             If Not .DXF Then
                 ' NewPen is selected before the created pen is deleted, so the deleted pen is no
                 ' longer current.
@@ -452,7 +448,6 @@ Partial Module DrawSubroutines
                         DrawLine(-Radius, 0, -Radius, -Sup1.Standout / 2)
                         DrawLine(-Radius, -Sup1.Standout / 2, Radius, -Sup1.Standout / 2)
                         DrawLine(Radius, -Sup1.Standout / 2, Radius, 0)
-                        '2/4/4 issue 20964
                         DrawLine(-Radius, -Sup1.Standout / 2 + .Scale10 / 4, Radius, -Sup1.Standout / 2 + .Scale10 / 4)
 
                     End If

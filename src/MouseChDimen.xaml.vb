@@ -231,7 +231,7 @@ Partial Public Class MouseChDimen
 
 						' Nozzle positions are only moved when at least one cylinder-welded
 						' channel nozzle gave a positive minimum location.
-						If nMinLoc > 0 Then '5/23/2008: PDD#584
+						If nMinLoc > 0 Then
 							If cStatHeadNozzles.Item(0).WeldedTo = eNozzleWeldedTo.eNWCylinder Then
 								newval2 = cStatHeadNozzles.Item(0).Location
 								nOverall = cStatHeadNozzles.Item(0).TrueLocation
@@ -282,7 +282,7 @@ Partial Public Class MouseChDimen
 						NotifyMechx("Inlet Channel:Cylinder:Inlet Channel|622,7|1", "Inlet Channel:Cylinder:Inlet Channel:Length", nLengthValue, nLengthValue)
 
 
-						If nMinLoc > 0 Then '5/23/2008: PDD#584
+						If nMinLoc > 0 Then
 							'Update the mechanical module
 							If cStatHeadNozzles.Item(0).WeldedTo = eNozzleWeldedTo.eNWCylinder Then
 								NotifyMechx("Inlet Channel:Nozzle:0|633,7|1", _

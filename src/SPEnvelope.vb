@@ -439,14 +439,12 @@ Class SPEnvelope
     ''' tie rod or cylinder until one is assigned.
     ''' </summary>
     Private Sub Class_Initialize()
-        '++ 04/29/2014 VSTF #113736: Implement Finalizer to clear the Nozzles,Supports,TubeLines,RelatedNozzles inside ENVELOPE dictionary if the values are not getting erased 
         m_TubeLine = Nothing
         m_TieRod = Nothing
         m_Support = Nothing
         m_Nozzle = Nothing
         m_RelatedNozzle = Nothing
         m_Cylinder = Nothing
-        '++ 04/29/2014 VSTF #113736
     End Sub
 
     Public Sub New()
@@ -463,14 +461,12 @@ Class SPEnvelope
     ''' Drops all six component links, so the envelope no longer refers to them once this runs.
     ''' </summary>
     Private Sub Class_Terminate()
-        '++ 04/29/2014 VSTF #113736: Implement Finalizer to clear the Nozzles,Supports,TubeLines,RelatedNozzles inside ENVELOPE dictionary if the values are not getting erased 
         m_TubeLine = Nothing
         m_Support = Nothing
         m_Nozzle = Nothing
         m_RelatedNozzle = Nothing
         m_TieRod = Nothing
         m_Cylinder = Nothing
-        '++ 04/29/2014 VSTF #113736
 
     End Sub
 
