@@ -77,7 +77,7 @@ Public Class MechanicalGeometryTests
         Assert.Equal(3000.0, ds.ShellCylinder.Length, 3)
     End Sub
 
-    ''' <summary>The mechanical-mode calls of the setting plan, as STDrawings.4.vb:241-245 makes them.</summary>
+    ''' <summary>The mechanical-mode calls of the setting plan, as STDrawings.SettingPlan.vb:241-245 makes them.</summary>
     Private Shared Sub RunGeometry(ds As SPDataset)
         MechanicalGeometry.CalculateCylinderLengths(ds.Exchanger, ds.ExchTubes, ds.StationaryHeadCylinder, ds.colStatHeadNozzles, ds.ShellCylinder, ds.colShellNozzles, ds.RearHeadCylinder, ds.colRearHeadNozzles, ds.VTypeInlet, ds.VTypeOutlet, ds.colFlanges, ds.InletTubeSheet, ds.OutletTubesheet, ds.TubeDistanceBetweenWelds * 1000, ds.ShellInletCylinder, ds.ShellOutletCylinder, ds.ShellInletCone, ds.ShellOutletCone, ds.InletChannelDishedHead, ds.OutletChannelDishedHead, ds.FloatingDish, ds.ExchangerUnits, ds.FloatingDishToShellClearance * 1000, ds.colSupports)
         MechanicalGeometry.CalculateShellNozzleLocations(ds)
