@@ -947,7 +947,7 @@ Module AssemblyDrawingRoutines
 
             ' With Units 2, the sum is multiplied by 25.4, the millimetres per inch, before the
             ' overall length is written.
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 TempLeft = TempLeft * 25.4
             End If
 
@@ -1763,7 +1763,7 @@ Module AssemblyDrawingRoutines
                 .Drawing.ObjectDelete(TextRot)
             End If
             ' The same 25.4 factor is applied to the summed length for Units 2.
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 TempLeft = TempLeft * 25.4
             End If
 

@@ -70,14 +70,14 @@ Partial Module BLDrawRoutines
 			End If
 
 			'Round the numbers if Units are set to INCH and RoundToInch = true
-			If .Units = 2 And RoundToInch = True And .DrawingFlags.Mechanical = False Then
+			If .Units = eUnits.English And RoundToInch = True And .DrawingFlags.Mechanical = False Then
 				If IsNothing(Str2) Or Str2 = "" Then
                     ' CInt rounds halves to even: 317.5 mm is 12.5 in and shows as 12.
                     WriteTextAlign(xAlign, yAlign, XV, YV, XV, YV, CStr(CInt(Number / 25.4)) + Space + sUnits)
                 Else
                     WriteTextAlign(xAlign, yAlign, XV, YV, XV, YV, Str2 + CStr(CInt(Number / 25.4)) + Space + sUnits + CStr(CInt(Num2 / 25.4)))
                 End If
-            ElseIf (.Units = 2) Then
+            ElseIf (.Units = eUnits.English) Then
 				' A "Decimal" result means the value is written with one decimal place instead of
 				' a fraction.
 				NumberToFraction(CSng(Number / 25.4), sNumDen, sDen, iChanged)

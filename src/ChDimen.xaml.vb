@@ -103,7 +103,7 @@ Partial Public Class ChangeDimen
             SmnS = CShort(.ExchangerDimensions(0) / 320)
             ' Stored dimensions are millimetres divided by 1000. Example: 10 in becomes 10 * 25.4
             ' / 1000 = 0.254.
-            If .ExchangerUnits = 2 Then k = 25.4 Else k = 1
+            If .ExchangerUnits = eUnits.English Then k = 25.4 Else k = 1
 
             StartLocation = 1000 * .ExchangerDimensions(1) - 1000 * .ExchangerDimensions(14)
             ' The sum dims(4) + dims(17) is held fixed, so whichever one is typed, the other takes
@@ -392,7 +392,7 @@ Partial Public Class ChangeDimen
 
             ' This moves the label down by 60 every time Load runs.
             Canvas.SetTop(UnitsLab0, Canvas.GetTop(UnitsLab0) + 60)
-            If .ExchangerUnits = 2 Then
+            If .ExchangerUnits = eUnits.English Then
                 UnitsLab0.Text = "in"
                 k = 25.4
             Else

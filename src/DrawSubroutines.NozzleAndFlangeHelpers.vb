@@ -481,7 +481,7 @@ Partial Module DrawSubroutines
     End Sub
 
     Private Function DiameterString(ByRef Exch As SPExchanger, ByRef StatHead As SPCylinder, ByRef Shell As SPCylinder, ByRef TubeLength As Single) As String
-        If Details.Units = 2 Then
+        If Details.Units = eUnits.English Then
             ' K shells show the stationary head diameter before the shell diameter.
             If Exch.ShellType = "K" Then
                 ' Units 2 stores millimetres, and dividing by 25.4 gives the label in inches.

@@ -159,7 +159,7 @@ Partial Module DrawSubroutines
             .Drawing.DXFLayer = .DXFLayer(STDrawings.eDXFLayer.dxfTitleText)
             If ShellType = "D" Or ShellType = "M" Then
                 Call Utils.DrawLine(0, TopOfTitle, 1000, TopOfTitle)
-                If .Units = 2 Then
+                If .Units = eUnits.English Then
                     Utils.WriteText(50, 20, " All dimensions are in Inches")
                 Else
                     Utils.WriteText(50, 20, " All dimensions are in mm")
@@ -217,7 +217,7 @@ Partial Module DrawSubroutines
                     Utils.WriteText(0, yCurTitle, " Vertical Exchanger")
                     yCurTitle = yCurTitle + dDeltaY
                 End If
-                If .Units = 2 Then
+                If .Units = eUnits.English Then
                     'all drawings print in current select unit format
                     Utils.WriteText(0, yCurTitle, " All Measurements Are In Inches")
                 Else
@@ -228,7 +228,7 @@ Partial Module DrawSubroutines
                 If .DiagnosticFile >= 0 And Mechanical = True Then
 
                     yCurTitle = yCurTitle + dDeltaY
-                    If .Units = 2 Then
+                    If .Units = eUnits.English Then
                         ' Lengths are held in mm and divided by 25.4 for inches, so 1000 gives
                         ' 39.4.
                         Utils.WriteText(0, yCurTitle, " Outlet Endlength  = " & String.Format("{0:F1}", OutletEndLength / 25.4#))
@@ -237,7 +237,7 @@ Partial Module DrawSubroutines
                     End If
 
                     yCurTitle = yCurTitle + dDeltaY
-                    If .Units = 2 Then
+                    If .Units = eUnits.English Then
                         Utils.WriteText(0, yCurTitle, " Inlet Endlength   = " & String.Format("{0:F1}", InletEndLength / 25.4#))
                     Else
                         Utils.WriteText(0, yCurTitle, " Inlet Endlength   = " & String.Format("{0:F1}", InletEndLength))
@@ -266,7 +266,7 @@ Partial Module DrawSubroutines
 
             'Shell & Tube Data
             Dim Shell_Tube_Size As String
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 If ShellType = "K" Then
                     If .DrawingFlags.Mechanical Then
                         ' CShort rounds to the nearest whole inch, so 609.6 mm gives 24. It raises
@@ -359,11 +359,11 @@ Partial Module DrawSubroutines
             Utils.WriteText(860, CurY, "Shell")
             Utils.WriteText(940, CurY, "Tube")
             CurY = CurY - 25
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 Utils.WriteText(710, CurY, "Pressure psi")
                 Utils.WriteText(850, CurY, Str(CShort(ExchProcess.ShellPressure)))
                 Utils.WriteText(930, CurY, Str(CShort(ExchProcess.TubePressure)))
-            ElseIf .Units = 3 Then
+            ElseIf .Units = eUnits.eM Then
                 ' Character 178 is the superscript 2, giving kgf/cm².
                 Utils.WriteText(710, CurY, "Pressure kgf/cm" & Convert.ToChar(178))
                 Utils.WriteText(850, CurY, String.Format("{0:F1}", ExchProcess.ShellPressure))
@@ -374,7 +374,7 @@ Partial Module DrawSubroutines
                 Utils.WriteText(930, CurY, String.Format("{0:F1}", ExchProcess.TubePressure))
             End If
             CurY = CurY - 25
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 Utils.WriteText(710, CurY, "Temperature F")
             Else
                 Utils.WriteText(710, CurY, "Temperature C")
@@ -401,7 +401,7 @@ Partial Module DrawSubroutines
 
             CurY = CurY - 25
             Utils.WriteText(460, CurY, "Weight   Bundle/Dry/Wet")
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 Utils.WriteText(710, CurY, "lb")
             Else
                 Utils.WriteText(710, CurY, "kg")
@@ -509,9 +509,9 @@ Partial Module DrawSubroutines
 
             ' Pressures and temperatures already come in the drawing's units. Lengths are held in
             ' mm and weights in kg, so they are converted here as the weights file does.
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 PUnit = "psi" : TUnit = "F" : LUnit = "in" : LConv = 1 / 25.4 : PFormat = "{0:F0}"
-            ElseIf .Units = 3 Then
+            ElseIf .Units = eUnits.eM Then
                 PUnit = "kgf/cm" & Convert.ToChar(178) : TUnit = "C" : LUnit = "mm" : LConv = 1 : PFormat = "{0:F1}"
             Else
                 PUnit = "bar" : TUnit = "C" : LUnit = "mm" : LConv = 1 : PFormat = "{0:F1}"
@@ -532,7 +532,7 @@ Partial Module DrawSubroutines
                 Utils.WriteText(0, CurY, " Vertical Exchanger")
                 CurY = CurY + 15
             End If
-            If .Units = 2 Then
+            If .Units = eUnits.English Then
                 Utils.WriteText(0, CurY, " All Measurements Are In Inches")
             Else
                 Utils.WriteText(0, CurY, " All Measurements Are In mm")

@@ -43,14 +43,14 @@ Partial Module DrawSubroutines
             If IsNothing(Str2) Or Str2 = "" Then tmpTxt = "" Else tmpTxt = Str2
             ' CInt rounds half to even. For example, 38.1 mm is 1.5 in and shows as 2, while 63.5
             ' mm is 2.5 in and also shows as 2.
-            If .Units = 2 And RoundToInch And Not .DrawingFlags.Mechanical Then
+            If .Units = eUnits.English And RoundToInch And Not .DrawingFlags.Mechanical Then
                 If IsNothing(Str2) Or Str2 = "" Then
                     Utils.WriteTextAlign(xAlign, yAlign, XV, YV, XV, YV, CStr(CInt(Number / 25.4)) + sSpace + sUnits)
                 Else
                     Utils.WriteTextAlign(xAlign, yAlign, XV, YV, XV, YV, CStr(Str2) + CStr(CInt(Number / 25.4)) + sSpace + sUnits + CStr(CInt(Num2 / 25.4)))
                 End If
                 OutputValue = CInt(Number / 25.4)
-            ElseIf .Units = 2 And .DrawingFlags.Mechanical And Not .DrawingFlags.DrawFractionsForBritishUnits Then
+            ElseIf .Units = eUnits.English And .DrawingFlags.Mechanical And Not .DrawingFlags.DrawFractionsForBritishUnits Then
                 If IsNothing(Str2) Or Str2 = "" Then
                     ' The format gives at least one decimal and at most four. For example, 50 mm
                     ' shows as 1.9685.
@@ -59,7 +59,7 @@ Partial Module DrawSubroutines
                     Utils.WriteTextAlign(xAlign, yAlign, XV, YV, XV, YV, Str2 + (Number / 25.4).ToString("######0.0###") + sSpace + sUnits + CStr(CInt(Num2 / 25.4)))
                 End If
                 OutputValue = Number / 25.4
-            ElseIf .Units = 2 Then ' Fractions come back with numerators and denominators that are reduced.  sDen=3 and sNum = 2
+            ElseIf .Units = eUnits.English Then ' Fractions come back with numerators and denominators that are reduced.  sDen=3 and sNum = 2
                 ' NumberToFraction is called twice. The second call adds 1e-6 so a value just
                 ' under a fraction step lands on it. When both calls give the same numerator, the
                 ' call without the nudge is repeated so that sNum and sDen both come from the

@@ -126,7 +126,7 @@ Module MechanicalGeometry
             'We have to add the small end of the V type  to the "L" dimension
             If StatHead.OverallLength < 0.001 Then
                 'We use a default length dimension
-                If iUnits = 2 Then
+                If iUnits = eUnits.English Then
                     ' The default straight length is 4 × 25.4 = 101.6 when iUnits is 2, and 100
                     ' otherwise.
                     StatHead.OverallLength = 4 * 25.4
@@ -140,7 +140,7 @@ Module MechanicalGeometry
             StatHead.Length = StatHead.OverallLength - CalculateTotalFlangeThicknessFromItem(colFlanges, "INLET_AT_TUBESHEET")
             If VTypeInlet.SmallCylinder.OverallLength < 0.001 Then
                 'We use a default length dimension
-                If iUnits = 2 Then
+                If iUnits = eUnits.English Then
                     VTypeInlet.SmallCylinder.OverallLength = 4 * 25.4
                 Else
                     VTypeInlet.SmallCylinder.OverallLength = 100
@@ -210,7 +210,7 @@ Module MechanicalGeometry
             'We have to add the small end of the V type  to the "L" dimension
             If RearHead.OverallLength < 0.001 Then
                 'We use a default length dimension
-                If iUnits = 2 Then
+                If iUnits = eUnits.English Then
                     RearHead.OverallLength = 4 * 25.4
                 Else
                     RearHead.OverallLength = 100
@@ -220,7 +220,7 @@ Module MechanicalGeometry
             RearHead.Length = RearHead.OverallLength - CalculateTotalFlangeThicknessFromItem(colFlanges, "OUTLET_AT_TUBESHEET")
             If VTypeOutlet.SmallCylinder.OverallLength < 0.001 Then
                 'We use a default length dimension
-                If iUnits = 2 Then
+                If iUnits = eUnits.English Then
                     VTypeOutlet.SmallCylinder.OverallLength = 4 * 25.4
                 Else
                     VTypeOutlet.SmallCylinder.OverallLength = 100
@@ -330,14 +330,14 @@ Module MechanicalGeometry
                             ShellInletCylinder.OverallLength = cSupports(0).WrapperWidth
                         End If
                     Else
-                        If iUnits = 2 Then
+                        If iUnits = eUnits.English Then
                             ShellInletCylinder.OverallLength = 4 * 25.4
                         Else
                             ShellInletCylinder.OverallLength = 100
                         End If
                     End If
                 Else
-                    If iUnits = 2 Then
+                    If iUnits = eUnits.English Then
                         ShellInletCylinder.OverallLength = 4 * 25.4
                     Else
                         ShellInletCylinder.OverallLength = 100
@@ -357,14 +357,14 @@ Module MechanicalGeometry
                             ShellOutletCylinder.OverallLength = cSupports(1).WrapperWidth
                         End If
                     Else
-                        If iUnits = 2 Then
+                        If iUnits = eUnits.English Then
                             ShellOutletCylinder.OverallLength = 4 * 25.4
                         Else
                             ShellOutletCylinder.OverallLength = 100
                         End If
                     End If
                 Else
-                    If iUnits = 2 Then
+                    If iUnits = eUnits.English Then
                         ShellOutletCylinder.OverallLength = 4 * 25.4
                     Else
                         ShellOutletCylinder.OverallLength = 100

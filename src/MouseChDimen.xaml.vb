@@ -150,7 +150,7 @@ Partial Public Class MouseChDimen
 				nUnitConv = 1
 				' ExchangerUnits 2 means the user works in inches. Example: 10 in * 25.4 = 254
 				' mm.
-				If .ExchangerUnits = 2 Then nUnitConv = 25.4
+				If .ExchangerUnits = eUnits.English Then nUnitConv = 25.4
 
 				' DecimalPoint and ThousandSep must be set by the caller before OK is pressed.
 				dimval = CIntlSafeSng(Text1.Text, DecimalPoint, ThousandSep)
@@ -543,7 +543,7 @@ Partial Public Class MouseChDimen
 		With objSpDataset
 
 
-			If .ExchangerUnits = 2 Then
+			If .ExchangerUnits = eUnits.English Then
 				sUnits = " in "
 				UnitConversion = 25.4
 			Else

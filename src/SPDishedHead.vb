@@ -962,7 +962,7 @@ Friend Class SPDishedHead
 			OverallLengthText = ""
 			DiamText = ""
 			OuterDiamText = ""
-			If Details.Units = 2 Then
+			If Details.Units = eUnits.English Then
 				' Units 2 labels the values in inches, with decimals.
 				KnuckleRadText = Str(m_KnuckleRadius / 25.4)
 				InternalRadiusText = Str(m_CrownRadius / 25.4)

@@ -1974,7 +1974,7 @@ Friend Class SPFlange
             End If
             ' Bolting note under the bore line, in inches for unit system 2 and mm otherwise.
             If NumberOfBolts > 0 Then
-                If .Units = 2 Then Conv = 1 / 25.4 Else Conv = 1
+                If .Units = eUnits.English Then Conv = 1 / 25.4 Else Conv = 1
                 Utils.WriteTextAlign(0, 0, XPT(0), YPT(0) - 2 * .Scale10, XPT(0), YPT(0) - 2 * .Scale10,
                     String.Format("{0} holes {1:F1} on {2:F1} bolt circle", NumberOfBolts, BoltHoleDiameter * Conv, BoltCircleDiameter * Conv))
             End If

@@ -101,7 +101,7 @@ Partial Public Class STDrawings
                     ' count) is reported. With ExchangerUnits = 2 the values are shown divided by
                     ' 25.4, so 508 shows as 20.
                     If Math.Abs(m_DataSource.ShellCylinder.Diameter - m_TLDataSource.ShellCylinder.Diameter) > 0.1 Then
-                        If .ExchangerUnits = 2 Then
+                        If .ExchangerUnits = eUnits.English Then
                             UnitsMultiplier = 25.4
                         Else
                             UnitsMultiplier = 1

@@ -51,7 +51,7 @@ Module TLDrawRoutines
             .Units = iUnits
             ' iUnits = 2 selects inches. Lengths are held in millimetres and divided by 25.4 for
             ' display, so a 1000 mm shell prints as 39.37 in.
-            If iUnits = 2 Then
+            If iUnits = eUnits.English Then
                 UnitsMsg = " in"
             Else
                 UnitsMsg = " mm"
@@ -109,7 +109,7 @@ Module TLDrawRoutines
                     sBottom *= 0.75
                 End If
 
-                If iUnits = 2 Then
+                If iUnits = eUnits.English Then
                     sTSTitle = "Shell id =" + (Shell.Diameter / 25.4#).ToString("####0.###") + "/" + (Kettle.Diameter / 25.4#).ToString("####0.###") + UnitsMsg
                 Else
                     sTSTitle = "Shell id =" + Shell.Diameter.ToString("####0.###") + "/" + Kettle.Diameter.ToString("####0.###") + UnitsMsg
@@ -128,7 +128,7 @@ Module TLDrawRoutines
                     stTop *= 1.1
                     sBottom *= 0.55
                 End If
-                If iUnits = 2 Then
+                If iUnits = eUnits.English Then
                     sTSTitle = "Shell id =" + (Shell.Diameter / 25.4#).ToString("####0.###") + UnitsMsg
                 Else
                     sTSTitle = "Shell id =" + Shell.Diameter.ToString("####0.###") + UnitsMsg
@@ -1926,7 +1926,7 @@ Label2:
             Dim iPrintUnits As Short
             Dim pUnit As String
             iPrintUnits = DrawSubroutines.Details.Units
-            If iPrintUnits = 2 Then
+            If iPrintUnits = eUnits.English Then
                 pUnit = " in"
             Else
                 pUnit = " mm"
@@ -1951,7 +1951,7 @@ Label2:
                 End If
                 If IsNumeric(GeoDatum) Then
                     If GeoTable.IsUnitConversionNeeded Then
-                        If iPrintUnits = 2 Then
+                        If iPrintUnits = eUnits.English Then
                             ' Values flagged for conversion are multiplied by 1000 for millimetres
                             ' and further divided by 25.4 for inches, so 0.0254 becomes 25.4 mm or
                             ' 1 in.
@@ -2481,7 +2481,7 @@ Label2:
         ' Pitch is converted to display units when flagged. Pitch / OD compares like units only if
         ' the value was converted here or is already stored in display units.
         If t_Pitch.IsUnitConversionNeeded Then
-            If Units = 2 Then
+            If Units = eUnits.English Then
                 Pitch = (CType(Pitch, Single) * 1000 / 25.4#).ToString("####0.####")
             Else
                 Pitch = (CType(Pitch, Single) * 1000).ToString("####0.####")
@@ -2492,7 +2492,7 @@ Label2:
         End If
 
         tubeLayout = m_DataSource.ExchTubes.TubeLayout
-        If Units = 2 Then
+        If Units = eUnits.English Then
             OD = (m_DataSource.ExchTubes.TubeDiameter / 25.4#).ToString("####0.###")
         Else
             OD = (m_DataSource.ExchTubes.TubeDiameter).ToString("####0.###")
@@ -2725,7 +2725,7 @@ Label2:
     ''' conversion.
     ''' </summary>
     Private Function DiameterString(ByRef Exch As SPExchanger, ByRef StatHead As SPCylinder, ByRef Shell As SPCylinder, ByRef TubeLength As Single) As String
-        If (DrawSubroutines.Details.Units = 2) Then
+        If (DrawSubroutines.Details.Units = eUnits.English) Then
             If (Exch.ShellType = "K") Then
                 DiameterString = Str(CType(StatHead.Diameter / 25.4#, Short)) & "/" & Str(CType(Shell.Diameter / 25.4#, Short)) & " - " & Str(CType(TubeLength / 25.4#, Short))
             Else

@@ -209,7 +209,7 @@ Public Class fComponentDimensions
 
         ' Unit code 2 scales lengths by 0.03937008, the millimetre-to-inch factor, so 100 becomes
         ' 3.937008. Other codes show the stored value unchanged.
-        If iUnits = 2 Then
+        If iUnits = eUnits.English Then
             conver = 0.03937008
         Else
             conver = 1

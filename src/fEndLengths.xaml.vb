@@ -94,7 +94,7 @@ Public Class fEndLengths
             vUnits = .ExchangerUnits
             ' Stored dimensions are in meters. Units 2 shows inches, anything else millimeters;
             ' 0.5 m shows as 19.685 or 500.
-            If vUnits = 2 Then
+            If vUnits = eUnits.English Then
                 dMeterConversion = 39.37008
             Else
                 '1000 for mm
