@@ -763,52 +763,52 @@ Module TLDrawRoutines
     Private Function DrawBaffleSupportPlates(ByRef colBaffleSupportPlates As List(Of SPBaffleSupportPlate), ByRef LineThickness As Short) As Integer
         Dim BSP As SPBaffleSupportPlate
         Dim iPen As Integer
-        Dim SPDRAWINGDETAILSDrawing As EDRDraw
+        Dim DetailsDrawing As EDRDraw
         Dim iCount As Short
         Dim iSaveDXFLayer As Short
 
-        SPDRAWINGDETAILSDrawing = DrawSubroutines.Details.Drawing
-        iSaveDXFLayer = SPDRAWINGDETAILSDrawing.DXFLayer
+        DetailsDrawing = DrawSubroutines.Details.Drawing
+        iSaveDXFLayer = DetailsDrawing.DXFLayer
         iCount = 0
         For Each BSP In colBaffleSupportPlates
             iCount = iCount + 1
 
-            If SPDRAWINGDETAILSDrawing.DXF Then
+            If DetailsDrawing.DXF Then
                 Select Case BSP.BaffleType
                     Case ATVDB2Exchanger.ExchangerPackage.BaffleType.bfAnnular, ATVDB2Exchanger.ExchangerPackage.BaffleType.bfSealStrip
-                        SPDRAWINGDETAILSDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle2)
+                        DetailsDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle2)
                     Case ATVDB2Exchanger.ExchangerPackage.BaffleType.bfDblSegmental, ATVDB2Exchanger.ExchangerPackage.BaffleType.bfSingleSegmental, ATVDB2Exchanger.ExchangerPackage.BaffleType.bfTrifoilSegmental
-                        SPDRAWINGDETAILSDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
+                        DetailsDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
                     Case ATVDB2Exchanger.ExchangerPackage.BaffleType.bfAnyPlate
                         ' Integer-division parity test: bfAnyPlate plates alternate layers by
                         ' their 1-based position, even on dxfBaffle2 and odd on dxfBaffle1.
                         If (iCount \ 2) * 2 = iCount Then
-                            SPDRAWINGDETAILSDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle2)
+                            DetailsDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle2)
                         Else
-                            SPDRAWINGDETAILSDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
+                            DetailsDrawing.DXFLayer = DrawSubroutines.Details.DXFLayer(STDrawings.eDXFLayer.dxfBaffle1)
                         End If
                 End Select
             Else
                 If DrawSubroutines.Details.DrawingFlags.DisplayTubeDetails Then
-                    iPen = SPDRAWINGDETAILSDrawing.PenCreate(eSide.esAll, 2, EDRDraw.eColour.clRed)
+                    iPen = DetailsDrawing.PenCreate(eSide.esAll, 2, EDRDraw.eColour.clRed)
                 Else
-                    iPen = SPDRAWINGDETAILSDrawing.PenCreate(eSide.esAll, 2, EDRDraw.eColour.clBlack)
+                    iPen = DetailsDrawing.PenCreate(eSide.esAll, 2, EDRDraw.eColour.clBlack)
                 End If
-                SPDRAWINGDETAILSDrawing.ObjectSelect(iPen)
-                SPDRAWINGDETAILSDrawing.ObjectSelect(DrawSubroutines.Details.Pens.NullBrush)
+                DetailsDrawing.ObjectSelect(iPen)
+                DetailsDrawing.ObjectSelect(DrawSubroutines.Details.Pens.NullBrush)
             End If
 
             Call DrawSingleBaffleSupport(BSP.Diameter, BSP.Top_RHand_Cut, BSP.Bottom_LHand_Cut, BSP.Cut)
 
-            If SPDRAWINGDETAILSDrawing.DXF Then
+            If DetailsDrawing.DXF Then
             Else
-                SPDRAWINGDETAILSDrawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
-                SPDRAWINGDETAILSDrawing.ObjectDelete(iPen)
-                SPDRAWINGDETAILSDrawing.ObjectSelect(DrawSubroutines.Details.Pens.WhiteBrush)
+                DetailsDrawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
+                DetailsDrawing.ObjectDelete(iPen)
+                DetailsDrawing.ObjectSelect(DrawSubroutines.Details.Pens.WhiteBrush)
             End If
         Next
-        SPDRAWINGDETAILSDrawing.DXFLayer = iSaveDXFLayer
-        SPDRAWINGDETAILSDrawing = Nothing
+        DetailsDrawing.DXFLayer = iSaveDXFLayer
+        DetailsDrawing = Nothing
         Exit Function
     End Function
 
@@ -823,25 +823,25 @@ Module TLDrawRoutines
         Dim PR As SPPassRegion
         Dim iCount As Short
         Dim iPen As Integer
-        Dim SPDRAWINGDETAILSDrawing As EDRDraw
+        Dim DetailsDrawing As EDRDraw
 
         For Each BSP In colBaffleSupportPlates
             If CType(BSP, _ISPDrawSpecial).Highlight Then
-                SPDRAWINGDETAILSDrawing = DrawSubroutines.Details.Drawing
-                If SPDRAWINGDETAILSDrawing.DXF Then
+                DetailsDrawing = DrawSubroutines.Details.Drawing
+                If DetailsDrawing.DXF Then
                 Else
-                    iPen = SPDRAWINGDETAILSDrawing.PenCreate(0, LineThickness, RGB(255, 0, 0))
-                    SPDRAWINGDETAILSDrawing.ObjectSelect(iPen)
-                    SPDRAWINGDETAILSDrawing.ObjectSelect(DrawSubroutines.Details.Pens.NullBrush)
+                    iPen = DetailsDrawing.PenCreate(0, LineThickness, RGB(255, 0, 0))
+                    DetailsDrawing.ObjectSelect(iPen)
+                    DetailsDrawing.ObjectSelect(DrawSubroutines.Details.Pens.NullBrush)
                 End If
                 Call DrawSingleBaffleSupport(BSP.Diameter, BSP.Top_RHand_Cut, BSP.Bottom_LHand_Cut, BSP.Cut)
-                If SPDRAWINGDETAILSDrawing.DXF Then
+                If DetailsDrawing.DXF Then
                 Else
-                    SPDRAWINGDETAILSDrawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
-                    SPDRAWINGDETAILSDrawing.ObjectDelete(iPen)
-                    SPDRAWINGDETAILSDrawing.ObjectSelect(DrawSubroutines.Details.Pens.WhiteBrush)
+                    DetailsDrawing.ObjectSelect(DrawSubroutines.Details.Pens.ThickPen)
+                    DetailsDrawing.ObjectDelete(iPen)
+                    DetailsDrawing.ObjectSelect(DrawSubroutines.Details.Pens.WhiteBrush)
                 End If
-                SPDRAWINGDETAILSDrawing = Nothing
+                DetailsDrawing = Nothing
             End If
         Next
 
@@ -1325,10 +1325,10 @@ Label2:
     ''' </summary>
     Private Function DrawSingleBaffleSupport(ByRef Diameter As Single, ByRef Top_RHand_Cut As Single, ByRef Bottom_LHand_Cut As Single, ByRef Cut As ATVDB2Exchanger.ExchangerPackage.BaffleCut) As Integer
         Dim X, Y, T1, T2 As Double
-        Dim SPDRAWINGDETAILSDrawing As EDRDraw
+        Dim DetailsDrawing As EDRDraw
         Dim R, R1, R2 As Single
 
-        SPDRAWINGDETAILSDrawing = DrawSubroutines.Details.Drawing
+        DetailsDrawing = DrawSubroutines.Details.Drawing
 
         ' Determine if the entire outer baffle is missing.
         R = 0.5 * Diameter
@@ -1339,7 +1339,7 @@ Label2:
 
         Select Case Cut
             Case ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutMissingPlate
-                SPDRAWINGDETAILSDrawing.DrawArc(0, R, 0.0#, 360.0#, 0.0#, 0.0#, False)
+                DetailsDrawing.DrawArc(0, R, 0.0#, 360.0#, 0.0#, 0.0#, False)
 
             Case ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutSingleSegmental
                 If R1 > 0.0001 Then
@@ -1349,10 +1349,10 @@ Label2:
                     ' a negative one puts it below and negates the angle. Example: radius 500 and
                     ' cut 300 draw y = 300 from x = -400 to 400, with T1 = 36.87.
                     If Top_RHand_Cut > 0.0# Then
-                        SPDRAWINGDETAILSDrawing.DrawLine(-X, R - R1, X, R - R1)
+                        DetailsDrawing.DrawLine(-X, R - R1, X, R - R1)
                     Else
                         T1 = -T1
-                        SPDRAWINGDETAILSDrawing.DrawLine(-X, -(R - R1), X, -(R - R1))
+                        DetailsDrawing.DrawLine(-X, -(R - R1), X, -(R - R1))
                     End If
                 Else
                     T1 = 90.0#
@@ -1363,10 +1363,10 @@ Label2:
                     ' Bottom_LHand_Cut works the other way round: negative puts the chord below
                     ' the centre, positive above.
                     If Bottom_LHand_Cut < 0.0# Then
-                        SPDRAWINGDETAILSDrawing.DrawLine(-X, -(R - R2), X, -(R - R2))
+                        DetailsDrawing.DrawLine(-X, -(R - R2), X, -(R - R2))
                     Else
                         T2 = -T2
-                        SPDRAWINGDETAILSDrawing.DrawLine(-X, R - R2, X, R - R2)
+                        DetailsDrawing.DrawLine(-X, R - R2, X, R - R2)
                     End If
                 Else
                     T2 = 90.0#
@@ -1376,8 +1376,8 @@ Label2:
                 ' radius 500, the right arc spans -36.87 to 36.87 and the left spans 143.13 to
                 ' 216.87. A side with no window uses 90, so its arcs run over the top or bottom of
                 ' the circle.
-                SPDRAWINGDETAILSDrawing.DrawArc(0, R, -T2, T1, 0.0#, 0.0#, False)
-                SPDRAWINGDETAILSDrawing.DrawArc(0, R, 180.0# - T1, 180.0# + T2, 0.0#, 0.0#, False)
+                DetailsDrawing.DrawArc(0, R, -T2, T1, 0.0#, 0.0#, False)
+                DetailsDrawing.DrawArc(0, R, 180.0# - T1, 180.0# + T2, 0.0#, 0.0#, False)
 
             ' Double segmental and the two-window cuts use vertical chords at x = plus or minus
             ' the offset. A positive Top_RHand_Cut is the right chord and a negative one the left.
@@ -1404,15 +1404,15 @@ Label2:
                     T1 = 90.0# - T1
 
                     If Top_RHand_Cut > 0.0# Then
-                        SPDRAWINGDETAILSDrawing.DrawLine(R - R1, L, R - R1, Y)
+                        DetailsDrawing.DrawLine(R - R1, L, R - R1, Y)
                         If Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindowDisk Or Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindow Then
-                            SPDRAWINGDETAILSDrawing.DrawLine(-R, L, R - R1, L)
+                            DetailsDrawing.DrawLine(-R, L, R - R1, L)
                         End If
                     Else
                         T1 = 180.0# - T1
-                        SPDRAWINGDETAILSDrawing.DrawLine(-(R - R1), L, -(R - R1), Y)
+                        DetailsDrawing.DrawLine(-(R - R1), L, -(R - R1), Y)
                         If Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindowDisk Or Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindow Then
-                            SPDRAWINGDETAILSDrawing.DrawLine(-(R - R1), L, R, L)
+                            DetailsDrawing.DrawLine(-(R - R1), L, R, L)
                         End If
                     End If
                 Else
@@ -1434,29 +1434,29 @@ Label2:
                     TCP = 90.0# - TCP
 
                     If Bottom_LHand_Cut < 0.0# Then
-                        SPDRAWINGDETAILSDrawing.DrawLine(-(R - R2), -Y, -(R - R2), L)
+                        DetailsDrawing.DrawLine(-(R - R2), -Y, -(R - R2), L)
                         If Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindowDisk Or Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindow Then
-                            SPDRAWINGDETAILSDrawing.DrawLine(-(R - R2), L, R, L)
+                            DetailsDrawing.DrawLine(-(R - R2), L, R, L)
                         End If
                     Else
                         TCP = 180.0# - TCP
-                        SPDRAWINGDETAILSDrawing.DrawLine(R - R2, -Y, R - R2, L)
+                        DetailsDrawing.DrawLine(R - R2, -Y, R - R2, L)
                         If Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindowDisk Or Cut = ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindow Then
-                            SPDRAWINGDETAILSDrawing.DrawLine(-R, L, R - R2, L)
+                            DetailsDrawing.DrawLine(-R, L, R - R2, L)
                         End If
                     End If
                 Else
                     TCP = 0.0#
                 End If
                 If Cut <> ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindow Then
-                    SPDRAWINGDETAILSDrawing.DrawArc(0, R, T1, 180.0# - TCP, 0.0#, 0.0#, False)
+                    DetailsDrawing.DrawArc(0, R, T1, 180.0# - TCP, 0.0#, 0.0#, False)
                 End If
                 If Cut <> ATVDB2Exchanger.ExchangerPackage.BaffleCut.cutTwoWindowDisk Then
-                    SPDRAWINGDETAILSDrawing.DrawArc(0, R, 180.0# + TCP, 360.0# - T1, 0.0#, 0.0#, False)
+                    DetailsDrawing.DrawArc(0, R, 180.0# + TCP, 360.0# - T1, 0.0#, 0.0#, False)
                 End If
         End Select
 
-        SPDRAWINGDETAILSDrawing = Nothing
+        DetailsDrawing = Nothing
         ' Done.
         Exit Function
     End Function
