@@ -1372,7 +1372,7 @@ Tubelineexit:
     ''' UpdateTubeLineData first. Returns 0 when m_DataSource is Nothing. A pass without a TubeLine
     ''' collection adds nothing.
     ''' </summary>
-    Public Function CountTotalTubes(ByRef m_DataSource As ATVDB2Exchanger.Exchanger) As Integer
+    Public Function CountTotalTubes(ByVal m_DataSource As ATVDB2Exchanger.Exchanger) As Integer
         Dim Pitch As Single
         Dim TubeLineOrientation As mEnums.eTubeLineOrientation
         Dim totalPasses As Short
