@@ -432,6 +432,7 @@ Partial Public Class STDrawings
             DataSource.colPPLaneSealingStrips.RemoveAt(Val(Identificatoin))
             UpdatePPLaneSealingStrips(Me)
         ElseIf tubePart = eCategories.ImpingementPlates Then
+            DataSource.colShellNozzles.RemoveAt(Val(Identificatoin))
             DeleteImpingementPlate(Me)
 
         End If
