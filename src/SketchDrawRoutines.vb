@@ -707,7 +707,7 @@ Module SketchDrawRoutines
                             End If
 
                             'Setting the locations of the shell nozzles
-                            SketchShellNozzles(.Exchanger, .Exchanger.ShellType, CStr(.Exchanger.FloatingHead), .colShellNozzles)
+                            SketchShellNozzles(.Exchanger, .Exchanger.ShellType, If(.Exchanger.FloatingHead, "Y", "N"), .colShellNozzles)
                             If .Exchanger.ShellType = "F" Then Dimns = 4200
                             If .Exchanger.ShellType = "K" Then
                                 .ShellCylinder.Diameter = 1250
@@ -1046,7 +1046,7 @@ Module SketchDrawRoutines
                             'Setting the condition so that the nozzles do not invert
                             .Exchanger.Horizontal = False
                             'Start of code to draw the shell nozzles
-                            SketchShellNozzles(.Exchanger, .Exchanger.ShellType, CStr(.Exchanger.FloatingHead), .colShellNozzles)
+                            SketchShellNozzles(.Exchanger, .Exchanger.ShellType, If(.Exchanger.FloatingHead, "Y", "N"), .colShellNozzles)
 
                             ' On the step-drawing path nothing assigns Dimns before this line, and
                             ' a Single local starts at 0, so the tube length given to DrawShell
