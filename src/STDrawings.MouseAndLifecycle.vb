@@ -221,7 +221,7 @@ Partial Public Class STDrawings
                     fndtmp += 1
                 End If
             Next
-            If seleml <> 0 And m_Editable Then
+            If (IsNothing(foundEnv) = False) And m_Editable Then
                 Select Case m_DisplayType
                     Case eSPDisplayType.spdtSettingPlanSketch
 
