@@ -100,7 +100,7 @@ Partial Public Class ChangeDimen
 
         With objSpDataset
             ' CShort rounds to a whole number, so small overall lengths give 0.
-            SmnS = CShort(.ExchangerDimensions(0) / 320)
+            SmnS = CShort(1000 * .ExchangerDimensions(0) / 320)
             ' Stored dimensions are millimetres divided by 1000. Example: 10 in becomes 10 * 25.4
             ' / 1000 = 0.254.
             If .ExchangerUnits = eUnits.English Then k = 25.4 Else k = 1
